@@ -1,0 +1,21 @@
+namespace WWebBrowser.My {
+
+  [System.ComponentModel.EditorBrowsable(System.ComponentModel.EditorBrowsableState.Never)]
+  [System.CodeDom.Compiler.GeneratedCode("MyTemplate", "8.0.0.0")]
+  internal class MyApplication : Microsoft.VisualBasic.ApplicationServices.ApplicationBase {
+    
+    [System.Diagnostics.DebuggerNonUserCode()]
+    public MyApplication() {
+    }
+  }
+
+  [System.CodeDom.Compiler.GeneratedCode("MyTemplate", "8.0.0.0")]
+  [System.ComponentModel.EditorBrowsable(System.ComponentModel.EditorBrowsableState.Never)]
+  internal class MyComputer : Microsoft.VisualBasic.Devices.Computer {
+    
+    [System.Diagnostics.DebuggerHidden()]
+    [System.ComponentModel.EditorBrowsable(System.ComponentModel.EditorBrowsableState.Never)]
+    public MyComputer() {
+    }
+  }
+}

@@ -1,0 +1,3 @@
+Partial Class WPrinter
+
+End Class
