@@ -11,7 +11,6 @@ Imports System.Runtime.CompilerServices
 ''' Creates a generic form for use as a dialog or non-model window for a widget
 ''' </summary>
 Partial Public Class WidgetForm : Inherits System.Windows.Forms.Form
-    Implements IDialogAttributes
 
     ''' <summary>
     ''' Native declarations used to rebuild the system menu and to adjust sizing messages; the
