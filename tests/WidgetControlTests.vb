@@ -1,0 +1,51 @@
+Imports System.ComponentModel
+
+Public Class WidgetControlTests
+    Private Class Sample
+        Inherits Control
+        Public Property HelpFile As String
+        Public Property Level As Integer
+    End Class
+
+    <Fact>
+    Public Sub AttributeByNameIgnoresCaseSpacesAndLeadingStar()
+        Dim s As New Sample()
+        WidgetSharedLibrary.Attribute(s, "help file") = "a.chm"
+        WidgetSharedLibrary.Attribute(s, "*LEVEL") = 7
+        Assert.Equal("a.chm", s.HelpFile)
+        Assert.Equal(7, WidgetSharedLibrary.Attribute(s, "Level"))
+        Assert.Equal(GetType(Integer), WidgetSharedLibrary.AttributeType(s, "LEVEL"))
+        Assert.True(WidgetSharedLibrary.HasAttribute(s, "HELPFILE"))
+        Assert.False(WidgetSharedLibrary.HasAttribute(s, "NoSuchThing"))
+        Assert.Null(WidgetSharedLibrary.Attribute(s, "NoSuchThing"))
+    End Sub
+
+    <Fact>
+    Public Sub PenNumbersMapToColoursAndBack()
+        Assert.Equal(Color.FromArgb(255, 0, 0), WidgetSharedLibrary.ScreenBuilderGetColor(2))
+        Assert.Equal(2, WidgetSharedLibrary.ScreenBuilderGetPen(Color.Red))
+        ' Black is listed at 0 and 8: the first wins.
+        Assert.Equal(0, WidgetSharedLibrary.ScreenBuilderGetPen(WidgetSharedLibrary.ScreenBuilderGetColor(8)))
+        Assert.Equal(-1, WidgetSharedLibrary.ScreenBuilderGetPen(Color.FromArgb(1, 2, 3)))
+    End Sub
+
+    <Fact>
+    Public Sub ConvertersReadAndShowTheirText()
+        Dim nos = TypeDescriptor.GetConverter(GetType(NumberOrString))
+        Dim fromText As NumberOrString = nos.ConvertFrom("12.5")
+        Assert.Equal(12.5, fromText.n)
+        Assert.Equal("12.5", nos.ConvertToString(fromText))
+
+        Dim num = TypeDescriptor.GetConverter(GetType(Number))
+        Dim n As Number = num.ConvertFrom("40000")
+        Assert.Equal(40000, n.i32)
+        Assert.Throws(Of ArgumentException)(Function() num.ConvertFrom("abc"))
+
+        Dim sos = TypeDescriptor.GetConverter(GetType(StringOrStringArray))
+        Dim arr As StringOrStringArray = sos.ConvertFrom("a, b,c")
+        Assert.Equal(New String() {"a", "b", "c"}, arr.a)
+        Assert.Equal("a, b, c", sos.ConvertToString(arr))
+        Dim one As StringOrStringArray = sos.ConvertFrom("single")
+        Assert.Equal("single", one.s)
+    End Sub
+End Class
