@@ -88,7 +88,7 @@ Public Class WPanel
         AutoScroll = False
         BorderStyle = BorderStyle.FixedSingle
     End Sub
-    Public Sub Initialize()
+    Public Sub Initialize() Implements WidgetControl.IWidget.Initialize
         ' Title and position go through the shared dialog library, not the base Control
         ' properties.
         Title = "Panel"
@@ -204,7 +204,7 @@ Public Class WPanel
         End Set
     End Property
 
-    Public Shadows Property Focus() As Boolean Implements WidgetControl.IDialogAttributes.Focus
+    Public Shadows Property Focus() As Boolean Implements WidgetControl.IGenericAttributes.Focus
         Get
             Return Focused
         End Get
@@ -232,7 +232,7 @@ Public Class WPanel
             WidgetSharedLibrary.DialogHeight(Me) = value
         End Set
     End Property
-    Public Shadows Property HelpFile() As String Implements WidgetControl.IDialogAttributes.HelpFile
+    Public Shadows Property HelpFile() As String Implements WidgetControl.IGenericAttributes.HelpFile
         Get
             Return m_helpFile
         End Get
@@ -240,7 +240,7 @@ Public Class WPanel
             m_helpFile = Value
         End Set
     End Property
-    Public Shadows Property HelpTopic() As String Implements WidgetControl.IDialogAttributes.HelpTopic
+    Public Shadows Property HelpTopic() As String Implements WidgetControl.IGenericAttributes.HelpTopic
         Get
             Return m_helpTopic
         End Get
@@ -248,7 +248,7 @@ Public Class WPanel
             m_helpTopic = Value
         End Set
     End Property
-    Public Shadows ReadOnly Property InsideHeight() As Integer Implements WidgetControl.IDialogAttributes.InsideHeight
+    Public Shadows ReadOnly Property InsideHeight() As Integer Implements WidgetControl.IGenericAttributes.InsideHeight
         Get
             Dim intHeight As Integer = ClientSize.Height
             ' For a level-0 widget the size comes from the parent form's client area minus 2. For
@@ -259,7 +259,7 @@ Public Class WPanel
             Return intHeight
         End Get
     End Property
-    Public Shadows ReadOnly Property InsideWidth() As Integer Implements WidgetControl.IDialogAttributes.InsideWidth
+    Public Shadows ReadOnly Property InsideWidth() As Integer Implements WidgetControl.IGenericAttributes.InsideWidth
         Get
             Dim intWidth As Integer = ClientSize.Width
             If WidgetSharedLibrary.IsLevel0Widget(Me) Then
@@ -268,14 +268,14 @@ Public Class WPanel
             Return intWidth
         End Get
     End Property
-    Public Shadows Property RestoreScreen() As Boolean Implements WidgetControl.IDialogAttributes.RestoreScreen
+    Public Shadows Property RestoreScreen() As Boolean Implements WidgetControl.IGenericAttributes.RestoreScreen
         Get
             Return False
         End Get
         Set(ByVal value As Boolean)
         End Set
     End Property
-    Public Shadows Property StackingOrder() As Integer Implements WidgetControl.IDialogAttributes.StackingOrder
+    Public Shadows Property StackingOrder() As Integer Implements WidgetControl.IGenericAttributes.StackingOrder
         Get
             ' With no parent, the getter falls through and returns 0. The setter requires a
             ' parent.
@@ -287,7 +287,7 @@ Public Class WPanel
             Parent.Controls.SetChildIndex(Me, value)
         End Set
     End Property
-    Public Shadows Property UserData() As String Implements WidgetControl.IDialogAttributes.UserData
+    Public Shadows Property UserData() As String Implements WidgetControl.IGenericAttributes.UserData
         Get
             Return m_userData
         End Get
@@ -295,14 +295,14 @@ Public Class WPanel
             m_userData = Value
         End Set
     End Property
-    Public Shadows ReadOnly Property Version() As String Implements WidgetControl.IDialogAttributes.Version
+    Public Shadows ReadOnly Property Version() As String Implements WidgetControl.IGenericAttributes.Version
         Get
             Return m_Version
         End Get
     End Property
 
     Private m_Visible As Boolean = True 'Since designer does not set TRUE for Form object
-    Public Shadows Property Visible() As Boolean Implements WidgetControl.IDialogAttributes.Visible
+    Public Shadows Property Visible() As Boolean Implements WidgetControl.IGenericAttributes.Visible
         Get
             ' In design mode the stored flag is reported, so a hidden panel stays visible on the
             ' design surface. The setter always stores the flag.
