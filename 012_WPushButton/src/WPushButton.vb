@@ -58,7 +58,7 @@ Public Class [WPushButton]
     ''' Level-0 widgets get 13 columns and others 10. Every button is one row high and takes part in
     ''' tab order.
     ''' </summary>
-    Public Sub Initialize()
+    Public Sub Initialize() Implements WidgetControl.IWidget.Initialize
         Title = "PushButton"
         If WidgetSharedLibrary.IsLevel0Widget(Me) Then
             Columns = 13
@@ -266,7 +266,7 @@ Public Class [WPushButton]
 
 
     Private m_background As Color = SystemColors.Control
-    Public Property Background() As Color
+    Public Property Background() As Color Implements WidgetControl.IDialogAttributes.Background
         Get
             Return m_background
         End Get
@@ -276,7 +276,7 @@ Public Class [WPushButton]
         End Set
     End Property
     Private m_border As Boolean = True
-    Public Property Border() As Boolean
+    Public Property Border() As Boolean Implements WidgetControl.IDialogAttributes.Border
         Get
             Return m_border
         End Get
@@ -290,7 +290,7 @@ Public Class [WPushButton]
     ''' Setting False shows the form and focuses this button. The getter only reports whether the
     ''' button currently has focus.
     ''' </summary>
-    Public Property Focus() As Boolean
+    Public Property Focus() As Boolean Implements WidgetControl.IGenericAttributes.Focus
         Get
             Return MyBase.Focused
         End Get
@@ -310,7 +310,7 @@ Public Class [WPushButton]
         End Set
     End Property
 
-    Public Property Height() As Integer
+    Public Property Height() As Integer Implements WidgetControl.IDialogAttributes.Height
         Get
             Return WidgetSharedLibrary.DialogHeight(Me)
         End Get
@@ -320,7 +320,7 @@ Public Class [WPushButton]
     End Property
 
     Private m_helpFile As String = ""
-    Public Property HelpFile() As String
+    Public Property HelpFile() As String Implements WidgetControl.IGenericAttributes.HelpFile
         Get
             Return m_helpFile
         End Get
@@ -331,7 +331,7 @@ Public Class [WPushButton]
 
 
     Private m_helpTopic As String = ""
-    Public Property HelpTopic() As String
+    Public Property HelpTopic() As String Implements WidgetControl.IGenericAttributes.HelpTopic
         Get
             Return m_helpTopic
         End Get
@@ -343,7 +343,7 @@ Public Class [WPushButton]
     ''' <summary>
     ''' A level-0 widget reports its form's client area rather than its own.
     ''' </summary>
-    Public ReadOnly Property InsideHeight() As Integer
+    Public ReadOnly Property InsideHeight() As Integer Implements WidgetControl.IGenericAttributes.InsideHeight
         Get
             Dim ih As Integer = ClientSize.Height
             If WidgetSharedLibrary.IsLevel0Widget(Me) Then
@@ -353,7 +353,7 @@ Public Class [WPushButton]
         End Get
     End Property
 
-    Public ReadOnly Property InsideWidth() As Integer
+    Public ReadOnly Property InsideWidth() As Integer Implements WidgetControl.IGenericAttributes.InsideWidth
         Get
             Dim iw As Integer = ClientSize.Width
             If WidgetSharedLibrary.IsLevel0Widget(Me) Then
@@ -363,7 +363,7 @@ Public Class [WPushButton]
         End Get
     End Property
 
-    Public Property RestoreScreen() As Boolean
+    Public Property RestoreScreen() As Boolean Implements WidgetControl.IGenericAttributes.RestoreScreen
         Get
             Return False
         End Get
@@ -376,7 +376,7 @@ Public Class [WPushButton]
     ''' This is the index within Parent.Controls, where 0 is the front of the z-order. Without a
     ''' parent the getter falls through and returns 0.
     ''' </summary>
-    Public Property StackingOrder() As Integer
+    Public Property StackingOrder() As Integer Implements WidgetControl.IGenericAttributes.StackingOrder
         Get
             If Parent IsNot Nothing AndAlso Parent.Controls IsNot Nothing Then
                 Return Parent.Controls.IndexOf(Me)
@@ -390,7 +390,7 @@ Public Class [WPushButton]
     End Property
 
     Private m_userData As String = ""
-    Public Property UserData() As String
+    Public Property UserData() As String Implements WidgetControl.IGenericAttributes.UserData
         Get
             Return m_userData
         End Get
@@ -400,7 +400,7 @@ Public Class [WPushButton]
     End Property
 
     Private Const m_Version As String = "10.0"
-    Public ReadOnly Property Version() As String
+    Public ReadOnly Property Version() As String Implements WidgetControl.IGenericAttributes.Version
         Get
             Return m_Version
         End Get
@@ -411,7 +411,7 @@ Public Class [WPushButton]
     ''' In design mode the value is kept only in the field and the base Visible is never touched. At
     ''' run time the setter goes through WidgetSharedLibrary.
     ''' </summary>
-    Public Shadows Property Visible() As Boolean Implements WidgetControl.IWidget.Visible
+    Public Shadows Property Visible() As Boolean Implements WidgetControl.IGenericAttributes.Visible
         Get
             If DesignMode Then
                 Return m_Visible
@@ -440,7 +440,7 @@ Public Class [WPushButton]
         End Set
     End Property
 
-    Public Property Width() As Integer
+    Public Property Width() As Integer Implements WidgetControl.IDialogAttributes.Width
         Get
             Return WidgetSharedLibrary.DialogWidth(Me)
         End Get
@@ -449,7 +449,7 @@ Public Class [WPushButton]
         End Set
     End Property
 
-    Public Property X() As Integer
+    Public Property X() As Integer Implements WidgetControl.IDialogAttributes.X
         Get
             Return WidgetSharedLibrary.DialogX(Me)
         End Get
@@ -458,7 +458,7 @@ Public Class [WPushButton]
         End Set
     End Property
 
-    Public Property Y() As Integer
+    Public Property Y() As Integer Implements WidgetControl.IDialogAttributes.Y
         Get
             Return WidgetSharedLibrary.DialogY(Me)
         End Get
@@ -467,7 +467,7 @@ Public Class [WPushButton]
         End Set
     End Property
 
-    Public Property Maximizable() As Boolean
+    Public Property Maximizable() As Boolean Implements WidgetControl.IDialogAttributes.Maximizable
         Get
             Return WidgetSharedLibrary.Maximizable(Me)
         End Get
@@ -476,7 +476,7 @@ Public Class [WPushButton]
         End Set
     End Property
 
-    Public Property Minimizable() As Boolean
+    Public Property Minimizable() As Boolean Implements WidgetControl.IDialogAttributes.Minimizable
         Get
             Return WidgetSharedLibrary.Minimizable(Me)
         End Get
@@ -485,7 +485,7 @@ Public Class [WPushButton]
         End Set
     End Property
 
-    Public Property Movable() As Boolean
+    Public Property Movable() As Boolean Implements WidgetControl.IDialogAttributes.Movable
         Get
             Return WidgetSharedLibrary.Movable(Me)
         End Get
@@ -494,7 +494,7 @@ Public Class [WPushButton]
         End Set
     End Property
 
-    Public Property Resizable() As Boolean
+    Public Property Resizable() As Boolean Implements WidgetControl.IDialogAttributes.Resizable
         Get
             Return WidgetSharedLibrary.Resizable(Me)
         End Get
@@ -503,7 +503,7 @@ Public Class [WPushButton]
         End Set
     End Property
 
-    Public Property SystemMenu() As String()
+    Public Property SystemMenu() As String() Implements WidgetControl.IDialogAttributes.SystemMenu
         Get
             Return WidgetSharedLibrary.SystemMenu(Me)
         End Get
@@ -516,7 +516,7 @@ Public Class [WPushButton]
     ''' The getter returns the first system menu entry, or an empty string for an empty menu. The
     ''' setter replaces the whole menu with a single entry.
     ''' </summary>
-    Public Property S_SYS_MENU() As String
+    Public Property S_SYS_MENU() As String Implements WidgetControl.IDialogAttributes.S_SYS_MENU
         Get
             If Me.SystemMenu.Length = 0 Then
                 Return String.Empty
@@ -530,7 +530,7 @@ Public Class [WPushButton]
         End Set
     End Property
 
-    Public Property A_SYS_MENU() As String()
+    Public Property A_SYS_MENU() As String() Implements WidgetControl.IDialogAttributes.A_SYS_MENU
         Get
             Return Me.SystemMenu
         End Get
@@ -539,19 +539,19 @@ Public Class [WPushButton]
         End Set
     End Property
 
-    Public ReadOnly Property SystemMenuCount() As Integer
+    Public ReadOnly Property SystemMenuCount() As Integer Implements WidgetControl.IDialogAttributes.SystemMenuCount
         Get
             Return WidgetSharedLibrary.SystemMenuCount(Me)
         End Get
     End Property
 
-    Public ReadOnly Property SystemMenuEvent() As Integer
+    Public ReadOnly Property SystemMenuEvent() As Integer Implements WidgetControl.IDialogAttributes.SystemMenuEvent
         Get
             Return WidgetSharedLibrary.SystemMenuEvent(Me)
         End Get
     End Property
 
-    Public Property Title() As String
+    Public Property Title() As String Implements WidgetControl.IDialogAttributes.Title
         Get
             Return WidgetSharedLibrary.DialogTitle(Me)
         End Get
@@ -561,8 +561,7 @@ Public Class [WPushButton]
     End Property
 
     ' Get / set the current number of columns
-    Public Property Columns() As Integer _
-Implements IDialogAttributes.DialogColumns
+    Public Property Columns() As Integer
         Get
             Return WidgetSharedLibrary.DialogColumns(Me)
         End Get
@@ -575,8 +574,7 @@ Implements IDialogAttributes.DialogColumns
     '========================================================
     ' PROPERTY Get's/Set's the closable state value for 
     '    this container (wf_type_closable).
-    Public Property Closeable() As Boolean _
-    Implements IDialogAttributes.Closable
+    Public Property Closeable() As Boolean
         Get
             Return WidgetSharedLibrary.Closable(Me)
         End Get
