@@ -566,7 +566,7 @@ Public Class WPrinter
         End Set
     End Property
 
-    Public Property S_SYS_MENU() As String
+    Public Property S_SYS_MENU() As String Implements WidgetControl.IDialogAttributes.S_SYS_MENU
         Get
             ' This returns the first menu entry, or an empty string when the menu is empty.
             ' Setting it replaces the menu with that one entry.
@@ -583,7 +583,7 @@ Public Class WPrinter
         End Set
     End Property
 
-    Public Property A_SYS_MENU() As String()
+    Public Property A_SYS_MENU() As String() Implements WidgetControl.IDialogAttributes.A_SYS_MENU
         Get
             Return SystemMenu
         End Get
@@ -896,7 +896,7 @@ Public Class WPrinter
         End Set
     End Property
 
-    Public Property Closeable() As Boolean Implements WidgetControl.IDialogAttributes.Closeable
+    Public Property Closeable() As Boolean
         Get
             Return WidgetSharedLibrary.Closable(Me)
         End Get
@@ -1207,7 +1207,7 @@ Public Class WPrinter
         End Set
     End Property
 
-    Public Property Rows() As Integer Implements WidgetControl.IDialogAttributes.Rows
+    Public Property Rows() As Integer
         Get
             Return WidgetSharedLibrary.DialogRows(Me)
         End Get
@@ -1312,7 +1312,7 @@ Public Class WPrinter
 
             m_TopLine = value
             'scroll the main text buffer and set cursor.
-            Me.SelectionStart = PrinterTextBoxAPIHelper.GetLineIndex(Me, m_TopLine - 1)
+            Me.SelectionStart = TextBoxAPIHelper.GetLineIndex(Me, m_TopLine - 1)
             Me.ScrollToCaret()
 
         End Set
@@ -1427,8 +1427,8 @@ Public Class WPrinter
     End Sub
 
     Private Sub WPrinter_Layout(sender As Object, e As LayoutEventArgs) Handles Me.Layout
-        ' A missing parent form is skipped.
-        Dim wForm As WidgetForm = DirectCast(ImmediateParentForm, WidgetForm)
+        ' A missing parent form, or one that is not a WidgetForm, is skipped.
+        Dim wForm As WidgetForm = TryCast(ImmediateParentForm, WidgetForm)
         If wForm IsNot Nothing Then wForm.RefreshMenuBar()
     End Sub
 #End Region  ' LocalEvents
@@ -1454,9 +1454,6 @@ Public Class WPrinter
 
 #End Region  'DONOTDOCCode
 
-#Region "HelperClass"
-
-#End Region
 
 
 End Class
