@@ -76,7 +76,7 @@ Public Class WDateTimePicker
     ''' <summary>
     ''' Initializes the default attributes of the Widget.
     ''' </summary>
-    Public Sub Initialize()
+    Public Sub Initialize() Implements IWidget.Initialize
         ' AutoSize is turned off before Columns and Rows set the default size of 20 columns by 1
         ' row.
         Me.AutoSize = False
@@ -227,7 +227,7 @@ Public Class WDateTimePicker
 
 #End Region
 #Region "Widget properties"
-    Public Property Background() As Color
+    Public Property Background() As Color Implements IDialogAttributes.Background
         Get
             Return MyBase.BackColor
         End Get
@@ -237,7 +237,7 @@ Public Class WDateTimePicker
     End Property
 
     Private m_border As Boolean = True
-    Public Property Border() As Boolean
+    Public Property Border() As Boolean Implements IDialogAttributes.Border
         Get
             Return m_border
         End Get
@@ -248,7 +248,7 @@ Public Class WDateTimePicker
     ''' <summary>
     ''' Wrap System.Windows.Forms.Control.Focused
     ''' </summary>
-    Public Property Focus() As Boolean
+    Public Property Focus() As Boolean Implements IGenericAttributes.Focus
         Get
             Return Me.Focused
         End Get
@@ -297,7 +297,7 @@ Public Class WDateTimePicker
     End Property
 
     Private m_helpFile As String = ""
-    Public Property HelpFile() As String Implements IDialogAttributes.HelpFile
+    Public Property HelpFile() As String Implements IGenericAttributes.HelpFile
         Get
             Return m_helpFile
         End Get
@@ -306,7 +306,7 @@ Public Class WDateTimePicker
         End Set
     End Property
     Private m_helpTopic As String = ""
-    Public Property HelpTopic() As String Implements IDialogAttributes.HelpTopic
+    Public Property HelpTopic() As String Implements IGenericAttributes.HelpTopic
         Get
             Return m_helpTopic
         End Get
@@ -315,7 +315,7 @@ Public Class WDateTimePicker
         End Set
     End Property
 
-    Public ReadOnly Property InsideHeight() As Integer Implements IDialogAttributes.InsideHeight
+    Public ReadOnly Property InsideHeight() As Integer Implements IGenericAttributes.InsideHeight
         Get
             Dim result As Integer = Me.ClientSize.Height
             ' A level-0 widget reports its parent form's client size instead of its own.
@@ -325,7 +325,7 @@ Public Class WDateTimePicker
             Return result
         End Get
     End Property
-    Public ReadOnly Property InsideWidth() As Integer Implements IDialogAttributes.InsideWidth
+    Public ReadOnly Property InsideWidth() As Integer Implements IGenericAttributes.InsideWidth
         Get
             Dim result As Integer = Me.ClientSize.Width
             If WidgetSharedLibrary.IsLevel0Widget(Me) Then
@@ -335,7 +335,7 @@ Public Class WDateTimePicker
         End Get
     End Property
 
-    Public Property RestoreScreen() As Boolean
+    Public Property RestoreScreen() As Boolean Implements IGenericAttributes.RestoreScreen
         Get
             ' Always reads False, and the setter discards its value.
             Return False
@@ -343,7 +343,7 @@ Public Class WDateTimePicker
         Set(ByVal value As Boolean)
         End Set
     End Property
-    Public Property StackingOrder() As Integer Implements IDialogAttributes.StackingOrder
+    Public Property StackingOrder() As Integer Implements IGenericAttributes.StackingOrder
         Get
             ' The result is the index in the parent's control collection, where 0 is the top of
             ' the z-order. Without a parent it is -1.
@@ -361,7 +361,7 @@ Public Class WDateTimePicker
         End Set
     End Property
     Private m_userData As String = ""
-    Public Property UserData() As String Implements IDialogAttributes.UserData
+    Public Property UserData() As String Implements IGenericAttributes.UserData
         Get
             Return m_userData
         End Get
@@ -370,14 +370,14 @@ Public Class WDateTimePicker
         End Set
     End Property
 
-    Public ReadOnly Property Version() As String Implements IDialogAttributes.Version
+    Public ReadOnly Property Version() As String Implements IGenericAttributes.Version
         Get
             Return m_Version
         End Get
     End Property
 
     Private m_Visible As Boolean = True
-    Public Shadows Property Visible() As Boolean Implements IDialogAttributes.Visible
+    Public Shadows Property Visible() As Boolean Implements IGenericAttributes.Visible
         Get
             ' In design mode only the stored flag is reported, so hiding the control in the
             ' designer does not hide it on the design surface.
@@ -499,7 +499,7 @@ Public Class WDateTimePicker
             SystemMenu = value
         End Set
     End Property
-    Public ReadOnly Property SystemMenuCount() As Integer
+    Public ReadOnly Property SystemMenuCount() As Integer Implements IDialogAttributes.SystemMenuCount
         Get
             Return WidgetSharedLibrary.SystemMenuCount(Me)
         End Get
