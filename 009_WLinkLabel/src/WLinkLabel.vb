@@ -32,7 +32,7 @@ Public Class WLinkLabel
     Private m_cvalue As Complex_Number
     Private m_url As String = ""
 
-    Public Sub Initialize()
+    Public Sub Initialize() Implements IWidget.Initialize
         ' AutoSize is off so the label does not resize itself to its text. Otherwise its size
         ' could override the Columns and Rows set below.
         MyBase.AutoSize = False
@@ -70,22 +70,22 @@ Public Class WLinkLabel
 
     Public Property Attribute(ByVal name As String) As Object Implements IWidget.Attribute
         Get
-            Return WidgetControl.Attribute(Me, name)
+            Return WidgetSharedLibrary.Attribute(Me, name)
         End Get
         Set(ByVal value As Object)
-            WidgetControl.Attribute(Me, name) = value
+            WidgetSharedLibrary.Attribute(Me, name) = value
         End Set
     End Property
 
     Public ReadOnly Property AttributeType(ByVal name As String) As System.Type Implements IWidget.AttributeType
         Get
-            Return WidgetControl.AttributeType(Me, name)
+            Return WidgetSharedLibrary.AttributeType(Me, name)
         End Get
     End Property
 
     Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements IWidget.HasAttribute
         Get
-            Return WidgetControl.HasAttribute(Me, name)
+            Return WidgetSharedLibrary.HasAttribute(Me, name)
         End Get
     End Property
 
@@ -115,7 +115,7 @@ Public Class WLinkLabel
     End Property
 #End Region
 
-    Public Property FONTS() As String Implements IGenericAttributes.FONTS
+    Public Property FONTS() As String
         Get
             Return WidgetManagement.WidgetGetFontSpec(m_hFont)
         End Get
@@ -125,7 +125,7 @@ Public Class WLinkLabel
         End Set
     End Property
 
-    Public Property FontSize() As String Implements IGenericAttributes.FontSize
+    Public Property FontSize() As String
         Get
             ' FontSize is an alias for FONTS, so both read and write the same font spec.
             Return FONTS
@@ -276,10 +276,10 @@ Public Class WLinkLabel
 
     Public Property Height() As Int32 Implements IDialogAttributes.Height
         Get
-            Return [WidgetControl].DialogHeight(Me)
+            Return WidgetSharedLibrary.DialogHeight(Me)
         End Get
         Set(ByVal Value As Int32)
-            [WidgetControl].DialogHeight(Me) = Value
+            WidgetSharedLibrary.DialogHeight(Me) = Value
         End Set
     End Property
 
@@ -301,23 +301,23 @@ Public Class WLinkLabel
         End Set
     End Property
 
-    Public ReadOnly Property InsideHeight() As Int32 Implements IDialogAttributes.InsideHeight
+    Public ReadOnly Property InsideHeight() As Int32 Implements IGenericAttributes.InsideHeight
         Get
             Dim clientHeight As Int32 = ClientSize.Height
 
             ' A level-0 widget reports its parent form's client area rather than its own. This
             ' needs FindForm to return a form.
-            If [WidgetControl].IsLevel0Widget(Me) Then clientHeight = ImmediateParentForm.ClientSize.Height
+            If WidgetSharedLibrary.IsLevel0Widget(Me) Then clientHeight = ImmediateParentForm.ClientSize.Height
 
             Return clientHeight
         End Get
     End Property
 
-    Public ReadOnly Property InsideWidth() As Int32 Implements IDialogAttributes.InsideWidth
+    Public ReadOnly Property InsideWidth() As Int32 Implements IGenericAttributes.InsideWidth
         Get
             Dim clientWidth As Int32 = ClientSize.Width
 
-            If [WidgetControl].IsLevel0Widget(Me) Then clientWidth = ImmediateParentForm.ClientSize.Width
+            If WidgetSharedLibrary.IsLevel0Widget(Me) Then clientWidth = ImmediateParentForm.ClientSize.Width
 
             Return clientWidth
         End Get
@@ -377,25 +377,25 @@ Public Class WLinkLabel
         End Get
         Set(ByVal Value As Boolean)
             ' The flag is stored in both modes. Only at run time is it passed to
-            ' WidgetControl.Visible.
+            ' WidgetSharedLibrary.Visible.
             m_Visible = Value
 
             If Not DesignMode Then
-                [WidgetControl].Visible(Me) = Value
+                WidgetSharedLibrary.Visible(Me) = Value
             End If
         End Set
     End Property
 
     Public Property Width() As Int32 Implements IDialogAttributes.Width
         Get
-            Return [WidgetControl].DialogWidth(Me)
+            Return WidgetSharedLibrary.DialogWidth(Me)
         End Get
         Set(ByVal Value As Int32)
-            [WidgetControl].DialogWidth(Me) = Value
+            WidgetSharedLibrary.DialogWidth(Me) = Value
         End Set
     End Property
 
-    Public Shadows Property Size() As Drawing.Size Implements IGenericAttributes.Size
+    Public Shadows Property Size() As Drawing.Size
         Get
             Return New System.Drawing.Size(Width, Height)
         End Get
@@ -409,64 +409,64 @@ Public Class WLinkLabel
 
     Public Property X() As Int32 Implements IDialogAttributes.X
         Get
-            Return [WidgetControl].DialogX(Me)
+            Return WidgetSharedLibrary.DialogX(Me)
         End Get
         Set(ByVal Value As Int32)
-            [WidgetControl].DialogX(Me) = Value
+            WidgetSharedLibrary.DialogX(Me) = Value
         End Set
     End Property
 
     Public Property Y() As Int32 Implements IDialogAttributes.Y
         Get
-            Return [WidgetControl].DialogY(Me)
+            Return WidgetSharedLibrary.DialogY(Me)
         End Get
         Set(ByVal Value As Int32)
-            [WidgetControl].DialogY(Me) = Value
+            WidgetSharedLibrary.DialogY(Me) = Value
         End Set
     End Property
 
     Public Property Maximizable() As Boolean Implements IDialogAttributes.Maximizable
         Get
-            Return [WidgetControl].Maximizable(Me)
+            Return WidgetSharedLibrary.Maximizable(Me)
         End Get
         Set(ByVal Value As Boolean)
-            [WidgetControl].Maximizable(Me) = Value
+            WidgetSharedLibrary.Maximizable(Me) = Value
         End Set
     End Property
 
     Public Property Minimizable() As Boolean Implements IDialogAttributes.Minimizable
         Get
-            Return [WidgetControl].Minimizable(Me)
+            Return WidgetSharedLibrary.Minimizable(Me)
         End Get
         Set(ByVal Value As Boolean)
-            [WidgetControl].Minimizable(Me) = Value
+            WidgetSharedLibrary.Minimizable(Me) = Value
         End Set
     End Property
 
     Public Property Movable() As Boolean Implements IDialogAttributes.Movable
         Get
-            Return [WidgetControl].Movable(Me)
+            Return WidgetSharedLibrary.Movable(Me)
         End Get
         Set(ByVal Value As Boolean)
-            [WidgetControl].Movable(Me) = Value
+            WidgetSharedLibrary.Movable(Me) = Value
         End Set
     End Property
 
     Public Property Resizable() As Boolean Implements IDialogAttributes.Resizable
         Get
-            Return [WidgetControl].Resizable(Me)
+            Return WidgetSharedLibrary.Resizable(Me)
         End Get
         Set(ByVal Value As Boolean)
-            [WidgetControl].Resizable(Me) = Value
+            WidgetSharedLibrary.Resizable(Me) = Value
         End Set
     End Property
 
     Public Property SystemMenu() As String() Implements IDialogAttributes.SystemMenu
         Get
-            Return [WidgetControl].SystemMenu(Me)
+            Return WidgetSharedLibrary.SystemMenu(Me)
         End Get
         Set(ByVal Value As String())
-            [WidgetControl].SystemMenu(Me) = Value
+            WidgetSharedLibrary.SystemMenu(Me) = Value
         End Set
     End Property
 
@@ -500,44 +500,44 @@ Public Class WLinkLabel
 
     Public ReadOnly Property SystemMenuCount() As Int32 Implements IDialogAttributes.SystemMenuCount
         Get
-            Return [WidgetControl].SystemMenuCount(Me)
+            Return WidgetSharedLibrary.SystemMenuCount(Me)
         End Get
     End Property
 
     Public ReadOnly Property SystemMenuEvent() As Int32 Implements IDialogAttributes.SystemMenuEvent
         Get
-            Return [WidgetControl].SystemMenuEvent(Me)
+            Return WidgetSharedLibrary.SystemMenuEvent(Me)
         End Get
     End Property
 
     Public Property Title() As String Implements IDialogAttributes.Title
         Get
-            Return [WidgetControl].DialogTitle(Me)
+            Return WidgetSharedLibrary.DialogTitle(Me)
         End Get
         Set(ByVal Value As String)
-            [WidgetControl].DialogTitle(Me) = Value
+            WidgetSharedLibrary.DialogTitle(Me) = Value
         End Set
     End Property
 
-    Public Shadows Property Closeable() As Boolean Implements IDialogAttributes.Closeable
+    Public Shadows Property Closeable() As Boolean
         Get
-            Return [WidgetControl].Closable(Me)
+            Return WidgetSharedLibrary.Closable(Me)
         End Get
         Set(ByVal Value As Boolean)
-            [WidgetControl].Closable(Me) = Value
+            WidgetSharedLibrary.Closable(Me) = Value
         End Set
     End Property
 
-    Public Overloads Property Columns() As Int32 Implements IDialogAttributes.Columns
+    Public Overloads Property Columns() As Int32
         Get
-            Return [WidgetControl].DialogColumns(Me)
+            Return WidgetSharedLibrary.DialogColumns(Me)
         End Get
         Set(ByVal Value As Int32)
-            [WidgetControl].DialogColumns(Me) = Value
+            WidgetSharedLibrary.DialogColumns(Me) = Value
         End Set
     End Property
 
-    Public Overloads Property Justification() As String Implements IDialogAttributes.Justification
+    Public Overloads Property Justification() As String
         Get
             ' MIDDLE,CENTER is returned for any alignment not listed below. All nine named
             ' ContentAlignment values are covered.
@@ -593,7 +593,7 @@ Public Class WLinkLabel
     <Editor(GetType(WidgetControl.PhysicalPenColorUITypeEditor), GetType(System.Drawing.Design.UITypeEditor)), _
     Category("Appearance"), _
     TypeConverter(GetType(WidgetControl.ColorNameTypeConverter))> _
-    Public Shadows Property Pen() As Color Implements IDialogAttributes.Pen
+    Public Shadows Property Pen() As Color
         Get
             Return ForeColor
         End Get
@@ -602,16 +602,16 @@ Public Class WLinkLabel
         End Set
     End Property
 
-    Public Overloads Property Rows() As Int32 Implements IDialogAttributes.Rows
+    Public Overloads Property Rows() As Int32
         Get
-            Return [WidgetControl].DialogRows(Me)
+            Return WidgetSharedLibrary.DialogRows(Me)
         End Get
         Set(ByVal Value As Int32)
-            [WidgetControl].DialogRows(Me) = Value
+            WidgetSharedLibrary.DialogRows(Me) = Value
         End Set
     End Property
 
-    Public Shadows Property Value() As String Implements IDialogAttributes.Value
+    Public Shadows Property Value() As String
         Get
             Return Text
         End Get
@@ -620,7 +620,7 @@ Public Class WLinkLabel
         End Set
     End Property
 
-    Public Property RVALUE() As Double Implements IDialogAttributes.RVALUE
+    Public Property RVALUE() As Double
         Get
             Dim temp As String = Value
             Dim result As Double = 0
@@ -638,7 +638,7 @@ Public Class WLinkLabel
         End Set
     End Property
 
-    Public Property IVALUE() As Integer Implements IDialogAttributes.IVALUE
+    Public Property IVALUE() As Integer
         Get
             Dim temp As String = Value
             Dim result As Int32 = 0
@@ -655,7 +655,7 @@ Public Class WLinkLabel
         End Set
     End Property
 
-    Public Property SVALUE() As String Implements IDialogAttributes.SVALUE
+    Public Property SVALUE() As String
         Get
             Return Me.Value
         End Get
@@ -664,7 +664,7 @@ Public Class WLinkLabel
         End Set
     End Property
 
-    Public Property CVALUE() As Complex_Number Implements IDialogAttributes.CVALUE
+    Public Property CVALUE() As Complex_Number
         Get
             ' The stored complex value is returned as it was set. It is not parsed back from
             ' Text, so a later change to Value, RVALUE, IVALUE or SVALUE leaves CVALUE
@@ -681,7 +681,7 @@ Public Class WLinkLabel
         End Set
     End Property
 
-    Public Property WordWrap() As Boolean Implements IDialogAttributes.WORDWRAP
+    Public Property WordWrap() As Boolean
         Get
             ' WordWrap is the inverse of AutoEllipsis. Initialize turns AutoEllipsis on, so a
             ' new widget starts with WordWrap False.
