@@ -25,7 +25,7 @@ Designer(GetType(WidgetControl.CustomControlDesigner))> Public Class WString
         m_PassEvents = DoEvents
     End Sub
 
-    Public Sub Initialize()
+    Public Sub Initialize() Implements IWidget.Initialize
         Me.Title = "String"
         Me.AutoSize = False
         Me.WordWrap = False
@@ -312,7 +312,7 @@ Designer(GetType(WidgetControl.CustomControlDesigner))> Public Class WString
         End Set
     End Property
 
-    Public Overloads ReadOnly Property InsideHeight() As Integer Implements IDialogAttributes.InsideHeight
+    Public Overloads ReadOnly Property InsideHeight() As Integer Implements IGenericAttributes.InsideHeight
         Get
             Dim temp As Integer
             temp = Me.ClientSize.Height
@@ -324,7 +324,7 @@ Designer(GetType(WidgetControl.CustomControlDesigner))> Public Class WString
         End Get
     End Property
 
-    Public Overloads ReadOnly Property InsideWidth() As Integer Implements IDialogAttributes.InsideWidth
+    Public Overloads ReadOnly Property InsideWidth() As Integer Implements IGenericAttributes.InsideWidth
         Get
             Dim temp As Integer
             temp = Me.ClientSize.Width
@@ -554,7 +554,7 @@ Designer(GetType(WidgetControl.CustomControlDesigner))> Public Class WString
     End Property
 #End Region
 #Region " BPW_String columns property "
-    Public Property Columns() As Integer Implements IDialogAttributes.Columns
+    Public Property Columns() As Integer
         Get
             Return WidgetSharedLibrary.DialogColumns(Me)
         End Get
@@ -566,7 +566,7 @@ Designer(GetType(WidgetControl.CustomControlDesigner))> Public Class WString
 
 #Region " BPW_String Closeable property "
     ' Closeable - inverse of DisableSystemClose, maps to ControlBox
-    Public Property Closeable() As Boolean Implements IDialogAttributes.Closeable
+    Public Property Closeable() As Boolean
         Get
             Return WidgetSharedLibrary.Closable(Me)
         End Get
@@ -865,7 +865,7 @@ Designer(GetType(WidgetControl.CustomControlDesigner))> Public Class WString
 #End Region
 
 #Region " BPW_String rows property "
-    Public Property Rows() As Integer Implements IDialogAttributes.Rows
+    Public Property Rows() As Integer
         Get
             Return WidgetSharedLibrary.DialogRows(Me)
         End Get
@@ -947,7 +947,7 @@ Designer(GetType(WidgetControl.CustomControlDesigner))> Public Class WString
 #Region " BPW_String value property "
 
     ' Polymorphic Value property to handle both strings and arrays of strings
-    Public Property Value() As StringOrStringArray Implements IDialogAttributes.Value
+    Public Property Value() As StringOrStringArray
         Get
             ' Both the string and the array forms are filled in, so S_TEXT and A_TEXT can each
             ' read their own part.
@@ -984,7 +984,7 @@ Designer(GetType(WidgetControl.CustomControlDesigner))> Public Class WString
         End Set
     End Property
 
-    Public Property S_TEXT() As String Implements IDialogAttributes.S_TEXT
+    Public Property S_TEXT() As String
         Get
             Return Me.Value.s
         End Get
@@ -995,7 +995,7 @@ Designer(GetType(WidgetControl.CustomControlDesigner))> Public Class WString
 
     End Property
 
-    Public Property A_TEXT() As String() Implements IDialogAttributes.A_TEXT
+    Public Property A_TEXT() As String()
         Get
             Return Me.Value.a
         End Get
