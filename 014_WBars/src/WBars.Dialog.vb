@@ -43,7 +43,7 @@ Partial Public Class WBars
 #End Region
 
 #Region "Focus"
-    Public Property Focus() As Boolean Implements IDialogAttributes.Focus
+    Public Property Focus() As Boolean Implements IGenericAttributes.Focus
         Get
             Return MyBase.Focused
         End Get
@@ -81,7 +81,7 @@ Partial Public Class WBars
 
 #Region "HelpFile"
     Private m_helpFile As String
-    Public Property HelpFile() As String Implements IDialogAttributes.HelpFile
+    Public Property HelpFile() As String Implements IGenericAttributes.HelpFile
         Get
             Return m_helpFile
         End Get
@@ -93,7 +93,7 @@ Partial Public Class WBars
 
 #Region "HelpTopic"
     Private m_helpTopic As String
-    Public Property HelpTopic() As String Implements IDialogAttributes.HelpTopic
+    Public Property HelpTopic() As String Implements IGenericAttributes.HelpTopic
         Get
             Return m_helpTopic
         End Get
@@ -104,7 +104,7 @@ Partial Public Class WBars
 #End Region
 
 #Region "InsideHeight"
-    Public ReadOnly Property InsideHeight() As Integer Implements IDialogAttributes.InsideHeight
+    Public ReadOnly Property InsideHeight() As Integer Implements IGenericAttributes.InsideHeight
         Get
             Dim result As Integer = ClientSize.Height
             ' A level-0 widget reports the parent form's client area instead of its own.
@@ -117,7 +117,7 @@ Partial Public Class WBars
 #End Region
 
 #Region "InsideWidth"
-    Public ReadOnly Property InsideWidth() As Integer Implements IDialogAttributes.InsideWidth
+    Public ReadOnly Property InsideWidth() As Integer Implements IGenericAttributes.InsideWidth
         Get
             Dim result As Integer = ClientSize.Width
             If WidgetSharedLibrary.IsLevel0Widget(Me) Then
@@ -129,7 +129,7 @@ Partial Public Class WBars
 #End Region
 
 #Region "RestoreScreen"
-    Public Property RestoreScreen() As Boolean Implements IDialogAttributes.RestoreScreen
+    Public Property RestoreScreen() As Boolean Implements IGenericAttributes.RestoreScreen
         Get
             ' This always reads False. The setter accepts any value and discards it.
             Return False
@@ -141,7 +141,7 @@ Partial Public Class WBars
 #End Region
 
 #Region "StackingOrder"
-    Public Property StackingOrder() As Integer Implements IDialogAttributes.StackingOrder
+    Public Property StackingOrder() As Integer Implements IGenericAttributes.StackingOrder
         Get
             ' This is the index in the parent's Controls collection, and in Windows Forms index 0
             ' is the top of the z-order. Without a parent the getter falls through and returns 0.
@@ -160,7 +160,7 @@ Partial Public Class WBars
 
 #Region "UserData"
     Dim m_userData As String
-    Public Property UserData() As String Implements IDialogAttributes.UserData
+    Public Property UserData() As String Implements IGenericAttributes.UserData
         Get
             Return m_userData
         End Get
@@ -173,7 +173,7 @@ Partial Public Class WBars
 #Region "Version"
     'The value returned has to be in the form 0.00
     Const m_Version As String = "10.0"
-    Public ReadOnly Property Version() As String Implements IDialogAttributes.Version
+    Public ReadOnly Property Version() As String Implements IGenericAttributes.Version
         Get
             Return m_Version
         End Get
@@ -182,7 +182,7 @@ Partial Public Class WBars
 
 #Region "Visible"
     Dim m_Visible As Boolean
-    Public Property Visible() As Boolean Implements IDialogAttributes.Visible
+    Public Property Visible() As Boolean Implements IGenericAttributes.Visible
         Get
             ' In design mode only the stored flag is read and written. The control's own
             ' visibility is not touched while it is being edited.
@@ -358,7 +358,7 @@ Partial Public Class WBars
     ''' <summary>
     ''' The property is spelled Closeable but implements the Closable attribute.
     ''' </summary>
-    Public Property Closeable() As Boolean Implements IDialogAttributes.Closable
+    Public Property Closeable() As Boolean
         Get
             Return WidgetSharedLibrary.Closable(Me)
         End Get

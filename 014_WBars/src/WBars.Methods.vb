@@ -264,13 +264,12 @@ Partial Class WBars
             End If
             internalCurrentBar.Value = value
             ' AutoScale only widens the scale. With a range of 0 to 100, a value of 150 raises the
-            ' maximum to 150. The fields are written directly, so the Maximum and Minimum setters
-            ' and their updates to the limits control do not run here.
+            ' maximum to 150, through the Maximum and Minimum setters so the drawn scale follows.
             If m_autoScale Then
                 If value > m_maximum Then
-                    m_maximum = value
+                    Maximum = value
                 ElseIf value < m_minimum Then
-                    m_minimum = value
+                    Minimum = value
                 End If
             End If
             internalCurrentBar.Invalidate()
@@ -846,9 +845,9 @@ Partial Class WBars
                     ' This is the same widening rule as Value, applied per element. Because of
                     ' ElseIf, one value moves at most one end of the scale.
                     If value(i) > m_maximum Then
-                        m_maximum = value(i)
+                        Maximum = value(i)
                     ElseIf value(i) < m_minimum Then
-                        m_minimum = value(i)
+                        Minimum = value(i)
                     End If
                 End If
             Next
@@ -996,18 +995,18 @@ Partial Class WBars
 
 #Region "Handles...."
 
-    Private Sub WBars_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub WBars_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         ' F1 help only opens when the host has turned it on globally.
         If e.KeyData = Keys.F1 AndAlso WidgetManagement.ShowContextHelpOnF1 Then
             WidgetSharedLibrary.ShowContextHelp(Me, WidgetName)
         End If
     End Sub
 
-    Private Sub WBars_Load(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub WBars_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         If AutoPosition Then ResizeBars()
     End Sub
 
-    Private Sub WBars_MouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub WBars_MouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseClick
         If e.Button = Windows.Forms.MouseButtons.Right AndAlso _
             WidgetManagement.ShowContextHelpOnRightClick Then
             WidgetSharedLibrary.ShowContextHelp(Me, WidgetName)
@@ -1025,7 +1024,7 @@ Partial Class WBars
 
 #Region "Initialize"
 
-    Public Sub Initialize()
+    Public Sub Initialize() Implements IWidget.Initialize
         ' This needs at least one bar in m_bars, because indexing an empty list throws.
         m_currentBar = CType(m_bars(0), SingleBar)
 

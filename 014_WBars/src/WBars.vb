@@ -44,6 +44,19 @@ Public Class WBars
 
 #Region "Member , [Name] Methods..."
 
+    Public Sub New()
+        ' The first bar exists before InitializeComponent, which sets its value.
+        m_bars = New List(Of SingleBar)
+        m_bars.Add(New SingleBar(Me))
+        InitializeComponent()
+        InitializeLimits()
+        Maximum = New NumberOrString(100)
+        Minimum = New NumberOrString(0)
+        BarWidth = 20
+        Orientation = BarOrientation.Horizontal
+        AutoPosition = True
+    End Sub
+
     Private Sub InitializeLimits()
         ' Initializes the Limits control
         m_Limits = New BarLimits
@@ -150,7 +163,15 @@ Public Class WBars
         End Get
     End Property
 
-    Private VisibleProperties() As String
+    Private VisibleProperties() As String = {"AlarmRanges", "AlarmType", "Appearance", "AutoPosition", "AutoScale", _
+            "BarBackground", "BarCount", "BarLabel", "BarSeparation", "BarWidth", "CurrentBar", "FirstBar", "HighLimit", _
+            "HighPen", "LabelBackground", "LabelPen", "LabelWidth", "LimitsBackground", "LimitsLine", "LimitsPen", _
+            "LimitsWidth", "Logarithmic", "LowLimit", "LowPen", "Maximum", "MiddlePen", "Minimum", "Orientation", "Origin", _
+            "OriginPen", "ScrollIncrement", "Scrollable", "ShowLabels", "ShowLimits", "ShowValues", "Value", "Values", _
+            "ValueBackground", "ValuePen", "ValueWidth", "Background", "Border", "Closeable", "Height", "HelpFile", _
+            "HelpTopic", "InsideHeight", "InsideWidth", "Maximizable", "Minimizable", "Movable", "Resizable", _
+            "StackingOrder", "SystemMenu", "SystemMenuCount", "SystemMenuEvent", "Title", "UserData", "Version", _
+            "Visible", "Width", "X", "Y", "Location", "Size", "Name"}
 
     ''' <summary>
     ''' Only properties that are named in VisibleProperties, are browsable and are not already added
