@@ -1264,10 +1264,10 @@ Public Class WPrinter
                 End If
             End If
             'Per BPW set current line based on settings
-            Me.CurrentLine = curLineIdx
-            ' The CurrentLine setter returns early when the value is unchanged, for example
-            ' from 1 to 1, so the first line is highlighted here explicitly.
-            HiliteLine(0)
+            ' The old line was unhighlighted above, while it still existed, so the new line is
+            ' stored directly and highlighted here. Empty text has no line to highlight.
+            m_CurrentLine = curLineIdx
+            HiliteLine(curLineIdx - 1)
         End Set
     End Property
     Public Property SETSTRING() As String
