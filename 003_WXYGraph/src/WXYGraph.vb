@@ -212,7 +212,7 @@ Partial Public Class WXYGraph
 #Region "WidgetBase overrides"
 
     <Browsable(False)> _
-    Overloads Property Background() As Color Implements IWidget.Background
+    Overloads Property Background() As Color Implements IDialogAttributes.Background
         Get
             Return BackColor
         End Get
@@ -222,7 +222,7 @@ Partial Public Class WXYGraph
         End Set
     End Property
 
-    Property Border() As Boolean Implements IWidget.Border
+    Property Border() As Boolean Implements IDialogAttributes.Border
         Get
             Return m_border
         End Get
@@ -231,7 +231,7 @@ Partial Public Class WXYGraph
         End Set
     End Property
 
-    Property Focus() As Boolean Implements IWidget.Focus
+    Property Focus() As Boolean Implements IGenericAttributes.Focus
         Get
             Return Me.Focused
         End Get
@@ -251,7 +251,7 @@ Partial Public Class WXYGraph
         End Set
     End Property
 
-    Overloads Property Height() As Integer Implements IWidget.Height
+    Overloads Property Height() As Integer Implements IDialogAttributes.Height
         Get
             Return WidgetSharedLibrary.DialogHeight(CType(Me, IWidget))
         End Get
@@ -260,7 +260,7 @@ Partial Public Class WXYGraph
         End Set
     End Property
 
-    Property HelpFile() As String Implements IWidget.HelpFile
+    Property HelpFile() As String Implements IGenericAttributes.HelpFile
         Get
             Return m_helpFile
         End Get
@@ -269,7 +269,7 @@ Partial Public Class WXYGraph
         End Set
     End Property
 
-    Property HelpTopic() As String Implements IWidget.HelpTopic
+    Property HelpTopic() As String Implements IGenericAttributes.HelpTopic
         Get
             Return m_helpTopic
         End Get
@@ -278,7 +278,7 @@ Partial Public Class WXYGraph
         End Set
     End Property
 
-    Overloads ReadOnly Property InsideHeight() As Integer Implements IWidget.InsideHeight
+    Overloads ReadOnly Property InsideHeight() As Integer Implements IGenericAttributes.InsideHeight
         Get
             Dim h As Integer = ClientSize.Height
 
@@ -290,7 +290,7 @@ Partial Public Class WXYGraph
         End Get
     End Property
 
-    Overloads ReadOnly Property InsideWidth() As Integer Implements IWidget.InsideWidth
+    Overloads ReadOnly Property InsideWidth() As Integer Implements IGenericAttributes.InsideWidth
         Get
             Dim w As Integer = ClientSize.Width
 
@@ -301,7 +301,7 @@ Partial Public Class WXYGraph
         End Get
     End Property
 
-    Property RestoreScreen() As Boolean Implements IWidget.RestoreScreen
+    Property RestoreScreen() As Boolean Implements IGenericAttributes.RestoreScreen
         Get
             'We do not want to repaint the entire screen  before refreshing this widget
             Return False
@@ -311,7 +311,7 @@ Partial Public Class WXYGraph
         End Set
     End Property
 
-    Overloads Property StackingOrder() As Integer Implements IWidget.StackingOrder
+    Overloads Property StackingOrder() As Integer Implements IGenericAttributes.StackingOrder
         Get
             ' With no parent the getter returns the default, 0, and the setter does nothing.
             If Parent IsNot Nothing AndAlso Parent.Controls IsNot Nothing Then
@@ -325,7 +325,7 @@ Partial Public Class WXYGraph
         End Set
     End Property
 
-    Overloads Property UserData() As String Implements IWidget.UserData
+    Overloads Property UserData() As String Implements IGenericAttributes.UserData
         Get
             Return m_userData
         End Get
@@ -334,13 +334,13 @@ Partial Public Class WXYGraph
         End Set
     End Property
 
-    ReadOnly Property Version() As String Implements IWidget.Version
+    ReadOnly Property Version() As String Implements IGenericAttributes.Version
         Get
             Return m_Version
         End Get
     End Property
 
-    Overloads Property Visible() As Boolean Implements IWidget.Visible
+    Overloads Property Visible() As Boolean Implements IGenericAttributes.Visible
         Get
             ' In design mode the flag is only stored, so hiding it at design time does not hide
             ' the control in the designer.
@@ -358,7 +358,7 @@ Partial Public Class WXYGraph
         End Set
     End Property
 
-    Overloads Property Width() As Integer Implements IWidget.Width
+    Overloads Property Width() As Integer Implements IDialogAttributes.Width
         Get
             Return WidgetSharedLibrary.DialogWidth(CType(Me, IWidget))
         End Get
@@ -378,7 +378,7 @@ Partial Public Class WXYGraph
         End Set
     End Property
 
-    Overloads Property X() As Integer Implements IWidget.X
+    Overloads Property X() As Integer Implements IDialogAttributes.X
         Get
             Return WidgetSharedLibrary.DialogX(CType(Me, IWidget))
         End Get
@@ -387,7 +387,7 @@ Partial Public Class WXYGraph
         End Set
     End Property
 
-    Overloads Property Y() As Integer Implements IWidget.Y
+    Overloads Property Y() As Integer Implements IDialogAttributes.Y
         Get
             Return WidgetSharedLibrary.DialogY(CType(Me, IWidget))
         End Get
@@ -614,7 +614,7 @@ Partial Public Class WXYGraph
         Title = "XYGraph"
     End Sub
 
-    Public Sub Initialize()
+    Public Sub Initialize() Implements IWidget.Initialize
         Title = "XYGraph"
     End Sub
 
@@ -2913,6 +2913,67 @@ Partial Public Class WXYGraph
         CreateRectangles()
     End Sub
 
+    ''' <summary>
+    ''' Lays the control out from the edges in: trace labels on top, the marker readout at the
+    ''' bottom, then the axis labels, the axis numbers and the tick bands around the grid. The
+    ''' horizontal axis is X in Up and Down orientation and Y in Left and Right. Each axis's
+    ''' Size.Y is its grid length plus its two tick bands, which UpdateRatio takes off again.
+    ''' </summary>
+    Private Sub CreateRectangles()
+        Dim hAxis As XYGraphAxis = If(m_horizontal, m_XAxis, m_YAxis)
+        Dim vAxis As XYGraphAxis = If(m_horizontal, m_YAxis, m_XAxis)
+        m_fullRect = ClientRectangle
+        Dim inner As Rectangle = Rectangle.Inflate(m_fullRect, -m_padding, -m_padding)
+
+        ' Trace labels: as many to a row as the widest fits, and a row more where DrawTraceLabels'
+        ' rounded labels per row would not hold them all.
+        Dim labelWidth As Integer = 1
+        m_traceLabels = 0
+        For Each t As XYGraphTrace In m_traces
+            If Not String.IsNullOrEmpty(t.TraceLabel) AndAlso t.TraceVisible Then
+                m_traceLabels += 1
+                labelWidth = Math.Max(labelWidth, TextRenderer.MeasureText(t.TraceLabel, m_LabelFont).Width + 10)
+            End If
+        Next
+        m_traceLines = Math.Ceiling(m_traceLabels / Math.Max(1, inner.Width \ labelWidth))
+        While m_traceLines > 0 AndAlso CInt(m_traceLabels / m_traceLines) * m_traceLines < m_traceLabels
+            m_traceLines += 1
+        End While
+        m_traceLabelRect = New Rectangle(inner.Left, inner.Top, inner.Width, CInt(m_traceLines * FontHeight * 1.5))
+
+        ' Marker readout: one row for One, two for Two, three for Delta and Ratio.
+        Dim rowHeight As Integer = m_textBoxHeight + 2 * m_padding
+        Dim rows As Integer = Math.Min(CInt(m_Marker), 3)
+        m_markerRect = New Rectangle(inner.Left, inner.Bottom - rows * rowHeight, inner.Width, rows * rowHeight)
+        m_marker1Rect = New Rectangle(inner.Left, m_markerRect.Top, inner.Width, rowHeight)
+        m_marker2Rect = New Rectangle(inner.Left, m_markerRect.Top + rowHeight, inner.Width, rowHeight)
+        m_marker3Rect = New Rectangle(inner.Left, m_markerRect.Top + 2 * rowHeight, inner.Width, rowHeight)
+
+        ' Axis labels, numbers (Digits characters wide) and tick bands. Half a font height is
+        ' kept free above and to the right for the numbers at the grid's ends.
+        Dim lw As Integer = If(vAxis.AxisLabel.Length > 0, m_textBoxHeight, 0)
+        Dim bh As Integer = If(hAxis.AxisLabel.Length > 0, m_textBoxHeight, 0)
+        Dim aw As Integer = If(vAxis.ShowNumbering, vAxis.Digits * m_fontWidth + 2 * m_padding, 0)
+        Dim ah As Integer = If(hAxis.ShowNumbering, hAxis.Digits * m_fontWidth + 2 * m_padding, 0)
+        Dim tw As Integer = hAxis.TickHeight
+        Dim th As Integer = vAxis.TickHeight
+        m_gridRect = Rectangle.FromLTRB(inner.Left + lw + aw + tw, m_traceLabelRect.Bottom + m_padding + FontHeight \ 2 + th, _
+                                        inner.Right - tw - FontHeight \ 2, m_markerRect.Top - m_padding - bh - ah - th)
+        m_leftTickBarRect = New Rectangle(m_gridRect.Left - tw, m_gridRect.Top, tw, m_gridRect.Height)
+        m_rightTickBarRect = New Rectangle(m_gridRect.Right, m_gridRect.Top, tw, m_gridRect.Height)
+        m_topTickBarRect = New Rectangle(m_gridRect.Left, m_gridRect.Top - th, m_gridRect.Width, th)
+        m_bottomTickBarRect = New Rectangle(m_gridRect.Left, m_gridRect.Bottom, m_gridRect.Width, th)
+        m_leftAxisRect = Rectangle.FromLTRB(inner.Left + lw, m_topTickBarRect.Top, m_leftTickBarRect.Left, m_bottomTickBarRect.Bottom)
+        m_bottomAxisRect = Rectangle.FromLTRB(m_leftTickBarRect.Left, m_bottomTickBarRect.Bottom, m_rightTickBarRect.Right, m_bottomTickBarRect.Bottom + ah)
+        m_leftLabelRect = New Rectangle(inner.Left, m_gridRect.Top, lw, m_gridRect.Height)
+        m_bottomLabelRect = New Rectangle(m_gridRect.Left, m_bottomAxisRect.Bottom, m_gridRect.Width, bh)
+        m_dataRect = Rectangle.FromLTRB(m_leftAxisRect.Left, m_leftAxisRect.Top, m_bottomAxisRect.Right, m_bottomAxisRect.Bottom)
+
+        hAxis.Size = New Point(m_gridRect.Height, m_gridRect.Width + 2 * tw)
+        vAxis.Size = New Point(m_gridRect.Width, m_gridRect.Height + 2 * th)
+        Invalidate()
+    End Sub
+
     Private Sub RaiseHTBEvent(eventNum As Short, eventName As String)
         WidgetManagement.BPW_log_event(Me, eventNum, eventName)
     End Sub
@@ -2920,7 +2981,7 @@ Partial Public Class WXYGraph
 #End Region
 
     <Browsable(False)> _
-    Overloads Property Name() As String Implements IWidget.Name
+    Overloads Property Name() As String
         Get
             ' At design time the site name wins and is copied into the control's name.
             If Site IsNot Nothing AndAlso Not String.IsNullOrEmpty(Site.Name) Then
