@@ -61,7 +61,7 @@ Public Class WList
 		Me.BackColor = SystemColors.Window
 	End Sub
 
-	Public Sub Initialize()
+	Public Sub Initialize() Implements IWidget.Initialize
 		' With IntegralHeight off, the height is not snapped to a whole number of rows.
 		Me.IntegralHeight = False
 
@@ -143,7 +143,7 @@ Public Class WList
 	End Property
 
 
-	Public Property FONTS() As String Implements IGenericAttributes.FONTS
+	Public Property FONTS() As String
 		Get
 			Dim ret As String = WidgetManagement.WidgetGetFontSpec(m_hFont)
 			Return ret
@@ -234,7 +234,7 @@ Public Class WList
 		Return Me
 	End Function
 
-	Public Overloads Property Background() As System.Drawing.Color
+	Public Overloads Property Background() As System.Drawing.Color Implements IDialogAttributes.Background
 		Get
 			Return MyBase.BackColor()
 		End Get
@@ -243,7 +243,7 @@ Public Class WList
 		End Set
 	End Property
 
-	Public Overloads Property Border() As Boolean
+	Public Overloads Property Border() As Boolean Implements IDialogAttributes.Border
 		Get
 			' Only Fixed3D reads as True, so a FixedSingle border reads as False.
 			Return (BorderStyle = BorderStyle.Fixed3D)
@@ -257,7 +257,7 @@ Public Class WList
 		End Set
 	End Property
 
-	Public Overloads Property Focus() As Boolean
+	Public Overloads Property Focus() As Boolean Implements IGenericAttributes.Focus
 		Get
 			Return MyBase.Focused
 		End Get
@@ -280,7 +280,7 @@ Public Class WList
 	End Property
 
 
-	Public Overloads Property Height() As Integer
+	Public Overloads Property Height() As Integer Implements IDialogAttributes.Height
 		Get
 			Return WidgetSharedLibrary.DialogHeight(Me)
 		End Get
@@ -307,7 +307,7 @@ Public Class WList
 		End Set
 	End Property
 
-	Public Overloads ReadOnly Property InsideHeight() As Integer Implements IDialogAttributes.InsideHeight
+	Public Overloads ReadOnly Property InsideHeight() As Integer Implements IGenericAttributes.InsideHeight
 		Get
 			Dim iht As Integer = Me.ClientSize.Height
 
@@ -321,7 +321,7 @@ Public Class WList
 		End Get
 	End Property
 
-	Public Overloads ReadOnly Property InsideWidth() As Integer Implements IDialogAttributes.InsideWidth
+	Public Overloads ReadOnly Property InsideWidth() As Integer Implements IGenericAttributes.InsideWidth
 		Get
 			Dim iwd As Integer = Me.ClientSize.Width
 
@@ -333,7 +333,7 @@ Public Class WList
 		End Get
 	End Property
 
-	Public Property RestoreScreen() As [Boolean] Implements IDialogAttributes.RestoreScreen
+	Public Property RestoreScreen() As [Boolean] Implements IGenericAttributes.RestoreScreen
 		Get
 			Return False
 		End Get
@@ -341,7 +341,7 @@ Public Class WList
 		End Set
 	End Property
 
-	Public Overloads Property StackingOrder() As Integer Implements IDialogAttributes.StackingOrder
+	Public Overloads Property StackingOrder() As Integer Implements IGenericAttributes.StackingOrder
 		Get
 			If Me.Parent IsNot Nothing AndAlso Me.Parent.Controls IsNot Nothing Then
 				Return Me.Parent.Controls.IndexOf(Me)
@@ -356,7 +356,7 @@ Public Class WList
 		End Set
 	End Property
 
-	Public Property UserData() As String Implements IDialogAttributes.UserData
+	Public Property UserData() As String Implements IGenericAttributes.UserData
 		Get
 			Return Me.m_userData
 		End Get
@@ -365,13 +365,13 @@ Public Class WList
 		End Set
 	End Property
 
-	Public ReadOnly Property Version() As String Implements IWidget.Version
+	Public ReadOnly Property Version() As String Implements IGenericAttributes.Version
 		Get
 			Return m_Version
 		End Get
 	End Property
 
-	Public Overloads Property Visible() As Boolean
+	Public Overloads Property Visible() As Boolean Implements IGenericAttributes.Visible
 		Get
 			' In design mode the requested visibility is only stored, so the control stays visible
 			' in the designer. The getter then returns the stored value.
@@ -389,7 +389,7 @@ Public Class WList
 		End Set
 	End Property
 
-	Public Overloads Property Width() As Integer
+	Public Overloads Property Width() As Integer Implements IDialogAttributes.Width
 		Get
 			Return WidgetSharedLibrary.DialogWidth(Me)
 		End Get
@@ -398,8 +398,7 @@ Public Class WList
 		End Set
 	End Property
 
-	Public Overloads Property Size() As System.Drawing.Size _
-	Implements IDialogAttributes.Size
+	Public Overloads Property Size() As System.Drawing.Size
 		Get
 			Dim sz As Size = New Size(Me.Width, Me.Height)
 			Return sz
@@ -412,7 +411,7 @@ Public Class WList
 		End Set
 	End Property
 
-	Public Overloads Property X() As Integer
+	Public Overloads Property X() As Integer Implements IDialogAttributes.X
 		Get
 			Return WidgetSharedLibrary.DialogX(Me)
 		End Get
@@ -421,7 +420,7 @@ Public Class WList
 		End Set
 	End Property
 
-	Public Overloads Property Y() As Integer
+	Public Overloads Property Y() As Integer Implements IDialogAttributes.Y
 		Get
 			Return WidgetSharedLibrary.DialogY(Me)
 		End Get
@@ -430,7 +429,7 @@ Public Class WList
 		End Set
 	End Property
 
-	Public Overloads Property Maximizable() As Boolean
+	Public Overloads Property Maximizable() As Boolean Implements IDialogAttributes.Maximizable
 		Get
 			Return WidgetSharedLibrary.Maximizable(Me)
 		End Get
@@ -439,7 +438,7 @@ Public Class WList
 		End Set
 	End Property
 
-	Public Overloads Property Minimizable() As Boolean
+	Public Overloads Property Minimizable() As Boolean Implements IDialogAttributes.Minimizable
 		Get
 			Return WidgetSharedLibrary.Minimizable(Me)
 		End Get
@@ -448,7 +447,7 @@ Public Class WList
 		End Set
 	End Property
 
-	Public Overloads Property Movable() As Boolean
+	Public Overloads Property Movable() As Boolean Implements IDialogAttributes.Movable
 		Get
 			Return WidgetSharedLibrary.Movable(Me)
 		End Get
@@ -457,7 +456,7 @@ Public Class WList
 		End Set
 	End Property
 
-	Public Overloads Property Resizable() As Boolean
+	Public Overloads Property Resizable() As Boolean Implements IDialogAttributes.Resizable
 		Get
 			Return WidgetSharedLibrary.Resizable(Me)
 		End Get
@@ -475,7 +474,7 @@ Public Class WList
 		End Set
 	End Property
 
-	Public Overloads Property S_SYS_MENU() As String
+	Public Overloads Property S_SYS_MENU() As String Implements IDialogAttributes.S_SYS_MENU
 		Get
 			' Returns only the first menu entry, or an empty string when the menu has no entries.
 			If SystemMenu.Length = 0 Then
@@ -494,7 +493,7 @@ Public Class WList
 		End Set
 	End Property
 
-	Public Overloads Property A_SYS_MENU() As String()
+	Public Overloads Property A_SYS_MENU() As String() Implements IDialogAttributes.A_SYS_MENU
 		Get
 			Return SystemMenu
 		End Get
@@ -509,7 +508,7 @@ Public Class WList
 		End Get
 	End Property
 
-	Public Overloads ReadOnly Property SystemMenuEvent() As Integer
+	Public Overloads ReadOnly Property SystemMenuEvent() As Integer Implements IDialogAttributes.SystemMenuEvent
 		Get
 			Return WidgetSharedLibrary.SystemMenuEvent(Me)
 		End Get
