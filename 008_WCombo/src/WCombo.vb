@@ -65,7 +65,7 @@ Public Class WCombo
             Return cpar
         End Get
     End Property
-    Public Sub Initialize()
+    Public Sub Initialize() Implements WidgetControl.IWidget.Initialize
         ' OwnerDrawFixed is required for the DrawItem handler to run, which is what applies
         ' ListBackground and ListPen.
         DrawMode = DrawMode.OwnerDrawFixed
@@ -281,7 +281,7 @@ Public Class WCombo
             End If
         End Set
     End Property
-    Public Property Focus() As Boolean Implements WidgetControl.IDialogAttributes.Focus
+    Public Property Focus() As Boolean Implements WidgetControl.IGenericAttributes.Focus
         Get
             Return Focused
         End Get
@@ -313,7 +313,7 @@ Public Class WCombo
         End Set
     End Property
 
-    Public Property HelpFile() As String Implements WidgetControl.IDialogAttributes.HelpFile
+    Public Property HelpFile() As String Implements WidgetControl.IGenericAttributes.HelpFile
         Get
             Return m_helpFile
         End Get
@@ -324,7 +324,7 @@ Public Class WCombo
     ' ++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++
     Private m_helpFile As String = ""
     '--------------------------------------------------------------------------
-    Public Property HelpTopic() As String Implements WidgetControl.IDialogAttributes.HelpTopic
+    Public Property HelpTopic() As String Implements WidgetControl.IGenericAttributes.HelpTopic
         Get
             Return m_helpTopic
         End Get
@@ -336,7 +336,7 @@ Public Class WCombo
     ' ++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++
     Private m_helpTopic As String = ""
 
-    Public ReadOnly Property InsideHeight() As Integer Implements WidgetControl.IDialogAttributes.InsideHeight
+    Public ReadOnly Property InsideHeight() As Integer Implements WidgetControl.IGenericAttributes.InsideHeight
         Get
             Dim h As Integer = ClientSize.Height
             ' A level-0 widget reports its form's client area rather than its own.
@@ -348,7 +348,7 @@ Public Class WCombo
         End Get
     End Property
 
-    Public ReadOnly Property InsideWidth() As Integer Implements WidgetControl.IDialogAttributes.InsideWidth
+    Public ReadOnly Property InsideWidth() As Integer Implements WidgetControl.IGenericAttributes.InsideWidth
         Get
             Dim w As Integer = ClientSize.Width
             If WidgetSharedLibrary.IsLevel0Widget(Me) Then
@@ -359,7 +359,7 @@ Public Class WCombo
         End Get
     End Property
 
-    Public Property RestoreScreen() As Boolean Implements WidgetControl.IDialogAttributes.RestoreScreen
+    Public Property RestoreScreen() As Boolean Implements WidgetControl.IGenericAttributes.RestoreScreen
         Get
             Return False
         End Get
@@ -367,7 +367,7 @@ Public Class WCombo
         End Set
     End Property
 
-    Public Property StackingOrder() As Integer Implements WidgetControl.IDialogAttributes.StackingOrder
+    Public Property StackingOrder() As Integer Implements WidgetControl.IGenericAttributes.StackingOrder
         Get
             ' With no parent, the getter ends without a Return, so VB returns 0. The setter needs
             ' a parent and throws without one.
@@ -384,7 +384,7 @@ Public Class WCombo
     '--------------------------------------------------------------------------
     Private m_userData As String = ""
     ' ++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++
-    Public Property UserData() As String Implements WidgetControl.IDialogAttributes.UserData
+    Public Property UserData() As String Implements WidgetControl.IGenericAttributes.UserData
         Get
             Return m_userData
         End Get
@@ -393,12 +393,12 @@ Public Class WCombo
         End Set
     End Property
     Private Const m_Version As String = "10.0"
-    Public ReadOnly Property Version() As String Implements WidgetControl.IDialogAttributes.Version
+    Public ReadOnly Property Version() As String Implements WidgetControl.IGenericAttributes.Version
         Get
             Return m_Version
         End Get
     End Property
-    Public Shadows Property Visible() As Boolean Implements WidgetControl.IDialogAttributes.Visible
+    Public Shadows Property Visible() As Boolean Implements WidgetControl.IGenericAttributes.Visible
         Get
             ' In design mode the stored flag is returned and the setter leaves the control shown,
             ' so a hidden widget can still be edited.
@@ -458,7 +458,7 @@ Public Class WCombo
     End Property
 
 
-    Public Property X() As Integer Implements WidgetControl.IWidget.X
+    Public Property X() As Integer Implements WidgetControl.IDialogAttributes.X
         Get
             Return WidgetSharedLibrary.DialogX(Me)
         End Get
@@ -466,7 +466,7 @@ Public Class WCombo
             WidgetSharedLibrary.DialogX(Me) = value
         End Set
     End Property
-    Public Property Y() As Integer Implements WidgetControl.IWidget.Y
+    Public Property Y() As Integer Implements WidgetControl.IDialogAttributes.Y
         Get
             Return WidgetSharedLibrary.DialogY(Me)
         End Get
@@ -519,7 +519,7 @@ Public Class WCombo
             WidgetSharedLibrary.SystemMenu(Me) = value
         End Set
     End Property
-    Public Property S_SYS_MENU() As String
+    Public Property S_SYS_MENU() As String Implements WidgetControl.IDialogAttributes.S_SYS_MENU
         Get
             ' An empty menu gives an empty string. The setter replaces the whole menu with one
             ' entry.
@@ -535,7 +535,7 @@ Public Class WCombo
             SystemMenu = sList.ToArray()
         End Set
     End Property
-    Public Property A_SYS_MENU() As String()
+    Public Property A_SYS_MENU() As String() Implements WidgetControl.IDialogAttributes.A_SYS_MENU
         Get
             Return SystemMenu
         End Get
