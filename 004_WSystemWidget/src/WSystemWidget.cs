@@ -71,6 +71,7 @@ namespace WSystemWidget {
                     return WidgetSharedLibrary.get_Attribute(this, name);
         }
         public void set_Attribute(string name, object value) {
+            WidgetManagement.Report_Error(Errors.ERR_NO_ERROR);
             if (name.StartsWith("*"))
                 WidgetSharedLibrary.set_Attribute(this, name.Remove(0, 1), RuntimeHelpers.GetObjectValue(value));
             else
@@ -274,6 +275,7 @@ namespace WSystemWidget {
         }
         public KeyValuePair<string, Param_Value> [] SetAttributes {
             set {
+                WidgetManagement.Report_Error(Errors.ERR_NO_ERROR);
                 // An empty array does nothing; a null array throws here.
                 if (value.Length > 0) SYS_bp_set(0, value);
             }
@@ -337,10 +339,9 @@ namespace WSystemWidget {
                 myID = WidgetManagement.GetWidgetID(this);
                 wForm = null;
 
-                // The counter is advanced before creation, so it is the index of this widget in
-                // m_myWidgetList and the key of its form in m_Forms; it starts at -1, so the first
-                // widget gets index 0.
-                m_widgetCreateCount++;
+                // The counter is the index this widget's name gets in m_myWidgetList and the key
+                // of its form in m_Forms.
+                m_widgetCreateCount = m_myWidgetList.Count;
 
                 parentID = GetParentWidgetID(parentName);
                 // The native runtime creates its widget under the parent's runtime ID, and the ID
@@ -353,7 +354,7 @@ namespace WSystemWidget {
                     // We have to create a form to host the widget.
                     wForm = WidgetManagement.SysCreateDialog(createID);
                     WidgetManagement.ShowDialog(wForm, false);
-                    m_Forms.Add(m_widgetCreateCount, wForm);
+                    m_Forms[m_widgetCreateCount] = wForm;
                     m_currentForm = wForm;
                 }
 
@@ -575,8 +576,7 @@ namespace WSystemWidget {
 
             int attrCount = 0;
             IWidget w = null;
-            // Loading a file starts fresh maps, but m_widgetCreateCount keeps counting, so indexes
-            // into m_myWidgetList only line up when no widgets were created before.
+            // Loading a file starts fresh maps; m_widgetCreateCount follows m_myWidgetList.
             m_Forms = new Dictionary<int, ContainedForm>();
             m_myWidgets = new Dictionary<string, IWidget>();
             m_myWidgetList = new List<string>();
@@ -600,7 +600,7 @@ namespace WSystemWidget {
                         }
                         else {
                             if (bufLine.StartsWith("WIDGET")) {
-                                m_widgetCreateCount++;
+                                m_widgetCreateCount = m_myWidgetList.Count;
                                 w = ProcessWidget(bufLine, m_widgetCreateCount);
                             }
                             else {
@@ -715,7 +715,7 @@ namespace WSystemWidget {
                             createID = BPWSysCreateWidget(wid, parentWidgetID);
                             wForm = WidgetManagement.SysCreateDialog(createID);
                             wForm.Location = new Point(x, y);
-                            m_Forms.Add(widgNumber, wForm);
+                            m_Forms[widgNumber] = wForm;
                             m_currentForm = wForm;
                         } else {
                             wForm = m_currentForm;
