@@ -181,7 +181,7 @@ Public Module WidgetManagement
             If isText Then Return value.s
             Return value.FloatValue.ToString()
         ElseIf target Is GetType(Boolean) Then
-            Return value.FloatValue <> 0
+            Return value.FloatValue <> 0 OrElse (t Is GetType(Boolean) AndAlso value.intg <> 0)
         ElseIf target Is GetType(Color) Then
             Return get_pen_color(value.IntegerValue)
         ElseIf target.IsEnum Then
