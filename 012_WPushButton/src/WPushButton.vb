@@ -632,8 +632,8 @@ Public Class [WPushButton]
                     End If
                 End If
 
-                If m_Labels.Length >= Me.State AndAlso Me.State > 0 Then
-                    Label = m_Labels(Me.State - 1)
+                If m_Labels.Length > Me.State AndAlso Me.State > 0 Then
+                    Label = m_Labels(Me.State)
                 Else
                     Label = m_Labels(0)
                 End If
