@@ -48,12 +48,7 @@ Public Class SingleBar
         Set(ByVal value As NumberOrString)
             m_value = value
             ' The alarm goes off when the value enters a range that AlarmRanges names.
-            Dim range As String = "middle"
-            If value.n > HighLimit Then
-                range = "high"
-            ElseIf value.n < LowLimit Then
-                range = "low"
-            End If
+            Dim range As String = RangeOfValue()
             If range <> m_range Then
                 m_range = range
                 If Array.IndexOf(AlarmRanges.ToLower.Split(" "c, ","c), range) >= 0 Then
@@ -67,6 +62,12 @@ Public Class SingleBar
             Invalidate()
         End Set
     End Property
+
+    Private Function RangeOfValue() As String
+        If m_value.n > HighLimit Then Return "high"
+        If m_value.n < LowLimit Then Return "low"
+        Return "middle"
+    End Function
 
     ''' <summary>
     ''' The part of a bar (or of the limits strip beside it) that the scale spans: the label strip
@@ -124,8 +125,8 @@ Public Class SingleBar
         End If
 
         Dim pen As Color = MiddlePen
-        If m_range = "high" Then pen = HighPen
-        If m_range = "low" Then pen = LowPen
+        If RangeOfValue() = "high" Then pen = HighPen
+        If RangeOfValue() = "low" Then pen = LowPen
         If bar.Width > 0 AndAlso bar.Height > 0 Then
             If Appearance = WidgetControl.Appearance.Custom Then
                 Using b As New Drawing2D.LinearGradientBrush(bar, ControlPaint.LightLight(pen), pen, If(Orientation = BarOrientation.Horizontal, Drawing2D.LinearGradientMode.Horizontal, Drawing2D.LinearGradientMode.Vertical))

@@ -762,6 +762,9 @@ Partial Class WBars
         Set(ByVal value As Boolean)
             m_showValues = value
             SingleBar.ShowValues = value
+            ' The scale strip leaves room for the values too, so it stays in line with the bars.
+            m_Limits.ShowValues = value
+            m_Limits.Invalidate()
             ' Refresh repaints at once instead of waiting for the next paint message.
             BarsContainer.Refresh()
         End Set
