@@ -714,7 +714,6 @@ namespace WSystemWidget {
                         if (parentIndex == -1) {
                             createID = BPWSysCreateWidget(wid, parentWidgetID);
                             wForm = WidgetManagement.SysCreateDialog(createID);
-                            wForm.Location = new Point(x, y);
                             m_Forms[widgNumber] = wForm;
                             m_currentForm = wForm;
                         } else {
@@ -750,12 +749,15 @@ namespace WSystemWidget {
                             WidgetSharedLibrary.set_Attribute(widg, "Height", height);
                             WidgetSharedLibrary.set_Attribute(widg, "Visible", visible);
                             // Child widgets are given x, y in the coordinate space of their
-                            // container; top-level forms are already placed by Location.
+                            // container; a top-level form is placed by Location once the widget's
+                            // Initialize has run.
                             if (parentIndex > -1) {
                                 Point p = new Point(x,y);
                                 Point p2 = WidgetSharedLibrary.ClientPointToControl(p, c);
                                 WidgetSharedLibrary.set_Attribute(widg, "X", p2.X);
                                 WidgetSharedLibrary.set_Attribute(widg, "Y", p2.Y - m_pdmAdjust);
+                            } else {
+                                wForm.Location = new Point(x, y);
                             }
                         }
                         widg.SysID = widgetID;
