@@ -315,7 +315,7 @@ Public Class WPanel
         Set(ByVal value As Boolean)
             m_Visible = value
             If Not DesignMode Then
-                MyBase.Visible = value
+                WidgetSharedLibrary.Visible(Me) = value
             End If
         End Set
     End Property
