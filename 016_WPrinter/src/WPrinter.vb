@@ -1360,6 +1360,8 @@ Public Class WPrinter
                 Dim tempLines() As String = Me.Lines
                 Array.Resize(tempLines, Value)
                 Me.Lines = tempLines
+                ' A current line that was dropped moves to the new last line, as in DeleteLines.
+                If m_CurrentLine > Value Then m_CurrentLine = Value
             End If
 
             'Redraw Highlighting
