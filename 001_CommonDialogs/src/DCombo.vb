@@ -441,7 +441,7 @@ Public Class DCombo
     ''' without the Nothing check, such as X, Y, Closeable, Background, SetFont and FinalizeLayout,
     ''' throw NullReferenceException in that case.
     ''' </summary>
-    Private ReadOnly Property ImmediateParentForm() As WidgetControl.WidgetDialog Implements WidgetControl.IDialog.ImmediateParentForm
+    Private ReadOnly Property ImmediateParentForm() As WidgetControl.WidgetDialog
         Get
             ImmediateParentForm = TryCast(Me.FindForm, WidgetControl.WidgetDialog)
             Return ImmediateParentForm
@@ -535,7 +535,7 @@ Public Class DCombo
     ''' The setter replaces the whole system menu with a single entry. The getter returns the first
     ''' entry, or an empty string when the menu has no entries.
     ''' </summary>
-    Public Property S_SYS_MENU() As String
+    Public Property S_SYS_MENU() As String Implements WidgetControl.IDialogAttributes.S_SYS_MENU
         Get
             If Me.SystemMenu.Length = 0 Then Return String.Empty
             Return Me.SystemMenu(0)
@@ -547,7 +547,7 @@ Public Class DCombo
         End Set
 
     End Property
-    Public Property A_SYS_MENU() As String()
+    Public Property A_SYS_MENU() As String() Implements WidgetControl.IDialogAttributes.A_SYS_MENU
         Get
             Return Me.SystemMenu
         End Get
@@ -594,9 +594,9 @@ Public Class DCombo
     ''' <summary>
     ''' Names are resolved by WidgetSharedLibrary, except FONT, which is matched case-insensitively.
     ''' </summary>
-    Public Property Attribute(ByVal name As String) As Object
+    Public Property Attribute(ByVal name As String) As Object Implements WidgetControl.IDialogAttributes.Attribute
         Get
-            Return WidgetControl.WidgetSharedLibrary.IDialogProperty_Attribute( _
+            Return WidgetControl.WidgetSharedLibrary.Attribute( _
                 Me, name)
         End Get
         Set(ByVal value As Object)
@@ -607,8 +607,8 @@ Public Class DCombo
                 ' The value must be a Font, or CType throws.
                 SetFont(CType(value, System.Drawing.Font))
             Else
-                WidgetControl.WidgetSharedLibrary.IDialogProperty_Attribute( _
-                       Me, name, value)
+                WidgetControl.WidgetSharedLibrary.Attribute( _
+                       Me, name) = value
             End If
             Me.FindForm.ResumeLayout()
         End Set
@@ -634,17 +634,17 @@ Public Class DCombo
 
     End Sub
 
-    Public ReadOnly Property AttributeType(ByVal name As String) As System.Type
+    Public ReadOnly Property AttributeType(ByVal name As String) As System.Type Implements WidgetControl.IDialogAttributes.AttributeType
         Get
             Return WidgetControl.WidgetSharedLibrary. _
-                IDialogProperty_AttributeType(Me, name)
+                AttributeType(Me, name)
         End Get
     End Property
 
-    Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean
+    Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements WidgetControl.IDialogAttributes.HasAttribute
         Get
             Return WidgetControl.WidgetSharedLibrary. _
-                IDialogProperty_HasAttribute(Me, name)
+                HasAttribute(Me, name)
         End Get
     End Property
 
@@ -688,7 +688,7 @@ Public Class DCombo
 
     End Property
 
-    Public ReadOnly Property DefaultButtons() As String()
+    Public ReadOnly Property DefaultButtons() As String() Implements WidgetControl.IDialog.DefaultButtons
         Get
             ' A new array is returned on each call, so callers may modify it.
             DefaultButtons = New String() {"OK", "Cancel"}
@@ -700,7 +700,7 @@ Public Class DCombo
     ''' The parent's AutoSize chooses the pass. Setting Width or Height above 160 turns AutoSize
     ''' off, so the fixed-size pass is used from then on.
     ''' </summary>
-    Public Sub FinalizeLayout()
+    Public Sub FinalizeLayout() Implements WidgetControl.IDialog.FinalizeLayout
         Me.SuspendLayout()
         If Me.ImmediateParentForm.AutoSize Then
             Me.AutoSizeAdjust()
@@ -713,7 +713,7 @@ Public Class DCombo
 
     '=======================================================================
     'Here is the widget attributes
-    Public Property Background() As System.Drawing.Color
+    Public Property Background() As System.Drawing.Color Implements WidgetControl.IDialogAttributes.Background
         Get
             Return Me.m_ComboBox.Background
         End Get
@@ -722,7 +722,7 @@ Public Class DCombo
         End Set
     End Property
 
-    Public Property Border() As Boolean
+    Public Property Border() As Boolean Implements WidgetControl.IDialogAttributes.Border
         Get
             Return Me.m_ComboBox.Border
         End Get
@@ -731,7 +731,7 @@ Public Class DCombo
         End Set
     End Property
 
-    Public Property Closeable() As Boolean
+    Public Property Closeable() As Boolean Implements WidgetControl.IDialog.Closeable
         Get
             Return Me.ImmediateParentForm.Closeable
         End Get
@@ -740,7 +740,7 @@ Public Class DCombo
         End Set
     End Property
 
-    Public Property Columns() As Integer
+    Public Property Columns() As Integer Implements WidgetControl.IDialog.Columns
         Get
             Return Me.m_ComboBox.Columns
         End Get
@@ -768,7 +768,7 @@ Public Class DCombo
         End Set
     End Property
 
-    Public Property Focus() As Boolean Implements WidgetControl.IDialogAttributes.Focus
+    Public Property Focus() As Boolean
         Get
             Return Me.m_ComboBox.Focus
         End Get
@@ -782,7 +782,7 @@ Public Class DCombo
     ''' Only TopLeft reads back as LeftJust, and any other alignment reports Centered. Set this
     ''' before FinalizeLayout, since the layout passes read it to place the prompt.
     ''' </summary>
-    Public Property Justification() As WidgetControl.DialogJustification Implements WidgetControl.IDialogAttributes.Justification
+    Public Property Justification() As WidgetControl.DialogJustification Implements WidgetControl.IDialog.Justification
         Get
             If Me.m_Label.TextAlign = System.Drawing.ContentAlignment.TopLeft Then
                 Return DialogJustification.LeftJust
@@ -836,7 +836,7 @@ Public Class DCombo
         End Set
     End Property
 
-    Public Property Pen() As System.Drawing.Color
+    Public Property Pen() As System.Drawing.Color Implements WidgetControl.IDialog.Pen
         Get
             Return Me.m_ComboBox.Pen
         End Get
@@ -847,7 +847,7 @@ Public Class DCombo
         End Set
     End Property
 
-    Public Property Rows() As Integer
+    Public Property Rows() As Integer Implements WidgetControl.IDialog.Rows
         Get
             Return Me.m_ComboBox.Rows
         End Get
@@ -865,7 +865,7 @@ Public Class DCombo
         End Set
     End Property
 
-    Public Property Selection() As Integer Implements WidgetControl.IDialogAttributes.Selection
+    Public Property Selection() As Integer
         Get
             Return Me.m_ComboBox.Selection
         End Get
@@ -883,7 +883,7 @@ Public Class DCombo
         End Set
     End Property
 
-    Public WriteOnly Property ShowList() As Boolean Implements WidgetControl.IDialogAttributes.ShowList
+    Public WriteOnly Property ShowList() As Boolean
         Set(ByVal value As Boolean)
             Me.m_ComboBox.ShowList = value
         End Set
@@ -904,7 +904,7 @@ Public Class DCombo
     ''' <summary>
     ''' The getter reports the parent form's width. The setter ignores values of 160 or less.
     ''' </summary>
-    Public Overloads Property Width() As Integer
+    Public Overloads Property Width() As Integer Implements WidgetControl.IDialogAttributes.Width
         Get
             If Not ImmediateParentForm Is Nothing Then
                 Return ImmediateParentForm.Width
@@ -924,7 +924,7 @@ Public Class DCombo
         End Set
     End Property
 
-    Public Overloads Property Height() As Integer
+    Public Overloads Property Height() As Integer Implements WidgetControl.IDialogAttributes.Height
         Get
             If Not ImmediateParentForm Is Nothing Then
                 Return ImmediateParentForm.Height
@@ -967,7 +967,7 @@ Public Class DCombo
     End Property
 
     'Specific widget properties
-    Public Property PromptString() As String
+    Public Property PromptString() As String Implements WidgetControl.IDialog.PromptString
         Get
             ' The label autosizes, so changing this text changes the widths the layout passes
             ' measure. Set it before FinalizeLayout.

@@ -1,5 +1,5 @@
 Imports WidgetControl
-Imports WList, WNumber
+Imports WList
 Imports System.ComponentModel
 
 Public Class DList
@@ -256,7 +256,7 @@ Public Class DList
 
     End Sub
 
-    Public Property FONTS() As String Implements IDialog.FONTS
+    Public Property FONTS() As String
         Get
             Return WidgetGetFontSpec(m_hFont)
         End Get
@@ -269,7 +269,7 @@ Public Class DList
     ''' <summary>
     ''' FontSize is an alias of FONTS, and both use the same font spec string.
     ''' </summary>
-    Public Property FontSize() As String Implements IDialog.FontSize
+    Public Property FontSize() As String
         Get
             Return FONTS
         End Get
@@ -487,7 +487,7 @@ Public Class DList
 
     Public Property Attribute(ByVal name As String) As Object Implements WidgetControl.IDialog.Attribute
         Get
-            Return WidgetControl.Attribute(Me, name)
+            Return WidgetControl.WidgetSharedLibrary.Attribute(Me, name)
         End Get
         Set(ByVal value As Object)
             ' "FONT" is matched in any case and goes to SetFont, so the value must be a Font.
@@ -495,7 +495,7 @@ Public Class DList
             If name.ToUpper = "FONT" Then
                 SetFont(value)
             Else
-                WidgetControl.Attribute(Me, name) = value
+                WidgetControl.WidgetSharedLibrary.Attribute(Me, name) = value
             End If
         End Set
     End Property
@@ -524,13 +524,13 @@ Public Class DList
 
     Public ReadOnly Property AttributeType(ByVal name As String) As System.Type Implements WidgetControl.IDialog.AttributeType
         Get
-            Return WidgetControl.AttributeType(Me, name)
+            Return WidgetControl.WidgetSharedLibrary.AttributeType(Me, name)
         End Get
     End Property
 
     Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements WidgetControl.IDialog.HasAttribute
         Get
-            Return WidgetControl.HasAttribute(Me, name)
+            Return WidgetControl.WidgetSharedLibrary.HasAttribute(Me, name)
         End Get
     End Property
 
@@ -630,13 +630,13 @@ Public Class DList
         End Set
     End Property
 
-    Public ReadOnly Property ItemCount() As Integer Implements WidgetControl.IDialog.ItemCount
+    Public ReadOnly Property ItemCount() As Integer
         Get
             Return m_ListBox.ItemCount
         End Get
     End Property
 
-    Public Property Items() As String() Implements WidgetControl.IDialog.Items
+    Public Property Items() As String()
         Get
             Return m_ListBox.Items
         End Get
@@ -666,7 +666,7 @@ Public Class DList
         End Set
     End Property
 
-    Public Property MultiSelect() As Boolean Implements WidgetControl.IDialog.MultiSelect
+    Public Property MultiSelect() As Boolean
         Get
             Return m_ListBox.MultiSelect
         End Get
@@ -698,7 +698,7 @@ Public Class DList
         End Set
     End Property
 
-    Public Property Selection() As WidgetControl.IntegerOrIntegerArray Implements WidgetControl.IDialog.Selection
+    Public Property Selection() As WidgetControl.IntegerOrIntegerArray
         Get
             Return m_ListBox.Selection
         End Get
@@ -711,7 +711,7 @@ Public Class DList
     ''' The single index is valid only when MultiSelect is off. Otherwise the error is reported and
     ''' 0 is returned.
     ''' </summary>
-    Public Property SELECTEDITEM() As Integer Implements WidgetControl.IDialog.SELECTEDITEM
+    Public Property SELECTEDITEM() As Integer
         Get
             Dim o As IntegerOrIntegerArray = Selection
             If MultiSelect = False Then
@@ -728,7 +728,7 @@ Public Class DList
     ''' <summary>
     ''' In single-select mode the error is reported and an empty array is returned.
     ''' </summary>
-    Public Property SELECTEDITEMS() As Integer() Implements WidgetControl.IDialog.SELECTEDITEMS
+    Public Property SELECTEDITEMS() As Integer()
         Get
             Dim o As IntegerOrIntegerArray = Selection
             Dim sia As New List(Of Integer)
@@ -746,7 +746,7 @@ Public Class DList
         End Set
     End Property
 
-    Public Property Sensitive() As Boolean Implements WidgetControl.IDialog.Sensitive
+    Public Property Sensitive() As Boolean
         Get
             Return m_ListBox.Sensitive
         End Get
@@ -755,7 +755,7 @@ Public Class DList
         End Set
     End Property
 
-    Public Property TopItem() As Integer Implements WidgetControl.IDialog.TopItem
+    Public Property TopItem() As Integer
         Get
             Return m_ListBox.TopItem
         End Get
@@ -837,7 +837,7 @@ Public Class DList
     ''' <summary>
     ''' Always False; assigned values are discarded.
     ''' </summary>
-    Public Property RestoreScreen() As Boolean Implements WidgetControl.IDialog.RestoreScreen
+    Public Property RestoreScreen() As Boolean
         Get
             Return False
         End Get

@@ -453,7 +453,7 @@ Public Class DString
     End Get
   End Property
 
-  Public Property S_SYS_MENU() As String
+  Public Property S_SYS_MENU() As String Implements IDialogAttributes.S_SYS_MENU
     Get
       ' An empty menu list reads as an empty string; otherwise only the first entry is returned.
       If SystemMenu.Length = 0 Then
@@ -470,7 +470,7 @@ Public Class DString
     End Set
   End Property
 
-  Public Property A_SYS_MENU() As String()
+  Public Property A_SYS_MENU() As String() Implements IDialogAttributes.A_SYS_MENU
     Get
       Return SystemMenu
     End Get
@@ -593,7 +593,7 @@ Public Class DString
   End Property
 
 
-  Public Property DefaultButton() As Integer Implements IDialogAttributes.DefaultButton
+  Public Property DefaultButton() As Integer Implements IDialog.DefaultButton
     Set(ByVal Value As Integer)
       If Me.ImmediateParentForm Is Nothing = False Then
         Me.ImmediateParentForm.DefaultButton = Value
@@ -607,7 +607,7 @@ Public Class DString
   End Property
 
 
-  Public Property DialogButtons() As String() Implements IDialogAttributes.DialogButtons
+  Public Property DialogButtons() As String() Implements IDialog.DialogButtons
     Set(ByVal Value As String())
       If Me.ImmediateParentForm Is Nothing = False Then
         Me.ImmediateParentForm.DialogButtons = Value
@@ -621,7 +621,7 @@ Public Class DString
   End Property
 
   Public ReadOnly Property DefaultButtons() As String() _
-         Implements IDialogAttributes.DefaultButtons
+         Implements IDialog.DefaultButtons
     Get
       ' A new array is built on each read, so callers may change it.
       Dim b(1) As String
@@ -631,8 +631,7 @@ Public Class DString
     End Get
   End Property
 
-  Public Overrides Property AutoScroll() As Boolean _
-    Implements WidgetControl.IDialogAttributes.AutoScroll
+  Public Overrides Property AutoScroll() As Boolean
     Set(ByVal Value As Boolean)
       m_TextBox.AutoScroll = Value
     End Set
@@ -667,7 +666,7 @@ Public Class DString
   End Property
 
   Public Property Closeable() As Boolean _
-    Implements WidgetControl.IDialogAttributes.Closeable
+    Implements WidgetControl.IDialog.Closeable
     Set(ByVal Value As Boolean)
       ImmediateParentForm.Closeable = Value
     End Set
@@ -677,7 +676,7 @@ Public Class DString
   End Property
 
   Public Property Columns() As Integer _
-    Implements WidgetControl.IDialogAttributes.Columns
+    Implements WidgetControl.IDialog.Columns
     Set(ByVal Value As Integer)
       m_TextBox.Columns = Value
     End Set
@@ -686,8 +685,7 @@ Public Class DString
     End Get
   End Property
 
-  Public Property ConvertCase() As String _
-    Implements WidgetControl.IDialogAttributes.ConvertCase
+  Public Property ConvertCase() As String
     Set(ByVal Value As String)
       m_TextBox.ConvertCase = Value
     End Set
@@ -696,15 +694,13 @@ Public Class DString
     End Get
   End Property
 
-  Public WriteOnly Property CopySelection() As Boolean _
-    Implements WidgetControl.IDialogAttributes.CopySelection
+  Public WriteOnly Property CopySelection() As Boolean
     Set(ByVal Value As Boolean)
       m_TextBox.CopySelection = Value
     End Set
   End Property
 
-  Public Property CursorPosition() As Integer _
-    Implements WidgetControl.IDialogAttributes.CursorPosition
+  Public Property CursorPosition() As Integer
     Set(ByVal Value As Integer)
       ' The cursor position is the text box's selection start.
       m_TextBox.SelectionStart = Value
@@ -714,22 +710,19 @@ Public Class DString
     End Get
   End Property
 
-  Public WriteOnly Property CutSelection() As Boolean _
-    Implements WidgetControl.IDialogAttributes.CutSelection
+  Public WriteOnly Property CutSelection() As Boolean
     Set(ByVal Value As Boolean)
       m_TextBox.CutSelection = Value
     End Set
   End Property
 
-  Public WriteOnly Property DeleteSelection() As Boolean _
-    Implements WidgetControl.IDialogAttributes.DeleteSelection
+  Public WriteOnly Property DeleteSelection() As Boolean
     Set(ByVal Value As Boolean)
       m_TextBox.DeleteSelection = Value
     End Set
   End Property
 
-  Public Shadows WriteOnly Property HorizontalScroll() As Integer _
-    Implements WidgetControl.IDialogAttributes.HorizontalScroll
+  Public Shadows WriteOnly Property HorizontalScroll() As Integer
     Set(ByVal Value As Integer)
       m_TextBox.HorizontalScroll = Value
     End Set
@@ -758,22 +751,19 @@ Public Class DString
     End Get
   End Property
 
-  Public ReadOnly Property Line() As String _
-    Implements WidgetControl.IDialogAttributes.Line
+  Public ReadOnly Property Line() As String
     Get
       Return m_TextBox.Line
     End Get
   End Property
 
-  Public ReadOnly Property LineLength() As Integer _
-    Implements WidgetControl.IDialogAttributes.LineLength
+  Public ReadOnly Property LineLength() As Integer
     Get
       Return m_TextBox.LineLength
     End Get
   End Property
 
-  Public Property LineNumber() As Integer _
-    Implements WidgetControl.IDialogAttributes.LineNumber
+  Public Property LineNumber() As Integer
     Set(ByVal Value As Integer)
       m_TextBox.LineNumber = Value
     End Set
@@ -782,15 +772,13 @@ Public Class DString
     End Get
   End Property
 
-  Public ReadOnly Property Lines() As Integer _
-    Implements WidgetControl.IDialogAttributes.Lines
+  Public ReadOnly Property Lines() As Integer
     Get
       Return m_TextBox.Lines
     End Get
   End Property
 
-  Public Property MaximumLength() As Integer _
-    Implements WidgetControl.IDialogAttributes.MaximumLength
+  Public Property MaximumLength() As Integer
     Set(ByVal Value As Integer)
       m_TextBox.MaximumLength = Value
     End Set
@@ -799,8 +787,7 @@ Public Class DString
     End Get
   End Property
 
-  Public Property Modified() As Boolean _
-    Implements WidgetControl.IDialogAttributes.Modified
+  Public Property Modified() As Boolean
     Set(ByVal Value As Boolean)
       m_TextBox.Modified = Value
     End Set
@@ -809,8 +796,7 @@ Public Class DString
     End Get
   End Property
 
-  Public Property Multiline() As Boolean _
-    Implements WidgetControl.IDialogAttributes.Multiline
+  Public Property Multiline() As Boolean
     Set(ByVal Value As Boolean)
       m_TextBox.Multiline = Value
     End Set
@@ -820,8 +806,7 @@ Public Class DString
   End Property
 
 
-  Public Property PasswordCharacter() As String _
-    Implements WidgetControl.IDialogAttributes.PasswordCharacter
+  Public Property PasswordCharacter() As String
     Set(ByVal Value As String)
       m_TextBox.PasswordCharacter = Value
     End Set
@@ -830,15 +815,14 @@ Public Class DString
     End Get
   End Property
 
-  Public WriteOnly Property Paste() As Boolean _
-    Implements WidgetControl.IDialogAttributes.Paste
+  Public WriteOnly Property Paste() As Boolean
     Set(ByVal Value As Boolean)
       m_TextBox.Paste = True
     End Set
   End Property
 
   Public Property Pen() As System.Drawing.Color _
-    Implements WidgetControl.IDialogAttributes.Pen
+    Implements WidgetControl.IDialog.Pen
     Set(ByVal Value As System.Drawing.Color)
       ' The color goes to both the label and the text box, but it is read back from the text box
       ' only.
@@ -850,15 +834,14 @@ Public Class DString
     End Get
   End Property
 
-  Public WriteOnly Property ReadFile() As String _
-    Implements WidgetControl.IDialogAttributes.ReadFile
+  Public WriteOnly Property ReadFile() As String
     Set(ByVal Value As String)
       m_TextBox.ReadFile = Value
     End Set
   End Property
 
   Public Property Rows() As Integer _
-    Implements WidgetControl.IDialogAttributes.Rows
+    Implements WidgetControl.IDialog.Rows
     Set(ByVal Value As Integer)
       m_TextBox.Rows = Value
     End Set
@@ -867,8 +850,7 @@ Public Class DString
     End Get
   End Property
 
-  Public Property Scrollbars() As Boolean _
-    Implements WidgetControl.IDialogAttributes.Scrollbars
+  Public Property Scrollbars() As Boolean
     Set(ByVal Value As Boolean)
       m_TextBox.Scrollbars = Value
     End Set
@@ -877,15 +859,13 @@ Public Class DString
     End Get
   End Property
 
-  Public WriteOnly Property Search() As String _
-    Implements WidgetControl.IDialogAttributes.Search
+  Public WriteOnly Property Search() As String
     Set(ByVal Value As String)
       m_TextBox.Search = Value
     End Set
   End Property
 
-  Public Property Selection() As String _
-    Implements WidgetControl.IDialogAttributes.Selection
+  Public Property Selection() As String
     Set(ByVal Value As String)
       m_TextBox.Selection = Value
     End Set
@@ -894,8 +874,7 @@ Public Class DString
     End Get
   End Property
 
-  Public Property SelectionLength() As Integer _
-    Implements WidgetControl.IDialogAttributes.SelectionLength
+  Public Property SelectionLength() As Integer
     Set(ByVal Value As Integer)
       m_TextBox.SelectionLength = Value
     End Set
@@ -905,8 +884,7 @@ Public Class DString
   End Property
 
 
-  Public ReadOnly Property TextLength() As Integer _
-    Implements WidgetControl.IDialogAttributes.TextLength
+  Public ReadOnly Property TextLength() As Integer
     Get
       Return m_TextBox.TextLength
     End Get
@@ -955,8 +933,7 @@ Public Class DString
     End Get
   End Property
 
-  Public Property Value() As WidgetControl.StringOrStringArray _
-    Implements WidgetControl.IDialogAttributes.Value
+  Public Property Value() As WidgetControl.StringOrStringArray
     Set(ByVal Value As WidgetControl.StringOrStringArray)
       m_TextBox.Value = Value
     End Set
@@ -965,8 +942,7 @@ Public Class DString
     End Get
   End Property
 
-  Public Property S_TEXT() As String _
-    Implements WidgetControl.IDialogAttributes.S_TEXT
+  Public Property S_TEXT() As String
     Set(ByVal Value As String)
       m_TextBox.S_TEXT = Value
     End Set
@@ -974,8 +950,7 @@ Public Class DString
       Return m_TextBox.S_TEXT
     End Get
   End Property
-  Public Property A_TEXT() As String() _
-    Implements WidgetControl.IDialogAttributes.A_TEXT
+  Public Property A_TEXT() As String()
     Set(ByVal Value As String())
       m_TextBox.A_TEXT = Value
     End Set
@@ -984,15 +959,13 @@ Public Class DString
     End Get
   End Property
 
-  Public Shadows WriteOnly Property VerticalScroll() As Integer _
-    Implements WidgetControl.IDialogAttributes.VerticalScroll
+  Public Shadows WriteOnly Property VerticalScroll() As Integer
     Set(ByVal Value As Integer)
       m_TextBox.VerticalScroll = Value
     End Set
   End Property
 
-  Public WriteOnly Property Writefile() As String _
-    Implements WidgetControl.IDialogAttributes.Writefile
+  Public WriteOnly Property Writefile() As String
     Set(ByVal Value As String)
       m_TextBox.Writefile = Value
     End Set
@@ -1034,8 +1007,7 @@ Public Class DString
 
 #Region "Interface stubs"
 
-  Public Property RestoreScreen() As Boolean _
-          Implements IDialog.RestoreScreen
+  Public Property RestoreScreen() As Boolean
     Get
       ' This always reads as False, and setting it has no effect.
       Return False
