@@ -107,7 +107,7 @@ Partial Class WBars
             ' Appearance is Shared on SingleBar, so all bars change together. Per-bar pens such as
             ' HighPen go through the current bar instead.
             SingleBar.Appearance = m_appearance
-            Call Me.Invalidate()
+            Call Me.Invalidate(True)
         End Set
     End Property
 #End Region
@@ -350,7 +350,7 @@ Partial Class WBars
             m_barBackground = value
             BarsContainer.BackColor = value
             SingleBar.Background = value
-            BarsContainer.Invalidate()
+            BarsContainer.Invalidate(True)
         End Set
     End Property
 #End Region
@@ -405,7 +405,7 @@ Partial Class WBars
             If value > 0 Then
                 m_barWidth = value
                 SingleBar.SingleBarWidth = value
-                BarsContainer.Invalidate()
+                BarsContainer.Invalidate(True)
             End If
         End Set
     End Property
@@ -456,7 +456,7 @@ Partial Class WBars
         Set(ByVal value As System.Drawing.Color)
             m_labelBackground = value
             SingleBar.LabelBackground = value
-            Call MyBase.Invalidate()
+            Call MyBase.Invalidate(True)
         End Set
     End Property
 #End Region
@@ -471,7 +471,7 @@ Partial Class WBars
         Set(ByVal value As System.Drawing.Color)
             m_LabelPen = value
             SingleBar.LabelPen = value
-            Call Me.Invalidate()
+            Call Me.Invalidate(True)
         End Set
     End Property
 #End Region
@@ -567,7 +567,7 @@ Partial Class WBars
         Set(ByVal value As Boolean)
             m_logarithmic = value
             internalCurrentBar.Logarithmic = value
-            Invalidate()
+            Invalidate(True)
         End Set
     End Property
 #End Region
@@ -591,6 +591,7 @@ Partial Class WBars
             ' SingleBar members set through the type name are Shared, so this one value applies to
             ' every bar at once.
             SingleBar.Max = value.n
+            BarsContainer.Invalidate(True)
         End Set
     End Property
 
@@ -641,6 +642,7 @@ Partial Class WBars
             m_Limits.Min = value
             m_Limits.Invalidate()
             SingleBar.Min = value.n
+            BarsContainer.Invalidate(True)
         End Set
     End Property
 
@@ -731,7 +733,7 @@ Partial Class WBars
             m_showLabels = value
             SingleBar.ShowLabels = value
             m_Limits.ShowLabels = value
-            Call Me.Invalidate()
+            Call Me.Invalidate(True)
         End Set
     End Property
 #End Region
@@ -781,7 +783,7 @@ Partial Class WBars
         Set(ByVal value As System.Drawing.Color)
             m_valueBackground = value
             SingleBar.ValueBackground = value
-            internalCurrentBar.Invalidate()
+            BarsContainer.Invalidate(True)
 
         End Set
     End Property
@@ -797,7 +799,7 @@ Partial Class WBars
         Set(ByVal value As System.Drawing.Color)
             m_valuePen = value
             SingleBar.ValuePen = value
-            internalCurrentBar.Invalidate()
+            BarsContainer.Invalidate(True)
         End Set
     End Property
 #End Region
