@@ -1555,28 +1555,28 @@ Partial Public Class WXYGraph
     Private WriteOnly Property InternalMarker1X() As Double
         Set(value As Double)
             m_Marker1X = value
-            RaiseHTBEvent(0, "MARKER1_MOVED")
+            RaiseHTBEvent(0, "MARKER1 MOVED")
         End Set
     End Property
 
     Private WriteOnly Property InternalMarker1Y() As Double
         Set(value As Double)
             m_Marker1Y = value
-            RaiseHTBEvent(0, "MARKER1_MOVED")
+            RaiseHTBEvent(0, "MARKER1 MOVED")
         End Set
     End Property
 
     Private WriteOnly Property InternalMarker2X() As Double
         Set(value As Double)
             m_Marker2X = value
-            RaiseHTBEvent(1, "MARKER2_MOVED")
+            RaiseHTBEvent(1, "MARKER2 MOVED")
         End Set
     End Property
 
     Private WriteOnly Property InternalMarker2Y() As Double
         Set(value As Double)
             m_Marker2Y = value
-            RaiseHTBEvent(1, "MARKER2_MOVED")
+            RaiseHTBEvent(1, "MARKER2 MOVED")
         End Set
     End Property
 
@@ -2629,7 +2629,7 @@ Partial Public Class WXYGraph
                         'Draw nothing
                     Case 1
                         ' Redraw marker 1
-                        If m_Marker1Trace < m_traces.Count - 1 Then
+                        If m_Marker1Trace < m_traces.Count Then
                             m_Marker1Trace += 1
                         Else
                             m_Marker1Trace = 1
@@ -2641,7 +2641,7 @@ Partial Public Class WXYGraph
                         Invalidate()
                     Case 2
                         ' Redraw marker 2
-                        If m_Marker2Trace < m_traces.Count - 1 Then
+                        If m_Marker2Trace < m_traces.Count Then
                             m_Marker2Trace += 1
                         Else
                             m_Marker2Trace = 1
@@ -2796,7 +2796,7 @@ Partial Public Class WXYGraph
                         If (m_marker1Rect.Contains(e.Location)) Then
                             ' Change marker 1 trace.
                             m_selectedMarker = 1
-                            If m_Marker1Trace < m_traces.Count - 1 Then
+                            If m_Marker1Trace < m_traces.Count Then
                                 m_Marker1Trace += 1
                             Else
                                 m_Marker1Trace = 1
@@ -2811,7 +2811,7 @@ Partial Public Class WXYGraph
                         If (m_marker1Rect.Contains(e.Location)) Then
                             ' Change marker 1 trace.
                             m_selectedMarker = 1
-                            If m_Marker1Trace < m_traces.Count - 1 Then
+                            If m_Marker1Trace < m_traces.Count Then
                                 m_Marker1Trace += 1
                             Else
                                 m_Marker1Trace = 1
@@ -2822,7 +2822,7 @@ Partial Public Class WXYGraph
                         ElseIf m_marker2Rect.Contains(e.Location) Then
                             ' Change marker 2 trace.
                             m_selectedMarker = 2
-                            If m_Marker2Trace < m_traces.Count - 1 Then
+                            If m_Marker2Trace < m_traces.Count Then
                                 m_Marker2Trace += 1
                             Else
                                 m_Marker2Trace = 1
@@ -2835,7 +2835,7 @@ Partial Public Class WXYGraph
                         If (m_marker1Rect.Contains(e.Location)) Then
                             ' Change marker 1 trace.
                             m_selectedMarker = 1
-                            If m_Marker1Trace < m_traces.Count - 1 Then
+                            If m_Marker1Trace < m_traces.Count Then
                                 m_Marker1Trace += 1
                             Else
                                 m_Marker1Trace = 1
@@ -2847,7 +2847,7 @@ Partial Public Class WXYGraph
                         ElseIf m_marker2Rect.Contains(e.Location) Then
                             ' Change marker 2 trace.
                             m_selectedMarker = 2
-                            If m_Marker2Trace < m_traces.Count - 1 Then
+                            If m_Marker2Trace < m_traces.Count Then
                                 m_Marker2Trace += 1
                             Else
                                 m_Marker2Trace = 1
@@ -2866,7 +2866,7 @@ Partial Public Class WXYGraph
                         If (m_marker1Rect.Contains(e.Location)) Then
                             ' Change marker 1 trace.
                             m_selectedMarker = 1
-                            If m_Marker1Trace < m_traces.Count - 1 Then
+                            If m_Marker1Trace < m_traces.Count Then
                                 m_Marker1Trace += 1
                             Else
                                 m_Marker1Trace = 1
@@ -2877,7 +2877,7 @@ Partial Public Class WXYGraph
                         ElseIf m_marker2Rect.Contains(e.Location) Then
                             ' Change marker 2 trace. 
                             m_selectedMarker = 2
-                            If m_Marker2Trace < m_traces.Count - 1 Then
+                            If m_Marker2Trace < m_traces.Count Then
                                 m_Marker2Trace += 1
                             Else
                                 m_Marker2Trace = 1
@@ -4097,13 +4097,14 @@ Partial Public Class WXYGraph
 #Region "Graph Functions"
         ''' <summary>
         ''' Returns the indices, in list order, of points whose X lies strictly inside (origin,
-        ''' origin + range). Points exactly on either edge are left out.
+        ''' origin + range), or (origin, origin * range) on a logarithmic X axis, where range is
+        ''' GetRange's span. Points exactly on either edge are left out.
         ''' </summary>
         Public Function GetVisiblePoints( _
             ByVal range As Double, ByVal origin As Double) As Collections.Generic.List(Of Integer)
 
             Dim ret As New Collections.Generic.List(Of Integer)(PointCapacity)
-            Dim upperBound As Double = origin + range
+            Dim upperBound As Double = If(m_graph.m_XAxis.Logarithmic, origin * range, origin + range)
             For i As Integer = 0 To m_value.Count - 1
                 Dim val As PointF = m_value(i)
                 If (val.X > origin) Then
@@ -4125,7 +4126,7 @@ Partial Public Class WXYGraph
 
             Dim startPnt As Integer = -1
             Dim endPnt As Integer = -1
-            Dim upperBound As Double = origin + range
+            Dim upperBound As Double = If(m_graph.m_XAxis.Logarithmic, origin * range, origin + range)
             For i As Integer = 0 To m_value.Count - 1
                 Dim val As PointF = m_value(i)
                 If (val.X > origin) Then
