@@ -715,7 +715,7 @@ Public Class DCombo
     'Here is the widget attributes
     Public Property Background() As System.Drawing.Color Implements WidgetControl.IDialogAttributes.Background
         Get
-            Return Me.m_ComboBox.Background
+            Return Me.ImmediateParentForm.BackColor
         End Get
         Set(ByVal value As System.Drawing.Color)
             Me.ImmediateParentForm.BackColor = value
@@ -773,7 +773,7 @@ Public Class DCombo
             Return Me.m_ComboBox.Focus
         End Get
         Set(ByVal value As Boolean)
-            Me.m_ComboBox.Focus = True
+            Me.m_ComboBox.Focus = value
         End Set
     End Property
 
