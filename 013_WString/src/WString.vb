@@ -734,7 +734,7 @@ Designer(GetType(WidgetControl.CustomControlDesigner))> Public Class WString
 #Region " BPW_String LineNumber property "
     Public Property LineNumber() As Integer
         Get
-            Return MyBase.GetLineFromCharIndex(Me.SelectionStart)
+            Return TextBoxAPIHelper.GetLineFromCharIndex(Me, Me.SelectionStart)
         End Get
         Set(ByVal value As Integer)
             ' must be between zero and number of lines in text
@@ -794,6 +794,8 @@ Designer(GetType(WidgetControl.CustomControlDesigner))> Public Class WString
         End Get
         Set(ByVal value As Boolean)
             MyBase.Multiline = value
+            ' Mono keeps WordWrap only while the box is multi-line, so AutoScroll's choice is set again.
+            Me.WordWrap = Not m_AutoScroll
         End Set
     End Property
 #End Region

@@ -14,11 +14,19 @@ Public NotInheritable Class TextBoxAPIHelper
     End Function
 
     ''' <summary>
+    ''' The 0-based line that holds the character index. Mono's TextBoxBase counts its lines from 1,
+    ''' .NET from 0; the line of index 0 is the base either way.
+    ''' </summary>
+    Public Shared Function GetLineFromCharIndex(ByVal textBox As TextBoxBase, ByVal index As Integer) As Integer
+        Return textBox.GetLineFromCharIndex(index) - textBox.GetLineFromCharIndex(0)
+    End Function
+
+    ''' <summary>
     ''' Scrolls the text right (left when negative) by about the given pixels: the caret moves that
     ''' far along its line and the box shows it at its left edge.
     ''' </summary>
     Public Shared Sub ScrollHorizontally(ByVal textBox As TextBoxBase, ByVal pixels As Integer)
-        Dim line As Integer = textBox.GetLineFromCharIndex(textBox.SelectionStart)
+        Dim line As Integer = GetLineFromCharIndex(textBox, textBox.SelectionStart)
         Dim lineStart As Integer = textBox.GetFirstCharIndexFromLine(line)
         Dim lineEnd As Integer = lineStart
         If line < textBox.Lines.Length Then lineEnd += textBox.Lines(line).Length
@@ -31,7 +39,7 @@ Public NotInheritable Class TextBoxAPIHelper
     ''' start of the line that many pixels below its own and the box shows that line at its top.
     ''' </summary>
     Public Shared Sub ScrollVertically(ByVal textBox As TextBoxBase, ByVal pixels As Integer)
-        Dim line As Integer = textBox.GetLineFromCharIndex(textBox.SelectionStart) + pixels \ Math.Max(1, CustomDrawing.FontHeight(textBox, textBox.Font))
+        Dim line As Integer = GetLineFromCharIndex(textBox, textBox.SelectionStart) + pixels \ Math.Max(1, CustomDrawing.FontHeight(textBox, textBox.Font))
         line = Math.Max(0, Math.Min(textBox.Lines.Length - 1, line))
         ShowAtTopLeft(textBox, textBox.TextLength, textBox.GetFirstCharIndexFromLine(line))
     End Sub

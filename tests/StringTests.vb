@@ -1,0 +1,179 @@
+Imports System.Reflection
+
+Public Class StringTests
+    ' A widget as a child of a shown form, named and initialized as its caller does.
+    Friend Shared Function Shown(Of T As Control)(f As Form, w As T) As T
+        w.Name = "W1"
+        WidgetManagement.InitializeWidget(CType(w, Object))
+        f.Controls.Add(w) : f.Show() : Application.DoEvents()
+        Return w
+    End Function
+
+    ' Keys typed by the user: WM_KEYDOWN, WM_CHAR, WM_KEYUP into the control's window procedure.
+    Friend Shared Sub Type(c As Control, text As String)
+        Dim wp = GetType(Control).GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance)
+        For Each ch As Char In text
+            Dim k As Integer = If(ch = vbCr, 13, AscW(Char.ToUpper(ch)))
+            For Each m In {Message.Create(c.Handle, &H100, New IntPtr(k), IntPtr.Zero), Message.Create(c.Handle, &H102, New IntPtr(AscW(ch)), IntPtr.Zero), Message.Create(c.Handle, &H101, New IntPtr(k), IntPtr.Zero)}
+                wp.Invoke(c, New Object() {m})
+            Next
+        Next
+    End Sub
+
+    ' The events queued since the last call, as "widget:EVENT".
+    Friend Shared Function Events() As String
+        Dim l As New List(Of String)
+        While WidgetManagement.SysQueuedEvents > 0
+            l.Add(String.Join(":", WidgetManagement.SysQueuedEvent()))
+        End While
+        Return String.Join(",", l)
+    End Function
+
+    Friend Shared Function Fails(w As IBPlusBase, name As String, value As Object) As Errors
+        WidgetManagement.Report_Error(Errors.ERR_NO_ERROR)
+        w.Attribute(name) = value
+        Return WidgetManagement.GetLastError()
+    End Function
+
+    ' The generic attributes by name read back what was set.
+    Friend Shared Sub GenericAttributesReadBack(w As IBPlusBase)
+        w.Attribute("FONTS") = "8 BY 16"
+        Assert.Equal("8 BY 16", w.Attribute("FontSize"))
+        Assert.Equal(16.0F, CType(w.Attribute("Font"), Font).Size)
+        Dim fnt As New Font(FontFamily.GenericSansSerif, 10)
+        w.Attribute("Font") = fnt
+        Assert.Same(fnt, w.Attribute("FONT"))
+        For Each kv In New Dictionary(Of String, Object) From {{"Background", Color.Yellow}, {"Pen", Color.Blue},
+                {"Border", Not CBool(w.Attribute("Border"))}, {"X", 7}, {"Y", 9}, {"Width", 150}, {"Height", 90},
+                {"Rows", 3}, {"Columns", 12}, {"Visible", False}, {"UserData", "u"}, {"HelpFile", "h.hlp"}, {"HelpTopic", "t"}}
+            w.Attribute(kv.Key) = kv.Value
+            Assert.Equal(kv.Value, w.Attribute(kv.Key.ToUpper()))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub GenericAttributes()
+        Using f As New Form()
+            Dim s = Shown(f, New WString.WString())
+            s.Attribute("Multiline") = True ' Mono holds a one-line box at its font's height
+            GenericAttributesReadBack(s)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ValueAsTextOrLines()
+        Using f As New Form()
+            Dim s = Shown(f, New WString.WString())
+            s.Attribute("Value") = New StringOrStringArray("hello")
+            Assert.Equal("hello", s.Attribute("S_TEXT"))
+            s.Attribute("Multiline") = True
+            s.Attribute("A_TEXT") = {"one", "two", "three"}
+            Assert.Equal({"one", "two", "three"}, s.Attribute("A_TEXT"))
+            Assert.Equal(3, s.Attribute("Lines"))
+            ' One line shows only the last of the lines given.
+            s.Attribute("Multiline") = False
+            s.Attribute("A_TEXT") = {"x", "y"}
+            Assert.Equal("y", s.Attribute("S_TEXT"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub InputRules()
+        Using f As New Form()
+            Dim s = Shown(f, New WString.WString())
+            s.Attribute("MaximumLength") = 3
+            Assert.Equal(Errors.STRING_VALUE_ERROR, Fails(s, "MaximumLength", 70000))
+            Assert.Equal(3, s.Attribute("MaximumLength"))
+            s.Attribute("ConvertCase") = "UPSHIFT"
+            Type(s, "abcd")
+            Assert.Equal("ABC", s.Text)
+            Assert.Equal(Errors.STRING_VALUE_ERROR, Fails(s, "ConvertCase", "upper"))
+            s.Attribute("PasswordCharacter") = "*"
+            Assert.Equal("*"c, s.PasswordChar)
+            Assert.Equal(Errors.STRING_VALUE_ERROR, Fails(s, "PasswordCharacter", "**"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EditingByLineAndSelection()
+        Using f As New Form()
+            Dim s = Shown(f, New WString.WString())
+            s.Attribute("Multiline") = True
+            s.Attribute("A_TEXT") = {"one two", "three"}
+            s.Attribute("LineNumber") = 1
+            Assert.Equal({"three", 5}, {s.Attribute("Line"), s.Attribute("LineLength")})
+            s.Attribute("CursorPosition") = 2
+            Assert.Equal({1, 2}, {s.Attribute("LineNumber"), s.Attribute("CursorPosition")})
+            Assert.Equal(Errors.STRING_VALUE_ERROR, Fails(s, "CursorPosition", 9))
+            Assert.Equal(Errors.STRING_VALUE_ERROR, Fails(s, "LineNumber", 2))
+            s.Attribute("Search") = "two"
+            Assert.Equal({"two", 3}, {s.Attribute("Selection"), s.Attribute("SelectionLength")})
+            Assert.Equal(Errors.STRING_TOO_LONG, Fails(s, "Search", "four"))
+            s.Attribute("CutSelection") = True
+            s.Attribute("Search") = "one"
+            s.Attribute("Paste") = True
+            s.Attribute("SelectionLength") = 1
+            s.Attribute("Selection") = "_"
+            s.Attribute("Search") = "thr"
+            s.Attribute("DeleteSelection") = True
+            Assert.Equal({"two_", "ee"}, s.Attribute("A_TEXT"))
+            s.Attribute("Search") = "ee"
+            s.Attribute("CopySelection") = True
+            s.Attribute("CursorPosition") = 0
+            s.Attribute("Paste") = True
+            Assert.Equal({"two_", "eeee"}, s.Attribute("A_TEXT"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ScrollsByCharactersAndLines()
+        Using f As New Form()
+            Dim s = Shown(f, New WString.WString())
+            s.Attribute("Multiline") = True
+            s.Attribute("A_TEXT") = Enumerable.Range(0, 30).Select(Function(i) i & New String("x"c, 60)).ToArray()
+            s.Attribute("Height") = 60
+            s.Attribute("Width") = 80
+            Dim before = s.GetPositionFromCharIndex(0)
+            s.Attribute("VerticalScroll") = 5
+            Assert.Equal(5, s.Attribute("LineNumber"))
+            Assert.NotEqual(before.Y, s.GetPositionFromCharIndex(0).Y)
+            s.Attribute("HorizontalScroll") = 20
+            Assert.Equal({5, 20}, {s.Attribute("LineNumber"), s.Attribute("CursorPosition")})
+            Assert.NotEqual(before.X, s.GetPositionFromCharIndex(0).X)
+            s.Attribute("VerticalScroll") = -3
+            Assert.Equal({2, 0}, {s.Attribute("LineNumber"), s.Attribute("CursorPosition")})
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub WritesAndReadsFiles()
+        Using f As New Form()
+            Dim s = Shown(f, New WString.WString())
+            Dim path = IO.Path.GetTempFileName()
+            s.Attribute("S_TEXT") = "abc"
+            s.Attribute("Writefile") = path
+            s.Attribute("CursorPosition") = 1
+            s.Attribute("ReadFile") = path
+            Assert.Equal("aabcbc", s.Text)
+            IO.File.Delete(path)
+            Assert.Equal(Errors.W_BAD_FILENAME, Fails(s, "ReadFile", path))
+            Assert.Equal(Errors.W_BAD_FILENAME, Fails(s, "Writefile", IO.Path.Combine(path, "x")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub KeystrokeReturnAndDoneEvents()
+        Using f As New Form()
+            Dim s = Shown(f, New WString.WString())
+            Dim b As New Button()
+            f.Controls.Add(b)
+            CType(s, Control).Focus()
+            WidgetManagement.SysQueueEvents = True
+            Events()
+            Type(s, "a" & vbCr)
+            b.Focus() : Application.DoEvents()
+            Assert.Equal("W1:KEYSTROKE,W1:RETURN,W1:DONE", Events())
+            WidgetManagement.SysQueueEvents = False
+        End Using
+    End Sub
+End Class
