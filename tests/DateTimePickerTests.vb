@@ -88,7 +88,7 @@ Public Class DateTimePickerTests
             Assert.Equal("DateTimePicker", d.Attribute("Title"))
             Dim values As New Dictionary(Of String, Object) From {
                 {"Background", Color.Red}, {"Pen", Color.Blue}, {"Border", False}, {"Font", New Font(FontFamily.GenericSansSerif, 12)},
-                {"X", 5}, {"Y", 6}, {"Width", 220}, {"Height", 90}, {"Title", "Dates"}, {"UserData", "u"}}
+                {"X", 5}, {"Y", 6}, {"Width", 220}, {"Height", 90}, {"Title", "Dates"}, {"UserData", "u"}, {"Visible", False}}
             For Each kv In values
                 d.Attribute(kv.Key) = kv.Value
             Next

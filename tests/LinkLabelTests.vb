@@ -92,7 +92,7 @@ Public Class LinkLabelTests
             Assert.Equal("LinkLabel", l.Attribute("Title"))
             Dim values As New Dictionary(Of String, Object) From {
                 {"Background", Color.Red}, {"Pen", Color.Blue}, {"Border", False}, {"Font", New Font(FontFamily.GenericSansSerif, 12)},
-                {"X", 5}, {"Y", 6}, {"Width", 220}, {"Height", 90}, {"Title", "Links"}, {"UserData", "u"}}
+                {"X", 5}, {"Y", 6}, {"Width", 220}, {"Height", 90}, {"Title", "Links"}, {"UserData", "u"}, {"Visible", False}}
             For Each kv In values
                 l.Attribute(kv.Key) = kv.Value
             Next
