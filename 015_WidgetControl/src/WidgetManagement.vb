@@ -270,12 +270,15 @@ Public Module WidgetManagement
             form.Invoke(New Action(Of Form, Boolean)(AddressOf ShowDialog), form, visible)
             Return
         End If
+        Dim cw As WidgetClientWindow = Nothing
         If visible AndAlso TypeOf form Is ContainedForm Then
-            Dim cw As WidgetClientWindow = GetClientWindow()
+            cw = GetClientWindow()
             If form.Parent Is Nothing Then cw.Controls.Add(form)
-            If Not cw.Visible Then cw.Show()
         End If
         form.Visible = visible
+        ' The form is shown first: Mono leaves a contained form unpainted when its window was made
+        ' before the client window was first shown and the form is shown only after that.
+        If cw IsNot Nothing AndAlso Not cw.Visible Then cw.Show()
         If visible Then form.BringToFront()
     End Sub
 
