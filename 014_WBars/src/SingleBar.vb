@@ -23,8 +23,8 @@ Public Class SingleBar
     Public BarLabel As String = String.Empty
     Public Origin As Double
     Public Logarithmic As Boolean
-    Public HighLimit As Double = Max
-    Public LowLimit As Double = Min
+    Public HighLimit As Double = 100
+    Public LowLimit As Double = 0
     Public HighPen As Color = Color.Red
     Public LowPen As Color = Color.Blue
     Public MiddlePen As Color = Color.Green
@@ -139,12 +139,12 @@ Public Class SingleBar
             End If
         End If
 
-        ' The origin line crosses the bar's slot.
+        ' The origin line crosses the bar's slot, on the last line of the scale at the most.
         Using p As New Pen(OriginPen)
             If Orientation = BarOrientation.Horizontal Then
-                g.DrawLine(p, bar.Left - 2, fromPos, bar.Right + 1, fromPos)
+                g.DrawLine(p, bar.Left - 2, Math.Min(fromPos, area.Bottom - 1), bar.Right + 1, Math.Min(fromPos, area.Bottom - 1))
             Else
-                g.DrawLine(p, fromPos, bar.Top - 2, fromPos, bar.Bottom + 1)
+                g.DrawLine(p, Math.Min(fromPos, area.Right - 1), bar.Top - 2, Math.Min(fromPos, area.Right - 1), bar.Bottom + 1)
             End If
         End Using
 

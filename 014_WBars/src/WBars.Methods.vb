@@ -61,6 +61,8 @@ Partial Class WBars
                         ' Bars are removed from the end, so the first bars and their values
                         ' survive a shrink.
                         Dim obj As Control = m_bars(m_bars.Count - 1)
+                        ' A removed current bar gives way to the first bar.
+                        If obj Is m_currentBar Then m_currentBar = Nothing
                         m_bars.RemoveAt(m_bars.Count - 1)
                         BarsContainer.Controls.Remove(obj)
                     Loop
