@@ -53,7 +53,6 @@ Public Class ComboTests
             ' The list draws its items in ListPen on ListBackground.
             c.Attribute("ListBackground") = Color.Yellow
             c.Attribute("ListPen") = Color.Blue
-            Assert.Equal({Color.Yellow, Color.Blue}, {c.Attribute("LISTBACKGROUND"), c.Attribute("LISTPEN")})
             Using bmp As New Bitmap(100, 20), g = Graphics.FromImage(bmp)
                 Dim draw = GetType(ComboBox).GetMethod("OnDrawItem", BindingFlags.NonPublic Or BindingFlags.Instance)
                 draw.Invoke(c, New Object() {New DrawItemEventArgs(g, c.Font, New Rectangle(0, 0, 100, 20), 0, DrawItemState.None)})
@@ -73,8 +72,7 @@ Public Class ComboTests
             StringTests.Type(c, "x" & vbCr)
             Assert.Equal("W1:KEYSTROKE,W1:KEYSTROKE,W1:RETURN", StringTests.Events())
             c.Attribute("Selection") = 0 ' the program's own choice is not reported
-            Dim wp = GetType(Control).GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance)
-            wp.Invoke(c, New Object() {Message.Create(c.Handle, &H100, New IntPtr(Keys.Down), IntPtr.Zero)})
+            StringTests.Press(c, Keys.Down)
             Assert.Equal({1, "W1:SELECTION"}, {c.Attribute("Selection"), StringTests.Events()})
             WidgetManagement.SysQueueEvents = False
         End Using

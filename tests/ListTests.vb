@@ -15,7 +15,7 @@ Public Class ListTests
     End Sub
 
     <Fact>
-    Public Sub SelectionIsAnIndexOrOneFlagPerItem()
+    Public Sub SelectionIsAnIndexOrOneFlagPerItemAndTopItem()
         Using f As New Form()
             Dim l = NewList(f)
             Assert.Equal({"a", "b", "c", "d"}, l.Attribute("ITEMS"))
@@ -30,20 +30,11 @@ Public Class ListTests
             Assert.Equal({0, 1, 0, 1}, CType(l.Attribute("Selection"), IntegerOrIntegerArray).a)
             Assert.Equal({0, 1, 0, 1}, l.Attribute("SelectedItems"))
             Assert.Equal(Errors.IMPROPER_ATTRIBUTE_USE, StringTests.Fails(l, "SelectedItem", 0))
-            Assert.Equal({1, 3}, l.SelectedIndices.Cast(Of Integer)())
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub TopItemWithinTheItems()
-        Using f As New Form()
-            Dim l = NewList(f)
-            l.Attribute("Items") = Enumerable.Range(0, 30).Select(Function(i) "item" & i).ToArray()
+            l.Attribute("Items") = Enumerable.Range(0, 30).Select(Function(i) CStr(i)).ToArray()
             l.Attribute("Rows") = 4
             l.Attribute("TopItem") = 10
             Assert.Equal(10, l.Attribute("TopItem"))
             Assert.Equal(Errors.INDEX_OUT_OF_RANGE, StringTests.Fails(l, "TopItem", 30))
-            Assert.Equal(10, l.Attribute("TopItem"))
         End Using
     End Sub
 

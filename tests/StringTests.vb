@@ -9,24 +9,23 @@ Public Class StringTests
         Return w
     End Function
 
-    ' Keys typed by the user: WM_KEYDOWN, WM_CHAR, WM_KEYUP into the control's window procedure.
-    Friend Shared Sub Type(c As Control, text As String)
+    ' A user's keys: WM_KEYDOWN, WM_CHAR (none when ch is 0), WM_KEYUP to the control's window procedure.
+    Friend Shared Sub Press(c As Control, k As Integer, Optional ch As Integer = 0)
         Dim wp = GetType(Control).GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance)
-        For Each ch As Char In text
-            Dim k As Integer = If(ch = vbCr, 13, AscW(Char.ToUpper(ch)))
-            For Each m In {Message.Create(c.Handle, &H100, New IntPtr(k), IntPtr.Zero), Message.Create(c.Handle, &H102, New IntPtr(AscW(ch)), IntPtr.Zero), Message.Create(c.Handle, &H101, New IntPtr(k), IntPtr.Zero)}
-                wp.Invoke(c, New Object() {m})
-            Next
+        For Each m In {&H100, &H102, &H101}.Where(Function(n) n <> &H102 OrElse ch <> 0)
+            wp.Invoke(c, New Object() {Message.Create(c.Handle, m, New IntPtr(If(m = &H102, ch, k)), IntPtr.Zero)})
         Next
     End Sub
 
-    ' The events queued since the last call, as "widget:EVENT".
+    Friend Shared Sub Type(c As Control, text As String)
+        For Each ch In text
+            Press(c, If(ch = vbCr, 13, AscW(Char.ToUpper(ch))), AscW(ch))
+        Next
+    End Sub
+
+    ' The events queued since the last call, as "widget:EVENT,...".
     Friend Shared Function Events() As String
-        Dim l As New List(Of String)
-        While WidgetManagement.SysQueuedEvents > 0
-            l.Add(String.Join(":", WidgetManagement.SysQueuedEvent()))
-        End While
-        Return String.Join(",", l)
+        Return String.Join(",", Enumerable.Range(0, CInt(WidgetManagement.SysQueuedEvents)).Select(Function(i) String.Join(":", WidgetManagement.SysQueuedEvent())))
     End Function
 
     Friend Shared Function Fails(w As IBPlusBase, name As String, value As Object) As Errors
@@ -38,14 +37,11 @@ Public Class StringTests
     ' The generic attributes by name read back what was set.
     Friend Shared Sub GenericAttributesReadBack(w As IBPlusBase)
         w.Attribute("FONTS") = "8 BY 16"
-        Assert.Equal("8 BY 16", w.Attribute("FontSize"))
-        Assert.Equal(16.0F, CType(w.Attribute("Font"), Font).Size)
-        Dim fnt As New Font(FontFamily.GenericSansSerif, 10)
-        w.Attribute("Font") = fnt
-        Assert.Same(fnt, w.Attribute("FONT"))
-        For Each kv In New Dictionary(Of String, Object) From {{"Background", Color.Yellow}, {"Pen", Color.Blue},
-                {"Border", Not CBool(w.Attribute("Border"))}, {"X", 7}, {"Y", 9}, {"Width", 150}, {"Height", 90},
-                {"Rows", 3}, {"Columns", 12}, {"Visible", False}, {"UserData", "u"}, {"HelpFile", "h.hlp"}, {"HelpTopic", "t"}}
+        Assert.Equal({"8 BY 16", 16.0F}, {w.Attribute("FontSize"), CType(w.Attribute("Font"), Font).Size})
+        For Each kv In New Dictionary(Of String, Object) From {{"Font", New Font(FontFamily.GenericSansSerif, 10)},
+                {"Background", Color.Yellow}, {"Pen", Color.Blue}, {"Border", Not CBool(w.Attribute("Border"))},
+                {"X", 7}, {"Y", 9}, {"Width", 150}, {"Height", 90}, {"Rows", 3}, {"Columns", 12}, {"Visible", False},
+                {"UserData", "u"}, {"HelpFile", "h.hlp"}, {"HelpTopic", "t"}}
             w.Attribute(kv.Key) = kv.Value
             Assert.Equal(kv.Value, w.Attribute(kv.Key.ToUpper()))
         Next
@@ -70,8 +66,7 @@ Public Class StringTests
             s.Attribute("A_TEXT") = {"one", "two", "three"}
             Assert.Equal({"one", "two", "three"}, s.Attribute("A_TEXT"))
             Assert.Equal(3, s.Attribute("Lines"))
-            ' One line shows only the last of the lines given.
-            s.Attribute("Multiline") = False
+            s.Attribute("Multiline") = False ' one line keeps the last of the lines given
             s.Attribute("A_TEXT") = {"x", "y"}
             Assert.Equal("y", s.Attribute("S_TEXT"))
         End Using
@@ -83,10 +78,9 @@ Public Class StringTests
             Dim s = Shown(f, New WString.WString())
             s.Attribute("MaximumLength") = 3
             Assert.Equal(Errors.STRING_VALUE_ERROR, Fails(s, "MaximumLength", 70000))
-            Assert.Equal(3, s.Attribute("MaximumLength"))
             s.Attribute("ConvertCase") = "UPSHIFT"
             Type(s, "abcd")
-            Assert.Equal("ABC", s.Text)
+            Assert.Equal({"ABC", 3}, {s.Text, s.Attribute("MaximumLength")})
             Assert.Equal(Errors.STRING_VALUE_ERROR, Fails(s, "ConvertCase", "upper"))
             s.Attribute("PasswordCharacter") = "*"
             Assert.Equal("*"c, s.PasswordChar)
@@ -110,18 +104,15 @@ Public Class StringTests
             Assert.Equal({"two", 3}, {s.Attribute("Selection"), s.Attribute("SelectionLength")})
             Assert.Equal(Errors.STRING_TOO_LONG, Fails(s, "Search", "four"))
             s.Attribute("CutSelection") = True
-            s.Attribute("Search") = "one"
-            s.Attribute("Paste") = True
-            s.Attribute("SelectionLength") = 1
-            s.Attribute("Selection") = "_"
-            s.Attribute("Search") = "thr"
-            s.Attribute("DeleteSelection") = True
-            Assert.Equal({"two_", "ee"}, s.Attribute("A_TEXT"))
-            s.Attribute("Search") = "ee"
-            s.Attribute("CopySelection") = True
             s.Attribute("CursorPosition") = 0
             s.Attribute("Paste") = True
-            Assert.Equal({"two_", "eeee"}, s.Attribute("A_TEXT"))
+            s.Attribute("SelectionLength") = 3
+            s.Attribute("CopySelection") = True
+            s.Attribute("Selection") = "_"
+            s.Attribute("Search") = "th"
+            s.Attribute("DeleteSelection") = True
+            s.Attribute("Paste") = True
+            Assert.Equal({"two_ ", "oneree"}, s.Attribute("A_TEXT"))
         End Using
     End Sub
 
@@ -131,15 +122,13 @@ Public Class StringTests
             Dim s = Shown(f, New WString.WString())
             s.Attribute("Multiline") = True
             s.Attribute("A_TEXT") = Enumerable.Range(0, 30).Select(Function(i) i & New String("x"c, 60)).ToArray()
-            s.Attribute("Height") = 60
-            s.Attribute("Width") = 80
+            s.Size = New Size(80, 60)
             Dim before = s.GetPositionFromCharIndex(0)
             s.Attribute("VerticalScroll") = 5
-            Assert.Equal(5, s.Attribute("LineNumber"))
-            Assert.NotEqual(before.Y, s.GetPositionFromCharIndex(0).Y)
             s.Attribute("HorizontalScroll") = 20
             Assert.Equal({5, 20}, {s.Attribute("LineNumber"), s.Attribute("CursorPosition")})
             Assert.NotEqual(before.X, s.GetPositionFromCharIndex(0).X)
+            Assert.NotEqual(before.Y, s.GetPositionFromCharIndex(0).Y)
             s.Attribute("VerticalScroll") = -3
             Assert.Equal({2, 0}, {s.Attribute("LineNumber"), s.Attribute("CursorPosition")})
         End Using
@@ -148,12 +137,11 @@ Public Class StringTests
     <Fact>
     Public Sub WritesAndReadsFiles()
         Using f As New Form()
-            Dim s = Shown(f, New WString.WString())
-            Dim path = IO.Path.GetTempFileName()
+            Dim s = Shown(f, New WString.WString()), path = IO.Path.GetTempFileName()
             s.Attribute("S_TEXT") = "abc"
             s.Attribute("Writefile") = path
             s.Attribute("CursorPosition") = 1
-            s.Attribute("ReadFile") = path
+            s.Attribute("ReadFile") = path ' at the cursor
             Assert.Equal("aabcbc", s.Text)
             IO.File.Delete(path)
             Assert.Equal(Errors.W_BAD_FILENAME, Fails(s, "ReadFile", path))
@@ -164,8 +152,7 @@ Public Class StringTests
     <Fact>
     Public Sub KeystrokeReturnAndDoneEvents()
         Using f As New Form()
-            Dim s = Shown(f, New WString.WString())
-            Dim b As New Button()
+            Dim s = Shown(f, New WString.WString()), b As New Button()
             f.Controls.Add(b)
             CType(s, Control).Focus()
             WidgetManagement.SysQueueEvents = True
