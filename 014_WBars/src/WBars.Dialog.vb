@@ -181,7 +181,7 @@ Partial Public Class WBars
 #End Region
 
 #Region "Visible"
-    Dim m_Visible As Boolean
+    Dim m_Visible As Boolean = True
     Public Property Visible() As Boolean Implements IGenericAttributes.Visible
         Get
             ' In design mode only the stored flag is read and written. The control's own
