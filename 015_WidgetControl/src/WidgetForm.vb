@@ -147,10 +147,11 @@ Partial Public Class WidgetForm : Inherits System.Windows.Forms.Form
         If m_Resizable Then
             Win32.AppendMenu(hSysMenu, Win32.MF_OWNERDRAW Or Win32.MF_GRAYED Or Win32.MF_DISABLED, Win32.SC_SIZE, vbNullString)
             ' The border style follows Resizable. Changing it can change the outer size, which is
-            ' why the Resizable setter reapplies the requested size.
-            FormBorderStyle = Windows.Forms.FormBorderStyle.Sizable
+            ' why the Resizable setter reapplies the requested size. It is set only when it changes:
+            ' Mono drops a contained form's caption each time it is set.
+            If FormBorderStyle <> Windows.Forms.FormBorderStyle.Sizable Then FormBorderStyle = Windows.Forms.FormBorderStyle.Sizable
         Else
-            FormBorderStyle = Windows.Forms.FormBorderStyle.FixedSingle
+            If FormBorderStyle <> Windows.Forms.FormBorderStyle.FixedSingle Then FormBorderStyle = Windows.Forms.FormBorderStyle.FixedSingle
         End If
 
         If m_Minimizable Then Win32.AppendMenu(hSysMenu, Win32.MF_OWNERDRAW Or Win32.MF_GRAYED Or Win32.MF_DISABLED, Win32.SC_MINIMIZE, vbNullString)
