@@ -1,3 +1,4 @@
+Imports System.ComponentModel
 Imports System.Reflection
 
 Public Class ComboTests
@@ -58,6 +59,15 @@ Public Class ComboTests
                 draw.Invoke(c, New Object() {New DrawItemEventArgs(g, c.Font, New Rectangle(0, 0, 100, 20), 0, DrawItemState.None)})
                 Assert.Equal(Color.Yellow.ToArgb(), bmp.GetPixel(90, 2).ToArgb())
             End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PropertyGridShowsAndTakesPenNumbers()
+        Using f As New Form()
+            Dim c = NewCombo(f), pen = TypeDescriptor.GetProperties(c)("ListPen")
+            pen.SetValue(c, pen.Converter.ConvertFromString("2"))
+            Assert.Equal({Color.FromArgb(255, 0, 0), "2"}, {c.ListPen, pen.Converter.ConvertToString(Color.Red)})
         End Using
     End Sub
 

@@ -216,7 +216,7 @@ Public Class ColorNameTypeConverter
             ' Colours that are not known colours, and all other conversions, go to the base
             ' converter.
             If col.IsKnownColor = True Then
-                Return WidgetSharedLibrary.ScreenBuilderGetPen(col)
+                Return WidgetSharedLibrary.ScreenBuilderGetPen(col).ToString(culture)
             End If
         End If
         Return MyBase.ConvertTo(context, culture, value, destinationType)
