@@ -14,6 +14,8 @@ Module HostExample
     End Function
 
     Sub Main()
+        ' "HostExample dialogs" does the part for the dialog statements instead.
+        If Array.IndexOf(Environment.GetCommandLineArgs(), "dialogs") > 0 Then Dialogs.Run() : Return
         sys = New WSystemWidget.WSystemWidget()
         sys.AddToParent(New Object())   ' the interpreter passes its own host object
 
