@@ -62,9 +62,11 @@ Public Class CommonDialogsTests
         body.Attribute("Justification") = DialogJustification.Left
         body.Attribute("Width") = 300
         body.Attribute("Height") = 260
-        Dim size As Size
+        Dim size As Size, promptCentre As Integer
         Dim pressed = Run(dlg, body, Sub()
                                          size = dlg.Size
+                                         Dim prompt = Find(Of Label)(dlg, "Pick")
+                                         promptCentre = prompt.Left + prompt.Width \ 2 - dlg.ClientSize.Width \ 2
                                          Dim lb = Find(Of ListBox)(dlg)
                                          lb.SetSelected(0, True)
                                          lb.SetSelected(2, True)
@@ -73,8 +75,8 @@ Public Class CommonDialogsTests
         Assert.Equal(1, pressed)
         Assert.Equal({1, 0, 1}, body.Attribute("SELECTEDITEMS"))
         Assert.Equal(New Size(300, 260), size)
-        Assert.Equal(2, body.Attribute("DefaultButton"))
-        Assert.Equal(DialogJustification.Left, body.Attribute("Justification"))
+        Assert.Equal("Help", CType(dlg.AcceptButton, Button).Text)
+        Assert.True(promptCentre < -20)
     End Sub
 
     <Fact>
