@@ -3,7 +3,7 @@
 # under Mono in a virtual X display. The last line is "N passed, N failed".
 set -euo pipefail
 cd "$(dirname "$0")"
-dotnet build ScreenBuilder.sln -nologo -v q
+dotnet build ScreenBuilder.sln -nologo -v q -clp:ErrorsOnly
 runner="$(find "${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48" -name xunit.console.exe | head -n 1)"
 log="$(mktemp)"
 set +e
