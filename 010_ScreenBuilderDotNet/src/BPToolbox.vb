@@ -288,6 +288,8 @@ SkipNoPush:
             If bbmpAttrib Is Nothing = False Then
                 tb.Bitmap = CType(bbmpAttrib.GetImage(item.Type), Bitmap)
             End If
+            ' A type with no toolbox bitmap (Mono finds none) gets a blank one.
+            If tb.Bitmap Is Nothing Then tb.Bitmap = New Bitmap(16, 16)
 
             itm = New ListViewItem(tb.DisplayName)
             ' Images are keyed by display name, and ImageKey uses the same key, so each row finds
@@ -305,7 +307,8 @@ SkipNoPush:
         ' The outer Catches cover failures to read the startup folder. The inner Catch skips any
         ' file that fails to load or to list its types.
         Try
-            Dim dir As New DirectoryInfo(System.Windows.Forms.Application.StartupPath)
+            ' The folder Assembly.Load probes below (the exe's folder when the program runs).
+            Dim dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
             Dim tempName As String = String.Empty
             Dim tempAssembly As Assembly
             For Each fi As FileInfo In dir.GetFiles("*.widget.dll")

@@ -97,7 +97,9 @@ Public Class HostSurface
     End Sub
     Private Sub InitServices()
         AddService(GetType(INameCreationService), New BPNameCreationService)
-        AddService(GetType(IMenuCommandService), New MenuCommandService(Me))
+        AddService(GetType(ITypeDescriptorFilterService), New ControlsPropertyFilter(CType(GetService(GetType(ITypeDescriptorFilterService)), ITypeDescriptorFilterService)))
+        ' Given the container, not the surface: on Mono the surface's Dispose otherwise throws.
+        AddService(GetType(IMenuCommandService), New MenuCommandService(ServiceContainer))
         AddService(GetType(IDesignerSerializationService), New DesignerSerializationService(ServiceContainer))
 
         AddService(GetType(ComponentSerializationService), _

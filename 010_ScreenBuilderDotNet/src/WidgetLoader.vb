@@ -610,9 +610,10 @@ Public Class WidgetLoader
         Dim success As Boolean = True
         Dim formName As String
 
-        ' With no file name, a blank form is created instead of reading a file.
+        ' The root design form is made first; with a file name, the file's widgets are then read
+        ' onto it.
+        surface.DesignForm = CType(host.CreateComponent(GetType(Form), "BPBaseDesignForm"), Form)
         If String.IsNullOrEmpty(fileName) Then
-            host.CreateComponent(GetType(Form), "BPBaseDesignForm")
             formName = "BaseForm"
         Else
             formName = ReadFile(fileName, err, Nothing)

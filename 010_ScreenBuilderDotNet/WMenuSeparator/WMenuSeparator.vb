@@ -1,0 +1,75 @@
+''' <summary>
+''' The MENU SEPARATOR widget: a line between the items of a PULLDOWN MENU.
+''' </summary>
+Public Class WMenuSeparator
+    Inherits ToolStripSeparator
+    Implements IWidget
+
+    Shared ReadOnly Property WidgetName() As String
+        Get
+            Return "MENU SEPARATOR"
+        End Get
+    End Property
+
+    Private m_ID As Short = 0
+    Private m_SysID As Short = 0
+
+    Public Property ID() As Short Implements IWidget.ID
+        Get
+            Return m_ID
+        End Get
+        Set(ByVal Value As Short)
+            m_ID = Value
+        End Set
+    End Property
+
+    Public Property SysID() As Short Implements IWidget.SysID
+        Get
+            Return m_SysID
+        End Get
+        Set(ByVal Value As Short)
+            m_SysID = Value
+        End Set
+    End Property
+
+    Public Property Attribute(ByVal name As String) As Object Implements IWidget.Attribute
+        Get
+            Return WidgetSharedLibrary.Attribute(Me, name)
+        End Get
+        Set(ByVal value As Object)
+            WidgetSharedLibrary.Attribute(Me, name) = value
+        End Set
+    End Property
+
+    Public ReadOnly Property AttributeType(ByVal name As String) As System.Type Implements IWidget.AttributeType
+        Get
+            Return WidgetSharedLibrary.AttributeType(Me, name)
+        End Get
+    End Property
+
+    Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements IWidget.HasAttribute
+        Get
+            Return WidgetSharedLibrary.HasAttribute(Me, name)
+        End Get
+    End Property
+
+    Public ReadOnly Property PropertyNames() As String() Implements IWidget.PropertyNames
+        Get
+            Return New String() {}
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The item goes in the drop-down of its parent, a PULLDOWN MENU.
+    ''' </summary>
+    Public Function AddToParent(ByVal parent As Object) As Errors Implements IWidget.AddToParent
+        Dim menu As ToolStripMenuItem = TryCast(parent, ToolStripMenuItem)
+        If menu Is Nothing Then Return Errors.ERR_BPLUS_BADPARENT
+        menu.DropDownItems.Add(Me)
+        Return Errors.ERR_NO_ERROR
+    End Function
+
+    Public Sub Initialize() Implements IWidget.Initialize
+    End Sub
+
+End Class
