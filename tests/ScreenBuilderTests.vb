@@ -31,6 +31,48 @@ Public Class ScreenBuilderTests
     Private Shared Function Designer(m As MainForm) As DesignerForm
         Return F(m, "m_designerForm")
     End Function
+    Private Shared Function Widgets(m As MainForm) As List(Of IWidget)
+        Return Designer(m).Loader.GetWidgets()
+    End Function
+    ' Double-clicks the toolbox item of a widget type, with the given selection on the surface.
+    Private Shared Function Place(m As MainForm, widgetName As String, Optional selected As Object = Nothing) As Object
+        Dim s = Designer(m).Surface
+        s.CurrentlySelectedObject = If(selected, s.DesignForm)
+        Dim lv = Toolbox(m)
+        lv.SelectedItems.Clear()
+        lv.Items.Cast(Of ListViewItem).First(Function(i) i.Text = widgetName).Selected = True
+        Run(lv, "OnDoubleClick", EventArgs.Empty)
+        Return s.CurrentlySelectedObject
+    End Function
+    ' Answers the next modal box (message box, about box) with the result; gives its title.
+    Private Shared Function Answer(result As DialogResult) As Func(Of String)
+        Dim title As String = Nothing
+        Dim t As New Timer With {.Interval = 50}
+        AddHandler t.Tick, Sub()
+                               For Each f As Form In Application.OpenForms
+                                   If f.Modal Then
+                                       t.Stop()
+                                       title = f.Text
+                                       f.DialogResult = result
+                                       Exit For
+                                   End If
+                               Next
+                           End Sub
+        t.Start()
+        Return Function() title
+    End Function
+    Private Shared Sub Open(m As MainForm, file As String)
+        Run(m, "CreateNewForm", file)
+        m.ProjectModified = False
+    End Sub
+    ' A panel's window holding a button, a string and a list.
+    Private Shared Function PanelDesign(m As MainForm) As Object
+        Dim win = Place(m, "Panel")
+        For Each w In {"PushButton", "String", "LIST"}
+            Place(m, w, win)
+        Next
+        Return win
+    End Function
 
     <Fact>
     Public Sub StartsWithToolboxAndBlankDesignForm()
@@ -46,5 +88,119 @@ Public Class ScreenBuilderTests
         Assert.Empty(d.Loader.GetWidgets())
         Assert.Empty(d.Surface.DesignForm.Controls)
         Assert.Equal("Screen Builder - ", m.Text)
+    End Sub
+
+    <Fact>
+    Public Sub PlacesWidgetsInOwnWindowOrSelectedPanel()
+        Dim m = Main()
+        Dim win As Control = PanelDesign(m)
+        Dim panel = win.Controls.Cast(Of Control).Single()
+        Assert.IsType(Of WidgetControl.ContainedForm)(win)
+        Assert.Equal("Panel1", WidgetSharedLibrary.Attribute(panel, "TITLE"))
+        Assert.Equal(3, panel.Controls.Count)
+        Assert.Same(panel.Controls(2), F(m, "PropertyGrid1").SelectedObject)
+        ' Enter on an item with nothing selected: the widget in its own window.
+        Designer(m).Surface.CurrentlySelectedObject = Designer(m).Surface.DesignForm
+        Dim lv = Toolbox(m)
+        lv.Items.Cast(Of ListViewItem).First(Function(i) i.Text = "String").Selected = True
+        Run(F(m, "BpToolbox1"), "m_ListView_KeyDown", lv, New KeyEventArgs(Keys.Enter))
+        Assert.Equal(2, Designer(m).Surface.DesignForm.Controls.Count)
+        Assert.True(m.ProjectModified)
+    End Sub
+
+    <Fact>
+    Public Sub SavesAndReopensUnchanged()
+        Dim m = Main()
+        PanelDesign(m)
+        Dim ws = Widgets(m)
+        WidgetSharedLibrary.Attribute(ws(0), "TITLE") = "My Panel"
+        WidgetSharedLibrary.Attribute(ws(2), "VALUE") = New StringOrStringArray("hello world")
+        WidgetSharedLibrary.Attribute(ws(3), "ITEMS") = New String() {"one", "two", "three"}
+        Dim file1 = IO.Path.GetTempFileName(), file2 = IO.Path.GetTempFileName()
+        Designer(m).Surface.ProjectFileName = file1
+        Run(m, "SaveToolStripButton_Click", m, EventArgs.Empty)
+        Assert.False(m.ProjectModified)
+        Assert.False(CType(F(m, "SaveToolStripButton"), ToolStripItem).Enabled)
+        ' Open: what the Open button does with the file its dialog gives; then select the panel
+        ' and save again.
+        Open(m, file1)
+        Assert.Equal("Screen Builder - " & file1, m.Text)
+        ws = Widgets(m)
+        Assert.Equal({"Panel1", "PushButton1", "String1", "LIST1"}, ws.Select(Function(w) WidgetSharedLibrary.Attribute(w, "NAME")))
+        Assert.All(ws.Skip(1), Sub(w) Assert.Same(ws(0), CType(w, Control).Parent))
+        Designer(m).Surface.CurrentlySelectedObject = ws(0)
+        Assert.Equal("My Panel", WidgetSharedLibrary.Attribute(ws(0), "TITLE"))
+        Assert.Equal({"one", "two", "three"}, WidgetSharedLibrary.Attribute(ws(3), "ITEMS"))
+        Designer(m).Loader.Polute()
+        Run(m, "SaveToolStripButton_Click", m, EventArgs.Empty)
+        Designer(m).Surface.ProjectFileName = file2
+        Run(m, "SaveToolStripButton_Click", m, EventArgs.Empty)
+        Open(m, file2)
+        Designer(m).Surface.ProjectFileName = file1
+        Run(m, "SaveToolStripButton_Click", m, EventArgs.Empty)
+        Assert.Equal(IO.File.ReadAllText(file2), IO.File.ReadAllText(file1))
+        Assert.Contains("WIDGET 4:LIST 5:LIST1 0 ", IO.File.ReadAllText(file1))
+    End Sub
+
+    <Fact>
+    Public Sub UnsavedChangesAskBeforeNewAndExit()
+        Dim m = Main()
+        Place(m, "Panel")
+        Dim asked = Answer(DialogResult.Cancel)
+        Run(m, "NewToolStripMenuItem_Click", m, EventArgs.Empty)
+        Assert.Equal("BPlus Screen Builder", asked())
+        Assert.Single(Widgets(m))
+        Assert.True(m.ProjectModified)
+        Answer(DialogResult.Cancel)
+        Run(m, "ExitToolStripMenuItem_Click", m, EventArgs.Empty)
+        Assert.False(m.IsDisposed)
+        Answer(DialogResult.No)
+        Run(m, "NewToolStripMenuItem_Click", m, EventArgs.Empty)
+        Assert.Empty(Widgets(m))
+        Assert.False(m.ProjectModified)
+    End Sub
+
+    <Fact>
+    Public Sub EditCommands()
+        Dim m = Main()
+        Dim win = PanelDesign(m)
+        Dim s = Designer(m).Surface
+        Dim button = Widgets(m)(1)
+        s.CurrentlySelectedObject = button
+        m.PerformAction("Copy")
+        m.PerformAction("Paste")
+        Assert.Equal(5, Widgets(m).Count)
+        s.CurrentlySelectedObject = button
+        Run(m, "DeleteButton_Click", m, EventArgs.Empty)
+        Assert.Equal(4, Widgets(m).Count)
+        Run(m, "UndoToolStripMenuItem_Click", m, EventArgs.Empty)
+        Assert.Equal(5, Widgets(m).Count)
+        Run(m, "RedoToolStripMenuItem_Click", m, EventArgs.Empty)
+        Assert.Equal(4, Widgets(m).Count)
+        s.CurrentlySelectedObject = Widgets(m)(2)
+        CType(F(m, "Delete"), ToolStripItem).PerformClick()
+        Assert.Equal(3, Widgets(m).Count)
+        m.PerformAction("SelectAll")
+        Assert.True(CType(s.GetService(GetType(System.ComponentModel.Design.ISelectionService)), System.ComponentModel.Design.ISelectionService).SelectionCount > 3)
+    End Sub
+
+    <Fact>
+    Public Sub LayoutToolbarOnSelectedWidgets()
+        Dim m = Main()
+        PanelDesign(m)
+        Dim ws = Widgets(m).Skip(1).Cast(Of Control).ToArray()
+        ws(0).Location = New Point(10, 10) : ws(1).Location = New Point(40, 30) : ws(2).Location = New Point(100, 60)
+        Dim sel = CType(Designer(m).Surface.GetService(GetType(System.ComponentModel.Design.ISelectionService)), System.ComponentModel.Design.ISelectionService)
+        sel.SetSelectedComponents(ws)
+        sel.SetSelectedComponents({ws(0)}, System.ComponentModel.Design.SelectionTypes.Primary)
+        For Each b In {"AlignLeft", "AlignTop", "MakeSameWidth"}
+            CType(F(m, b), ToolStripItem).PerformClick()
+        Next
+        Assert.All(ws, Sub(c) Assert.Equal(New Point(10, 10), c.Location))
+        Assert.All(ws, Sub(c) Assert.Equal(ws(0).Width, c.Width))
+        CType(F(m, "IncreaseVerticalSpacing"), ToolStripItem).PerformClick()
+        Assert.Equal({10, 18, 26}, ws.Select(Function(c) c.Top).OrderBy(Function(v) v))
+        CType(F(m, "SendToBackButton"), ToolStripItem).PerformClick()
+        Assert.True(m.ProjectModified)
     End Sub
 End Class

@@ -100,7 +100,9 @@ Public Class HostSurface
         AddService(GetType(ITypeDescriptorFilterService), New ControlsPropertyFilter(CType(GetService(GetType(ITypeDescriptorFilterService)), ITypeDescriptorFilterService)))
         ' Given the container, not the surface: on Mono the surface's Dispose otherwise throws.
         AddService(GetType(IMenuCommandService), New MenuCommandService(ServiceContainer))
+        LayoutCommands.AddTo(CType(GetService(GetType(IMenuCommandService)), IMenuCommandService), ServiceContainer)
         AddService(GetType(IDesignerSerializationService), New DesignerSerializationService(ServiceContainer))
+        AddService(GetType(ITypeResolutionService), New TypeResolutionService)
 
         AddService(GetType(ComponentSerializationService), _
            New CodeDomComponentSerializationService(ServiceContainer))
@@ -365,8 +367,8 @@ Public Class HostSurface
 
         If Not cont Is Nothing Then
             ' A direct child of the design form is a wrapper window. Throwing here, before removal
-            ' happens, blocks it unless UserIntendedDeletion is set.
-            If cont IsNot m_DesignForm AndAlso cont.Parent Is m_DesignForm AndAlso Not UserIntendedDeletion Then
+            ' happens, blocks it unless UserIntendedDeletion is set or Undo and Redo remove it.
+            If cont IsNot m_DesignForm AndAlso cont.Parent Is m_DesignForm AndAlso Not UserIntendedDeletion AndAlso Not m_undoEngine.UndoInProgress Then
                 Throw New Exception
             End If
         End If
@@ -431,6 +433,8 @@ Public Class HostSurface
                         ' wrapper becomes the selection.
                         cont.Parent = designForm
                         cont.Dock = DockStyle.Fill
+                        ' The new window is titled with its widget's name.
+                        designForm.Title = cont.Site.Name
 
                         CurrentlySelectedObject = cont.Parent
                     End If
@@ -474,6 +478,15 @@ Public Class HostSurface
                         Next
                     End If
                 End If
+            End If
+
+            ' Mono reports a control added to a window as a change of the control's Parent instead:
+            ' there too, a control added to a panel's window goes into the panel.
+            Dim pcf = TryCast(cont.Parent, ContainedForm)
+            If Not e.Member Is Nothing AndAlso e.Member.Name = "Parent" AndAlso Not pcf Is Nothing AndAlso pcf.Controls.Count > 1 AndAlso TypeOf pcf.Controls(0) Is WPanel.WPanel Then
+                Dim pos = cont.Location
+                cont.Parent = pcf.Controls(0)
+                cont.Location = pos
             End If
 
             If Not PropGrid.SelectedObject Is Nothing Then

@@ -212,14 +212,13 @@ Public Class MainForm
 
 
     Private Sub SaveAsToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SaveAsToolStripMenuItem.Click
-        m_designerForm.Loader.SaveAs()
-        ProjectModified = False
+        ' A cancelled file name dialog keeps the changes marked unsaved.
+        If m_designerForm.Loader.SaveAs() Then ProjectModified = False
         UpdateTitle()
     End Sub
 
     Private Sub SaveToolStripButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SaveToolStripButton.Click, SaveToolStripMenuItem.Click
-        m_designerForm.Loader.Save()
-        ProjectModified = False
+        If m_designerForm.Loader.Save() Then ProjectModified = False
 
     End Sub
 
@@ -245,7 +244,7 @@ Public Class MainForm
         NewToolStripMenuItem_Click(Me, EventArgs.Empty)
     End Sub
 
-    Private Sub DeleteButton_Click(sender As System.Object, e As System.EventArgs) Handles DeleteButton.Click
+    Private Sub DeleteButton_Click(sender As System.Object, e As System.EventArgs) Handles DeleteButton.Click, Delete.Click
         PerformAction("Delete")
     End Sub
 
@@ -262,7 +261,7 @@ Public Class MainForm
     End Sub
 
     Private Sub AlignCenter_Click(Sender As Object, e As EventArgs) Handles AlignCenter.Click
-        PerformAction("Middles")
+        PerformAction("Centers")
 
     End Sub
 
@@ -280,7 +279,7 @@ Public Class MainForm
 
     Private Sub AlignMiddle_Click(Sender As Object, e As EventArgs) Handles AlignMiddle.Click
 
-        PerformAction("Centers")
+        PerformAction("Middles")
 
     End Sub
 
@@ -606,7 +605,6 @@ Public Class MainForm
 
         ElseIf Not PropertyGrid1.SelectedObject Is Nothing AndAlso PropertyGrid1.SelectedObject.GetType() Is GetType(WPanel.WPanel) Then
             Dim wp = CType(PropertyGrid1.SelectedObject, WPanel.WPanel)
-            wp.Title = wp.Name()
             DisableCutCopyPaste(false)
             SetSelectedObjectInWidgetCombo(wp)
 
@@ -816,7 +814,8 @@ Public Class MainForm
             ' Yes saves and clears the flag, and No clears it without saving. Cancel leaves the
             ' flag set so the caller can abort.
             if response = DialogResult.Yes Then
-                    m_designerForm.Loader.Save()
+                    ' A cancelled file name dialog counts as Cancel.
+                    If Not m_designerForm.Loader.Save() Then Return DialogResult.Cancel
                     ProjectModified = false
             Elseif response = DialogResult.No Then
                         ProjectModified = false

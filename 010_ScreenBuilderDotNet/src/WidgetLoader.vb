@@ -45,6 +45,8 @@ Public Class WidgetLoader
             Throw New ArgumentNullException("fileName")
         End If
         Me.fileName = fileName
+        ' Save writes to the surface's ProjectFileName, so the opened file is that name too.
+        surface.ProjectFileName = fileName
         m_types = widgetTypes
     End Sub
 
@@ -52,11 +54,12 @@ Public Class WidgetLoader
     ''' Save the current model to the project file,
     ''' asking for a file name when none is set yet.
     ''' </summary>
-    ''' <remarks>The model is not saved when it is not dirty.</remarks>
-    Public Sub Save()
+    ''' <remarks>The model is not saved when it is not dirty. Returns False when the file name
+    ''' dialog is cancelled.</remarks>
+    Public Function Save() As Boolean
         ' Nothing is written unless the loader is dirty. PerformLoad and Polute set dirty.
         If Not dirty Then
-            Return
+            Return True
         End If
         Dim designerHost As IDesignerHost = CType(host.GetService(GetType(IDesignerHost)), IDesignerHost)
         root = designerHost.RootComponent
@@ -114,6 +117,8 @@ Public Class WidgetLoader
                     writer.Write(currentFile)
                     writer.Close()
                 End Using
+            Else
+                Return False
             End If
 
         Else
@@ -122,11 +127,12 @@ Public Class WidgetLoader
                 writer.Close()
             End Using
         End If
-    End Sub
+        Return True
+    End Function
 
-    Public Sub SaveAs()
+    Public Function SaveAs() As Boolean
         If Not dirty Then
-            Return
+            Return True
         End If
         Dim designerHost As IDesignerHost = CType(host.GetService(GetType(IDesignerHost)), IDesignerHost)
         root = designerHost.RootComponent
@@ -172,9 +178,10 @@ Public Class WidgetLoader
                 writer.Write(currentFile)
                 writer.Close()
             End Using
+            Return True
         End If
-
-    End Sub
+        Return False
+    End Function
     Public Function GetWidgets() As List(Of WidgetControl.IWidget)
         Dim designerHost As IDesignerHost = CType(host.GetService(GetType(IDesignerHost)), IDesignerHost)
         root = designerHost.RootComponent
@@ -429,7 +436,8 @@ Public Class WidgetLoader
                         builder.AppendLine(v1.ToString())
 
                     ElseIf type Is GetType(Complex_Number) Then
-
+                        ' Written as "r i", the two numbers the reader splits on the space.
+                        builder.AppendLine(v1.ToString())
                     ElseIf type Is GetType(Integer()) Then
                         Dim iarray As Integer() = DirectCast(v1, Integer())
                         If iarray.Length = 0 Then
@@ -972,10 +980,10 @@ Public Class WidgetLoader
         If Not String.IsNullOrEmpty(attr) AndAlso Not String.IsNullOrEmpty(PropertyName) Then
 
             Dim pinfo As Object = WidgetSharedLibrary.Attribute(widget, attr)
-            ' The conversion follows the type of the property's current value. A property that
-            ' is currently Nothing is skipped.
-            If pinfo IsNot Nothing Then
-                Dim propType As System.Type = pinfo.GetType
+            ' The conversion follows the type of the property's current value, or its declared
+            ' type while the value is Nothing.
+            If pinfo IsNot Nothing OrElse WidgetSharedLibrary.HasAttribute(widget, attr) Then
+                Dim propType As System.Type = If(pinfo IsNot Nothing, pinfo.GetType, WidgetSharedLibrary.AttributeType(widget, attr))
                 If propType.BaseType Is GetType(System.Enum) Then
                     WidgetSharedLibrary.Attribute(widget, attr) = Int32.Parse(value)
                 ElseIf propType Is GetType(Boolean) Then
