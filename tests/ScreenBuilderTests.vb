@@ -203,4 +203,26 @@ Public Class ScreenBuilderTests
         CType(F(m, "SendToBackButton"), ToolStripItem).PerformClick()
         Assert.True(m.ProjectModified)
     End Sub
+
+    <Fact>
+    Public Sub PullDownMenusOnAPanelSaveAndLoad()
+        Dim m = Main()
+        Dim win As Control = Place(m, "Panel")
+        Dim menu As ToolStripMenuItem = Place(m, "PULLDOWN MENU", win)
+        Assert.Same(win.Controls(0), menu.Owner.Parent)
+        For Each w In {"MENU BUTTON", "MENU TOGGLE", "MENU SEPARATOR"}
+            Place(m, w, menu)
+        Next
+        Dim names = Function() Widgets(m).Select(Function(w) WidgetSharedLibrary.Attribute(w, "NAME"))
+        Dim expected = {"Panel1", "PullDownMenu1", "MENU BUTTON1", "MENU TOGGLE1", "MENU SEPARATOR1"}
+        Assert.Equal(expected, names())
+        Dim file = IO.Path.GetTempFileName()
+        Designer(m).Surface.ProjectFileName = file
+        Run(m, "SaveToolStripButton_Click", m, EventArgs.Empty)
+        Open(m, file)
+        Assert.Equal(expected, names())
+        menu = Widgets(m)(1)
+        Assert.Equal({"MENU BUTTON1", "MENU TOGGLE1", "MENU SEPARATOR1"}, menu.DropDownItems.Cast(Of ToolStripItem).Select(Function(i) i.Text))
+        Assert.IsType(Of CustomMenuStrip)(CType(Widgets(m)(0), Control).Controls(0))
+    End Sub
 End Class

@@ -64,7 +64,8 @@ Public Class WMenuButton
     ''' </summary>
     Public Property Label() As String
         Get
-            Return Text
+            ' Mono leaves a new item's Text Nothing; the label is empty then.
+            Return If(Text, String.Empty)
         End Get
         Set(ByVal value As String)
             Text = value

@@ -623,6 +623,10 @@ Public Class ChildMenuToolboxItem
         ' DirectCast throws unless ItemType derives from ToolStripItem. The component is created
         ' before the selection is checked.
         Dim m As ToolStripItem = DirectCast(host.CreateComponent(ItemType), ToolStripItem)
+        ' Mono's designer leaves a new item's Name and Text empty, where .NET's gives both the
+        ' name it is created with.
+        m.Name = m.Site.Name
+        m.Text = m.Name
         Dim selection As ISelectionService = DirectCast(host.GetService(GetType(ISelectionService)), ISelectionService)
         If Not selection Is Nothing Then
             If Not m Is Nothing Then

@@ -43,6 +43,7 @@ Public Class DesignerForm
     Private Sub LoadSurface(ByVal loader As WidgetLoader)
         m_loader = loader
         m_surface.BeginLoad(loader)
+        MenuItemSelection.Allow(CType(m_surface.GetService(GetType(System.ComponentModel.Design.ISelectionService)), System.ComponentModel.Design.ISelectionService))
         m_surface.UndoEngineInstance.Enabled = True
         Dim view As Control = CType(m_surface.View, Control)
         view.Dock = DockStyle.Fill
