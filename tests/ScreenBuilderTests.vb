@@ -205,6 +205,61 @@ Public Class ScreenBuilderTests
     End Sub
 
     <Fact>
+    Public Sub PropertyGridAndWidgetCombo()
+        Dim m = Main()
+        Dim win As Control = Place(m, "Panel")
+        Dim button = Place(m, "PushButton", win)
+        Dim grid As PropertyGrid = F(m, "PropertyGrid1")
+        Dim combo As ComboBox = F(m, "m_currentWidgetCombo")
+        Assert.Same(button, grid.SelectedObject)
+        Assert.Equal("PushButton1", combo.Text)
+        m.ProjectModified = False
+        ' An edit in the grid: the value set through its property, the grid's event raised.
+        Dim edit = Sub(label As String, value As Object)
+                       Dim root = grid.SelectedGridItem
+                       While root.Parent IsNot Nothing : root = root.Parent : End While
+                       Dim item = root.GridItems.Cast(Of GridItem).First(Function(i) i.Label = label)
+                       Dim old = item.Value
+                       item.PropertyDescriptor.SetValue(button, value)
+                       Run(grid, "OnPropertyValueChanged", New PropertyValueChangedEventArgs(item, old))
+                   End Sub
+        edit("Label", "OK")
+        Assert.Equal("OK", WidgetSharedLibrary.Attribute(button, "LABEL"))
+        Assert.True(m.ProjectModified)
+        edit("Name", "OkButton")
+        Assert.Equal({"Panel1", "OkButton"}, combo.Items.Cast(Of Object).Select(Function(i) i.ToString()))
+        Assert.Equal("OkButton", combo.Text)
+        combo.SelectedIndex = 0
+        Assert.Same(win.Controls(0), grid.SelectedObject)
+        Assert.Same(win, Designer(m).Surface.CurrentlySelectedObject)
+    End Sub
+
+    <Fact>
+    Public Sub ViewPanesAndHelpAbout()
+        Dim m = Main()
+        Dim toolbox As Control = F(m, "m_DockableToolboxContainer"), props As Control = F(m, "m_DockablePropertyContainer")
+        Dim toolboxItem As ToolStripMenuItem = F(m, "ToolboxToolStripMenuItem"), propsItem As ToolStripMenuItem = F(m, "PropertiesWindowToolStripMenuItem")
+        toolboxItem.PerformClick()
+        Assert.False(toolbox.Visible)
+        Assert.False(toolboxItem.Checked)
+        toolboxItem.PerformClick()
+        Assert.True(toolbox.Visible)
+        ' The close button on the pane's bar.
+        CType(F(m, "ToolStripButton1"), ToolStripItem).PerformClick()
+        Assert.False(props.Visible)
+        Assert.False(propsItem.Checked)
+        propsItem.PerformClick()
+        Assert.True(props.Visible)
+        Dim shown = Answer(DialogResult.OK)
+        CType(F(m, "AboutToolStripMenuItem"), ToolStripItem).PerformClick()
+        Assert.Equal("About Screen Builder", shown())
+        ' Help: Help.ShowHelp with the help file next to the exe, which does nothing on Mono.
+        For Each h In {"HelpToolStripButton_Click", "ContentsToolStripMenuItem_Click", "IndexToolStripMenuItem_Click", "SearchToolStripMenuItem_Click"}
+            Run(m, h, m, EventArgs.Empty)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub PullDownMenusOnAPanelSaveAndLoad()
         Dim m = Main()
         Dim win As Control = Place(m, "Panel")
