@@ -106,6 +106,14 @@ Public Class ScreenBuilderTests
         Run(F(m, "BpToolbox1"), "m_ListView_KeyDown", lv, New KeyEventArgs(Keys.Enter))
         Assert.Equal(2, Designer(m).Surface.DesignForm.Controls.Count)
         Assert.True(m.ProjectModified)
+        ' Dragged from the toolbox and dropped at a point of the design form.
+        Dim form = Designer(m).Surface.DesignForm
+        Designer(m).Surface.CurrentlySelectedObject = form
+        Dim p = form.PointToScreen(New Point(150, 100))
+        Dim data As New DataObject(lv.Items.Cast(Of ListViewItem).First(Function(i) i.Text = "LIST").Tag)
+        Run(form, "OnDragDrop", New DragEventArgs(data, 0, p.X, p.Y, DragDropEffects.Copy, DragDropEffects.Copy))
+        Assert.Equal(3, form.Controls.Count)
+        Assert.Equal(New Point(150, 100), CType(Designer(m).Surface.CurrentlySelectedObject, Control).Location)
     End Sub
 
     <Fact>

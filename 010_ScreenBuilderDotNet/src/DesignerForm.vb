@@ -44,6 +44,7 @@ Public Class DesignerForm
         m_loader = loader
         m_surface.BeginLoad(loader)
         MenuItemSelection.Allow(CType(m_surface.GetService(GetType(System.ComponentModel.Design.ISelectionService)), System.ComponentModel.Design.ISelectionService))
+        ToolboxDrop.Accept(m_surface)
         m_surface.UndoEngineInstance.Enabled = True
         Dim view As Control = CType(m_surface.View, Control)
         view.Dock = DockStyle.Fill
