@@ -294,5 +294,12 @@ Public Class ScreenBuilderTests
         menu = Widgets(m)(1)
         Assert.Equal({"MENU BUTTON1", "MENU TOGGLE1", "MENU SEPARATOR1"}, menu.DropDownItems.Cast(Of ToolStripItem).Select(Function(i) i.Text))
         Assert.IsType(Of CustomMenuStrip)(CType(Widgets(m)(0), Control).Controls(0))
+        ' The SYSTEM widget loads the same file at run time.
+        Dim sys As New WSystemWidget.WSystemWidget()
+        sys.AddToParent(New Object())
+        WidgetManagement.Report_Error(Errors.ERR_NO_ERROR)
+        CType(sys, IBPlusBase).Attribute("*LOAD") = file
+        Assert.Equal(Errors.ERR_NO_ERROR, WidgetManagement.GetLastError())
+        Assert.Equal(5, sys.Widgets)
     End Sub
 End Class
