@@ -4,6 +4,7 @@ Imports ScreenBuilderDotNet
 ' The Screen Builder driven as a user drives it: its default MainForm (the one its classes reach
 ' by name), the handlers its clicks reach, its toolbox, design surface and loader.
 Public Class ScreenBuilderTests
+    Implements IClassFixture(Of ScreenBuilderTests.Closer)
     Private Const All = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance
     ' A member of the program's classes, Friend or Private, by name.
     Private Shared Function F(o As Object, name As String) As Object
@@ -25,6 +26,14 @@ Public Class ScreenBuilderTests
         m.DoNew()
         Return m
     End Function
+    ' Closes the window after the tests: Mono unloads a design surface left open from the
+    ' finalizer thread, which hangs the end of the test run.
+    Public Class Closer
+        Implements IDisposable
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Main().Dispose()
+        End Sub
+    End Class
     Private Shared Function Toolbox(m As MainForm) As ListView
         Return F(F(m, "BpToolbox1"), "m_listView")
     End Function
