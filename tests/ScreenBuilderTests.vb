@@ -148,6 +148,7 @@ Public Class ScreenBuilderTests
         Designer(m).Surface.CurrentlySelectedObject = ws(0)
         Assert.Equal("My Panel", WidgetSharedLibrary.Attribute(ws(0), "TITLE"))
         Assert.Equal({"one", "two", "three"}, WidgetSharedLibrary.Attribute(ws(3), "ITEMS"))
+        Assert.Equal("hello world", CType(WidgetSharedLibrary.Attribute(ws(2), "VALUE"), StringOrStringArray).s)
         Designer(m).Loader.Polute()
         Run(m, "SaveToolStripButton_Click", m, EventArgs.Empty)
         Designer(m).Surface.ProjectFileName = file2
