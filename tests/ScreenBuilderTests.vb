@@ -53,8 +53,9 @@ Public Class ScreenBuilderTests
         Run(lv, "OnDoubleClick", EventArgs.Empty)
         Return s.CurrentlySelectedObject
     End Function
-    ' Answers the next modal box (message box, about box) with the result; gives its title.
-    Private Shared Function Answer(result As DialogResult) As Func(Of String)
+    ' Answers the next modal box (message box, about box) with the result, or a file dialog
+    ' with the file name typed in; gives its title.
+    Private Shared Function Answer(result As DialogResult, Optional fileName As String = Nothing) As Func(Of String)
         Dim title As String = Nothing
         Dim t As New Timer With {.Interval = 50}
         AddHandler t.Tick, Sub()
@@ -62,7 +63,12 @@ Public Class ScreenBuilderTests
                                    If f.Modal Then
                                        t.Stop()
                                        title = f.Text
-                                       f.DialogResult = result
+                                       If fileName Is Nothing Then
+                                           f.DialogResult = result
+                                       Else
+                                           f.Controls.OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.Text = "").Text = fileName
+                                           CType(f.AcceptButton, Button).PerformClick()
+                                       End If
                                        Exit For
                                    End If
                                Next
@@ -133,14 +139,14 @@ Public Class ScreenBuilderTests
         WidgetSharedLibrary.Attribute(ws(0), "TITLE") = "My Panel"
         WidgetSharedLibrary.Attribute(ws(2), "VALUE") = New StringOrStringArray("hello world")
         WidgetSharedLibrary.Attribute(ws(3), "ITEMS") = New String() {"one", "two", "three"}
-        Dim file1 = IO.Path.GetTempFileName(), file2 = IO.Path.GetTempFileName()
+        Dim file1 = IO.Path.GetTempFileName() & ".scr", file2 = IO.Path.GetTempFileName() & ".scr"
         Designer(m).Surface.ProjectFileName = file1
         Run(m, "SaveToolStripButton_Click", m, EventArgs.Empty)
         Assert.False(m.ProjectModified)
         Assert.False(CType(F(m, "SaveToolStripButton"), ToolStripItem).Enabled)
-        ' Open: what the Open button does with the file its dialog gives; then select the panel
-        ' and save again.
-        Open(m, file1)
+        ' Open with the Open button and its dialog; select the panel and save again.
+        Answer(DialogResult.OK, file1)
+        Run(m, "OpenToolStripButton_Click", m, EventArgs.Empty)
         Assert.Equal("Screen Builder - " & file1, m.Text)
         ws = Widgets(m)
         Assert.Equal({"Panel1", "PushButton1", "String1", "LIST1"}, ws.Select(Function(w) WidgetSharedLibrary.Attribute(w, "NAME")))
@@ -151,8 +157,9 @@ Public Class ScreenBuilderTests
         Assert.Equal("hello world", CType(WidgetSharedLibrary.Attribute(ws(2), "VALUE"), StringOrStringArray).s)
         Designer(m).Loader.Polute()
         Run(m, "SaveToolStripButton_Click", m, EventArgs.Empty)
-        Designer(m).Surface.ProjectFileName = file2
-        Run(m, "SaveToolStripButton_Click", m, EventArgs.Empty)
+        Answer(DialogResult.OK, file2)
+        Run(m, "SaveAsToolStripMenuItem_Click", m, EventArgs.Empty)
+        Assert.Equal("Screen Builder - " & file2, m.Text)
         Open(m, file2)
         Designer(m).Surface.ProjectFileName = file1
         Run(m, "SaveToolStripButton_Click", m, EventArgs.Empty)
