@@ -1,6 +1,3 @@
-Imports System.ComponentModel
-Imports System.Reflection
-
 Public Class ComboTests
     Private Shared Function NewCombo(f As Form) As WCombo.WCombo
         Dim c = StringTests.Shown(f, New WCombo.WCombo())

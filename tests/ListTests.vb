@@ -1,5 +1,3 @@
-Imports System.Reflection
-
 Public Class ListTests
     Private Shared Function NewList(f As Form) As WList.WList
         Dim l = StringTests.Shown(f, New WList.WList())

@@ -1,6 +1,3 @@
-Imports System.Reflection
-Imports ScreenBuilderDotNet
-
 ' The Screen Builder driven as a user drives it: its default MainForm (the one its classes reach
 ' by name), the handlers its clicks reach, its toolbox, design surface and loader.
 Public Class ScreenBuilderTests

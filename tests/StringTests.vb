@@ -1,5 +1,3 @@
-Imports System.Reflection
-
 Public Class StringTests
     ' A widget as a child of a shown form, named and initialized as its caller does.
     Friend Shared Function Shown(Of T As Control)(f As Form, w As T) As T

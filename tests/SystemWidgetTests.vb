@@ -1,6 +1,3 @@
-Imports System.Collections.Generic
-Imports System.Reflection
-
 ''' <summary>
 ''' The SYSTEM widget driven as the interpreter drives it: attribute records, then the windows,
 ''' widgets and events they make.

@@ -1,5 +1,3 @@
-Imports System.ComponentModel
-
 Public Class WidgetControlTests
     Private Class Sample
         Inherits Control

@@ -1,6 +1,3 @@
-Imports System.ComponentModel
-Imports System.Globalization
-
 ''' <summary>
 ''' Lets the property grid show a NumberOrString as its text and read one back from text.
 ''' </summary>

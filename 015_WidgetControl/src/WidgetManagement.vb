@@ -1,6 +1,3 @@
-Imports System.IO
-Imports System.Reflection
-
 ''' <summary>
 ''' The run-time side shared by every widget: the registry of created widgets, the windows of
 ''' level-0 widgets, the last error, fonts from a "W BY H[,FLAGS]" spec and the event queue that
