@@ -129,6 +129,17 @@ Public Class ScreenBuilderTests
     End Sub
 
     <Fact>
+    Public Sub NewAfterWidgetsWhoseDesignerMonoCannotStart()
+        ' Mono's base designer stops part way for these two (their Text refuses the name).
+        Dim m = Main()
+        Place(m, "DateTimePicker")
+        Place(m, "WebBrowser")
+        m.ProjectModified = False
+        m.DoNew()
+        Assert.Empty(Designer(m).Surface.DesignForm.Controls)
+    End Sub
+
+    <Fact>
     Public Sub SavesAndReopensUnchanged()
         Dim m = Main()
         PanelDesign(m)

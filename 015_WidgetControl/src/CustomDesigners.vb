@@ -23,6 +23,7 @@ Public Class CustomControlDesigner
         Try
 
             MyBase.Initialize(component)
+            m_baseInitialized = True
 
             ' initialize the timer used to sync the control 
             ' selection with the designer's selected object.
@@ -50,8 +51,14 @@ Public Class CustomControlDesigner
 
     End Sub
 
+    ''' <summary>
+    ''' Mono's base designer can stop part way through Initialize (it sets the control's Text,
+    ''' which some widgets refuse), and its Dispose then throws; such a designer is not disposed.
+    ''' </summary>
+    Private m_baseInitialized As Boolean
+
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
-        MyBase.Dispose(disposing)
+        If m_baseInitialized Then MyBase.Dispose(disposing)
     End Sub
 
 
