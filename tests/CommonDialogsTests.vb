@@ -34,6 +34,7 @@ Public Class CommonDialogsTests
         body.Attribute("X") = 40
         body.Attribute("Y") = 30
         body.Attribute("FONTS") = "8 BY 16"
+        body.Attribute("Closeable") = False
         Dim where As Point, visible As Boolean
         Dim pressed = Run(dlg, body, Sub()
                                          where = dlg.Location
@@ -48,6 +49,7 @@ Public Class CommonDialogsTests
         Assert.Equal("Name", dlg.Text)
         Assert.Equal(16.0F, dlg.Font.Size)
         Assert.Equal("8 BY 16", body.Attribute("FONTS"))
+        Assert.False(body.Attribute("Closeable"))
     End Sub
 
     <Fact>

@@ -106,7 +106,7 @@ Partial Public Class WidgetForm : Inherits System.Windows.Forms.Form
     ''' </summary>
     Private m_selectedMenuItem As Integer = -1
     ''' <summary>
-    ''' Load overwrites this, so a value assigned before the form loads does not survive.
+    ''' The constructor sets the default by type, so a value assigned before the form loads stays.
     ''' </summary>
     Private m_Closeable As Boolean = False
     Private m_Maximizable As Boolean = True
@@ -505,6 +505,11 @@ Partial Public Class WidgetForm : Inherits System.Windows.Forms.Form
         End Set
     End Property
     Private Sub WidgetForm_Load(sender As Object, e As EventArgs) Handles Me.Load
+        RefreshSystemMenu()
+    End Sub
+
+    Public Sub New()
+        InitializeComponent()
         ' This is an exact type test. Only a WidgetDialog itself is closeable by default; a
         ' subclass of WidgetDialog and every other WidgetForm start non-closeable.
         If GetType(WidgetDialog) Is Me.GetType Then
@@ -512,11 +517,6 @@ Partial Public Class WidgetForm : Inherits System.Windows.Forms.Form
         Else
             m_Closeable = False
         End If
-        RefreshSystemMenu()
-    End Sub
-
-    Public Sub New()
-        InitializeComponent()
         ' Matches m_MinTrackWidth and m_MinTrackHeight, the minimum tracking size applied in
         ' WndProc.
         MinimumSize = New Size(20, 20)
