@@ -2920,8 +2920,12 @@ Partial Public Class WXYGraph
     ''' Size.Y is its grid length plus its two tick bands, which UpdateRatio takes off again.
     ''' </summary>
     Private Sub CreateRectangles()
-        Dim hAxis As XYGraphAxis = If(m_horizontal, m_XAxis, m_YAxis)
-        Dim vAxis As XYGraphAxis = If(m_horizontal, m_YAxis, m_XAxis)
+        Dim hAxis As XYGraphAxis = m_YAxis
+        Dim vAxis As XYGraphAxis = m_XAxis
+        If m_horizontal Then
+            hAxis = m_XAxis
+            vAxis = m_YAxis
+        End If
         m_fullRect = ClientRectangle
         Dim inner As Rectangle = Rectangle.Inflate(m_fullRect, -m_padding, -m_padding)
 
@@ -2951,10 +2955,22 @@ Partial Public Class WXYGraph
 
         ' Axis labels, numbers (Digits characters wide) and tick bands. Half a font height is
         ' kept free above and to the right for the numbers at the grid's ends.
-        Dim lw As Integer = If(vAxis.AxisLabel.Length > 0, m_textBoxHeight, 0)
-        Dim bh As Integer = If(hAxis.AxisLabel.Length > 0, m_textBoxHeight, 0)
-        Dim aw As Integer = If(vAxis.ShowNumbering, vAxis.Digits * m_fontWidth + 2 * m_padding, 0)
-        Dim ah As Integer = If(hAxis.ShowNumbering, hAxis.Digits * m_fontWidth + 2 * m_padding, 0)
+        Dim lw As Integer = 0
+        If vAxis.AxisLabel.Length > 0 Then
+            lw = m_textBoxHeight
+        End If
+        Dim bh As Integer = 0
+        If hAxis.AxisLabel.Length > 0 Then
+            bh = m_textBoxHeight
+        End If
+        Dim aw As Integer = 0
+        If vAxis.ShowNumbering Then
+            aw = vAxis.Digits * m_fontWidth + 2 * m_padding
+        End If
+        Dim ah As Integer = 0
+        If hAxis.ShowNumbering Then
+            ah = hAxis.Digits * m_fontWidth + 2 * m_padding
+        End If
         Dim tw As Integer = hAxis.TickHeight
         Dim th As Integer = vAxis.TickHeight
         m_gridRect = Rectangle.FromLTRB(inner.Left + lw + aw + tw, m_traceLabelRect.Bottom + m_padding + FontHeight \ 2 + th, _
@@ -4104,7 +4120,10 @@ Partial Public Class WXYGraph
             ByVal range As Double, ByVal origin As Double) As Collections.Generic.List(Of Integer)
 
             Dim ret As New Collections.Generic.List(Of Integer)(PointCapacity)
-            Dim upperBound As Double = If(m_graph.m_XAxis.Logarithmic, origin * range, origin + range)
+            Dim upperBound As Double = origin + range
+            If m_graph.m_XAxis.Logarithmic Then
+                upperBound = origin * range
+            End If
             For i As Integer = 0 To m_value.Count - 1
                 Dim val As PointF = m_value(i)
                 If (val.X > origin) Then
@@ -4126,7 +4145,10 @@ Partial Public Class WXYGraph
 
             Dim startPnt As Integer = -1
             Dim endPnt As Integer = -1
-            Dim upperBound As Double = If(m_graph.m_XAxis.Logarithmic, origin * range, origin + range)
+            Dim upperBound As Double = origin + range
+            If m_graph.m_XAxis.Logarithmic Then
+                upperBound = origin * range
+            End If
             For i As Integer = 0 To m_value.Count - 1
                 Dim val As PointF = m_value(i)
                 If (val.X > origin) Then

@@ -24,12 +24,12 @@ Namespace ControlExtenders
         End Sub
 
         Public Function Attach(ByVal container As Control, ByVal dragBar As Control, ByVal splitter As Splitter) As IFloaty
-            Dim f As New Floaty(container, splitter)
+            Dim f As New Floaty(Me, container, splitter)
             m_floaties.Add(f)
             ' The bar's button is the pane's close button.
             Dim bar As ToolStrip = TryCast(dragBar, ToolStrip)
             If bar IsNot Nothing AndAlso bar.Items.Count > 0 Then
-                AddHandler bar.Items(0).Click, Sub(sender As Object, e As EventArgs) Hide(container)
+                AddHandler bar.Items(0).Click, AddressOf f.CloseClicked
             End If
             Return f
         End Function
@@ -43,13 +43,19 @@ Namespace ControlExtenders
         End Sub
 
         Private Function Find(ByVal container As Control) As Floaty
-            Return m_floaties.Find(Function(f) f.Container Is container)
+            For Each f As Floaty In m_floaties
+                If f.Container Is container Then
+                    Return f
+                End If
+            Next
+            Return Nothing
         End Function
 
         Private Class Floaty
             Implements IFloaty
 
             Public Container As Control
+            Private m_owner As DockExtender
             Private m_splitter As Splitter
             Private m_text As String
             Private m_dockOnInside As Boolean
@@ -58,9 +64,15 @@ Namespace ControlExtenders
             Public Event Hidden As EventHandler Implements IFloaty.Hidden
             Public Event Shown As EventHandler Implements IFloaty.Shown
 
-            Public Sub New(ByVal container As Control, ByVal splitter As Splitter)
+            Public Sub New(ByVal owner As DockExtender, ByVal container As Control, ByVal splitter As Splitter)
+                m_owner = owner
                 Me.Container = container
                 m_splitter = splitter
+            End Sub
+
+            ' The bar's button: hides the pane the way DockExtender.Hide does.
+            Public Sub CloseClicked(ByVal sender As Object, ByVal e As EventArgs)
+                m_owner.Hide(Container)
             End Sub
 
             Public Sub SetVisible(ByVal visible As Boolean)

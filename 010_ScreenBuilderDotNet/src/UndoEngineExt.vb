@@ -14,10 +14,12 @@ Public Class UndoEngineExt
     Public Sub New(ByVal provider As IServiceProvider)
         MyBase.New(provider)
         Dim changes = CType(GetService(GetType(System.ComponentModel.Design.IComponentChangeService)), System.ComponentModel.Design.IComponentChangeService)
-        AddHandler changes.ComponentRemoving, Sub(sender As Object, e As System.ComponentModel.Design.ComponentEventArgs)
-                                                  Dim c As Control = TryCast(e.Component, Control)
-                                                  If c IsNot Nothing AndAlso c.Parent IsNot Nothing AndAlso c.Parent.Site IsNot Nothing Then m_parents(c.Site.Name) = c.Parent.Site.Name
-                                              End Sub
+        AddHandler changes.ComponentRemoving, AddressOf OnComponentRemoving
+    End Sub
+
+    Private Sub OnComponentRemoving(ByVal sender As Object, ByVal e As System.ComponentModel.Design.ComponentEventArgs)
+        Dim c As Control = TryCast(e.Component, Control)
+        If c IsNot Nothing AndAlso c.Parent IsNot Nothing AndAlso c.Parent.Site IsNot Nothing Then m_parents(c.Site.Name) = c.Parent.Site.Name
     End Sub
 
     Private Sub RestoreParents()

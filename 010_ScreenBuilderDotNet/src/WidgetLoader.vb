@@ -983,7 +983,12 @@ Public Class WidgetLoader
             ' The conversion follows the type of the property's current value, or its declared
             ' type while the value is Nothing.
             If pinfo IsNot Nothing OrElse WidgetSharedLibrary.HasAttribute(widget, attr) Then
-                Dim propType As System.Type = If(pinfo IsNot Nothing, pinfo.GetType, WidgetSharedLibrary.AttributeType(widget, attr))
+                Dim propType As System.Type
+                If pinfo IsNot Nothing Then
+                    propType = pinfo.GetType
+                Else
+                    propType = WidgetSharedLibrary.AttributeType(widget, attr)
+                End If
                 If propType.BaseType Is GetType(System.Enum) Then
                     WidgetSharedLibrary.Attribute(widget, attr) = Int32.Parse(value)
                 ElseIf propType Is GetType(Boolean) Then

@@ -35,7 +35,10 @@ Public Class BarLimits
         Dim rect As Rectangle = ClientRectangle
         If Orientation = BarOrientation.Horizontal Then rect.Inflate(0, -1) Else rect.Inflate(-1, 0)
         Dim area As Rectangle = SingleBar.ScaleArea(rect, Orientation, Font, ShowLabels, ShowValues)
-        Dim pen As Color = If(LimitsPen.IsEmpty, ForeColor, LimitsPen)
+        Dim pen As Color = LimitsPen
+        If LimitsPen.IsEmpty Then
+            pen = ForeColor
+        End If
         Dim h As Integer = Font.Height
         Using p As New Pen(pen)
             If Orientation = BarOrientation.Horizontal Then

@@ -129,7 +129,11 @@ Public Class SingleBar
         If RangeOfValue() = "low" Then pen = LowPen
         If bar.Width > 0 AndAlso bar.Height > 0 Then
             If Appearance = WidgetControl.Appearance.Custom Then
-                Using b As New Drawing2D.LinearGradientBrush(bar, ControlPaint.LightLight(pen), pen, If(Orientation = BarOrientation.Horizontal, Drawing2D.LinearGradientMode.Horizontal, Drawing2D.LinearGradientMode.Vertical))
+                Dim mode As Drawing2D.LinearGradientMode = Drawing2D.LinearGradientMode.Vertical
+                If Orientation = BarOrientation.Horizontal Then
+                    mode = Drawing2D.LinearGradientMode.Horizontal
+                End If
+                Using b As New Drawing2D.LinearGradientBrush(bar, ControlPaint.LightLight(pen), pen, mode)
                     g.FillRectangle(b, bar)
                 End Using
             Else
@@ -158,7 +162,10 @@ Public Class SingleBar
                 g.FillRectangle(b, rect)
             End Using
         End If
-        TextRenderer.DrawText(g, text, Font, rect, If(pen.IsEmpty, ForeColor, pen), TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter)
+        If pen.IsEmpty Then
+            pen = ForeColor
+        End If
+        TextRenderer.DrawText(g, text, Font, rect, pen, TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter)
     End Sub
 
 End Class

@@ -5,9 +5,13 @@ Public NotInheritable Class Configuration
     ''' <summary>
     ''' Pens used when the configuration names none: GraphTrace1 to GraphTrace8 take pens 2 to 9.
     ''' </summary>
-    Private Shared ReadOnly s_defaultPens As New Dictionary(Of String, Integer)(StringComparer.OrdinalIgnoreCase) From {
-        {"GraphTrace1", 2}, {"GraphTrace2", 3}, {"GraphTrace3", 4}, {"GraphTrace4", 5},
-        {"GraphTrace5", 6}, {"GraphTrace6", 7}, {"GraphTrace7", 8}, {"GraphTrace8", 9}}
+    Private Shared ReadOnly s_defaultPens As New Dictionary(Of String, Integer)(StringComparer.OrdinalIgnoreCase)
+
+    Shared Sub New()
+        For i As Integer = 1 To 8
+            s_defaultPens.Add("GraphTrace" & i, i + 1)
+        Next
+    End Sub
 
     Private Sub New()
     End Sub

@@ -14,7 +14,11 @@ Public Class NumberOrStringConverter
     End Function
 
     Public Overrides Function ConvertTo(ByVal context As ITypeDescriptorContext, ByVal culture As CultureInfo, ByVal value As Object, ByVal destinationType As Type) As Object
-        If destinationType Is GetType(String) AndAlso TypeOf value Is NumberOrString Then Return If(value.ToString(), String.Empty)
+        If destinationType Is GetType(String) AndAlso TypeOf value Is NumberOrString Then
+            Dim text As String = value.ToString()
+            If text Is Nothing Then text = String.Empty
+            Return text
+        End If
         Return MyBase.ConvertTo(context, culture, value, destinationType)
     End Function
 End Class
@@ -38,7 +42,11 @@ Public Class NumberConverter
     End Function
 
     Public Overrides Function ConvertTo(ByVal context As ITypeDescriptorContext, ByVal culture As CultureInfo, ByVal value As Object, ByVal destinationType As Type) As Object
-        If destinationType Is GetType(String) AndAlso TypeOf value Is Number Then Return If(value.ToString(), String.Empty)
+        If destinationType Is GetType(String) AndAlso TypeOf value Is Number Then
+            Dim text As String = value.ToString()
+            If text Is Nothing Then text = String.Empty
+            Return text
+        End If
         Return MyBase.ConvertTo(context, culture, value, destinationType)
     End Function
 End Class
@@ -58,7 +66,11 @@ Public Class StringOrStringArrayConverter
         If TypeOf value Is String Then
             Dim text As String = DirectCast(value, String)
             If text.Contains(",") Then
-                Return New StringOrStringArray(Array.ConvertAll(text.Split(","c), Function(part) part.Trim()))
+                Dim parts() As String = text.Split(","c)
+                For i As Integer = 0 To parts.Length - 1
+                    parts(i) = parts(i).Trim()
+                Next
+                Return New StringOrStringArray(parts)
             End If
             Return New StringOrStringArray(text)
         End If
@@ -83,7 +95,8 @@ Public Structure IntegerOrIntegerArray
     Public Property t As Type
         Get
             If m_t IsNot Nothing Then Return m_t
-            Return If(a Is Nothing, GetType(Integer), GetType(Integer()))
+            If a Is Nothing Then Return GetType(Integer)
+            Return GetType(Integer())
         End Get
         Set(ByVal value As Type)
             m_t = value

@@ -11,7 +11,10 @@ Public NotInheritable Class CustomDrawing
     ''' The average character width of the font in pixels, at least 1.
     ''' </summary>
     Public Shared Function FontWidth(ByVal ctrl As Control, ByVal font As Font) As Integer
-        Dim f As Font = If(font, Control.DefaultFont)
+        Dim f As Font = font
+        If f Is Nothing Then
+            f = Control.DefaultFont
+        End If
         Using bmp As New Bitmap(1, 1), g As Graphics = Graphics.FromImage(bmp)
             Dim w As Single = g.MeasureString(AverageSample, f, PointF.Empty, StringFormat.GenericTypographic).Width
             Return Math.Max(1, CInt(Math.Round(w / AverageSample.Length)))
@@ -22,14 +25,20 @@ Public NotInheritable Class CustomDrawing
     ''' The height of one line of the font in pixels.
     ''' </summary>
     Public Shared Function FontHeight(ByVal ctrl As Control, ByVal font As Font) As Integer
-        Return If(font, Control.DefaultFont).Height
+        If font Is Nothing Then
+            Return Control.DefaultFont.Height
+        End If
+        Return font.Height
     End Function
 
     ''' <summary>
     ''' The space in pixels the font's designer puts between lines beyond its ascent and descent.
     ''' </summary>
     Public Shared Function FontExternalLeading(ByVal ctrl As Control, ByVal font As Font) As Integer
-        Dim f As Font = If(font, Control.DefaultFont)
+        Dim f As Font = font
+        If f Is Nothing Then
+            f = Control.DefaultFont
+        End If
         Dim ff As FontFamily = f.FontFamily
         Dim spacing As Integer = ff.GetLineSpacing(f.Style)
         Dim cell As Integer = ff.GetCellAscent(f.Style) + ff.GetCellDescent(f.Style)
