@@ -158,4 +158,102 @@ Public Class SystemWidgetTests
         b.Attribute("VISIBLE") = False
         Assert.False(form.Visible)
     End Sub
+
+    <Fact>
+    Public Sub RealArraysReachAGraph()
+        Dim sys = NewSystem()
+        Dim b As IBPlusBase = sys
+        sys.SetAttributes = {Rec("*NAME", "graph"), Rec("*CREATE", "XY GRAPH"),
+                             Rec("XDATA", New Double() {1.5, 2.5}), Rec("RYDATA", New Single() {3.5F, 4.5F})}
+        Assert.Equal(Errors.ERR_NO_ERROR, WidgetManagement.GetLastError())
+        Assert.Equal(New Single() {1.5F, 2.5F}, b.Attribute("XDATA"))
+        Assert.Equal(New Single() {3.5F, 4.5F}, b.Attribute("YDATA"))
+    End Sub
+
+    <Fact>
+    Public Sub AComplexValueShowsAsItsText()
+        Dim sys = NewSystem()
+        Dim b As IBPlusBase = sys
+        sys.SetAttributes = {Rec("*NAME", "link"), Rec("*CREATE", "LINKLABEL"), Rec("VALUE", New Complex_Number(1.5, -2))}
+        Assert.Equal(Errors.ERR_NO_ERROR, WidgetManagement.GetLastError())
+        Assert.Equal(1.5.ToString("F") & " " & (-2.0).ToString("F"), b.Attribute("VALUE"))
+    End Sub
+
+    <Fact>
+    Public Sub LoadKeepsSavedValues()
+        Dim file As String = IO.Path.GetTempFileName()
+        IO.File.WriteAllText(file, vbCrLf & "3" & vbCrLf &
+            "WIDGET 5:PANEL 4:Form -1 20 40 300 200 1" & vbCrLf & "4::END" & vbCrLf & vbCrLf &
+            "WIDGET 6:STRING 4:Text 0 40 60 120 20 1" & vbCrLf & "5:VALUE 11:hello world" & vbCrLf & "4::END" & vbCrLf & vbCrLf &
+            "WIDGET 4:LIST 4:List 0 40 100 120 80 1" & vbCrLf & "5:ITEMS 3 3:one 3:two 5:three" & vbCrLf & "9:SELECTION 1:1" & vbCrLf &
+            "4::END" & vbCrLf & vbCrLf, Text.Encoding.UTF7)
+        Dim sys = NewSystem()
+        Dim b As IBPlusBase = sys
+        sys.SetAttributes = {Rec("*LOAD", file)}
+        IO.File.Delete(file)
+        b.Attribute("*NAME") = "Form/Text"
+        Assert.Equal("hello world", b.Attribute("VALUE").ToString())
+        b.Attribute("*NAME") = "Form/List"
+        Assert.Equal(1, b.Attribute("SELECTION").n)
+    End Sub
+
+    <Fact>
+    Public Sub ClosingALevel0WindowKeepsIt()
+        Dim sys = NewSystem()
+        Dim b As IBPlusBase = sys
+        sys.SetAttributes = {Rec("*NAME", "shut"), Rec("*CREATE", "PANEL"), Rec("CLOSEABLE", 1), Rec("*QUEUE EVENTS", 1)}
+        Try
+            sys.FlushQueuedEvents.ToString()
+            Dim form As WidgetForm = WindowOf(b, "shut")
+            form.Close()
+            Assert.True(form.Visible)
+            Assert.Equal(New String() {"shut", "CLOSE"}, sys.QueuedEvent)
+            b.Attribute("CLOSEABLE") = False
+            form.Close()
+            Assert.True(form.Visible)
+            Assert.Equal(0L, sys.QueuedEvents)
+        Finally
+            sys.QueueEvents = False
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CloseNamesTheWindowsWidget()
+        Dim sys = NewSystem()
+        Dim b As IBPlusBase = sys
+        sys.SetAttributes = {Rec("*NAME", "B"), Rec("*CREATE", "PANEL"), Rec("CLOSEABLE", 1),
+                             Rec("*NAME", "B/Ok"), Rec("*CREATE", "PUSHBUTTON"), Rec("*QUEUE EVENTS", 1)}
+        Try
+            sys.FlushQueuedEvents.ToString()
+            Dim form As WidgetForm = WindowOf(b, "B/Ok")
+            Dim wndProc As MethodInfo = GetType(Form).GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance)
+            wndProc.Invoke(form, {Message.Create(form.Handle, &H112, New IntPtr(&HF060), IntPtr.Zero)})
+            Assert.Equal(New String() {"B", "CLOSE"}, sys.QueuedEvent)
+            Assert.Equal(0L, sys.QueuedEvents)
+        Finally
+            sys.QueueEvents = False
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ChosenMenuItemsQueueActivated()
+        Dim sys = NewSystem()
+        Dim b As IBPlusBase = sys
+        sys.SetAttributes = {Rec("*NAME", "menus"), Rec("*CREATE", "PANEL"), Rec("*NAME", "menus/File"), Rec("*CREATE", "PULLDOWN MENU"),
+                             Rec("*NAME", "menus/File/Open"), Rec("*CREATE", "MENU BUTTON"),
+                             Rec("*NAME", "menus/File/Wrap"), Rec("*CREATE", "MENU TOGGLE"), Rec("*QUEUE EVENTS", 1)}
+        Try
+            sys.FlushQueuedEvents.ToString()
+            b.Attribute("*NAME") = "menus/File"
+            Dim items As ToolStripItemCollection = b.Attribute("DropDownItems")
+            items(0).PerformClick()
+            items(1).PerformClick()
+            Assert.Equal(New String() {"menus/File/Open", "ACTIVATED"}, sys.QueuedEvent)
+            Assert.Equal(New String() {"menus/File/Wrap", "ACTIVATED"}, sys.QueuedEvent)
+            b.Attribute("*NAME") = "menus/File/Wrap"
+            Assert.Equal(True, b.Attribute("VALUE"))
+        Finally
+            sys.QueueEvents = False
+        End Try
+    End Sub
 End Class

@@ -875,25 +875,33 @@ namespace WSystemWidget {
                         }
                         return;
                     }
-                    // These wrapper types are recognised but left unchanged when loading.
+                    // The wrapper types are read as the Screen Builder writes them: an array is a
+                    // count, a space and its elements; a single value is "length:text".
+                    bool isArray = att.IndexOf(' ') >= 0 && att.IndexOf(' ') < att.IndexOf(':');
                     if (t == typeof(NumberOrString[])) {
-                        // Cactus
+                        List<NumberOrString> l = new List<NumberOrString>();
+                        foreach (string s in ParseStringArray(att)) l.Add(new NumberOrString(s));
+                        WidgetSharedLibrary.set_Attribute(widget, name, l.ToArray());
                         return;
                     }
                     if (t == typeof(StringOrStringArray)) {
-                        // Cactus
+                        if (isArray) WidgetSharedLibrary.set_Attribute(widget, name, new StringOrStringArray(ParseStringArray(att)));
+                        else WidgetSharedLibrary.set_Attribute(widget, name, new StringOrStringArray(att.Substring(att.IndexOf(":") + 1)));
                         return;
                     }
                     if (t == typeof(NumberOrString)) {
-                        // Cactus
+                        WidgetSharedLibrary.set_Attribute(widget, name, new NumberOrString(att.Substring(att.IndexOf(":") + 1)));
                         return;
                     }
                     if (t == typeof(IntegerOrIntegerArray)) {
-                        // Cactus
+                        IntegerOrIntegerArray ia = new IntegerOrIntegerArray();
+                        if (isArray) ia.a = ParseIntegerArray(att);
+                        else ia.n = int.Parse(att.Substring(att.IndexOf(":") + 1));
+                        WidgetSharedLibrary.set_Attribute(widget, name, ia);
                         return;
                     }
                     if (t == typeof(Number)) {
-                        // Cactus
+                        WidgetSharedLibrary.set_Attribute(widget, name, new Number(att.Substring(att.IndexOf(":") + 1)));
                         return;
                     }
                 }

@@ -71,7 +71,8 @@ Public Class WMenuToggle
     Public Property Label() As String
         Get
             ' Mono leaves a new item's Text Nothing; the label is empty then.
-            Return If(Text, String.Empty)
+            If Text Is Nothing Then Return String.Empty
+            Return Text
         End Get
         Set(ByVal value As String)
             Text = value
@@ -101,6 +102,13 @@ Public Class WMenuToggle
     End Function
 
     Public Sub Initialize() Implements IWidget.Initialize
+    End Sub
+
+    ''' <summary>
+    ''' Choosing the item tells the interpreter, as a PUSHBUTTON's click does.
+    ''' </summary>
+    Private Sub WMenuToggle_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Click
+        WidgetManagement.BPW_log_event(Me, 0, "ACTIVATED")
     End Sub
 
 #Region "ICustomTypeDescriptor"

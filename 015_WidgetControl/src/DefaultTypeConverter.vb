@@ -510,6 +510,8 @@ Public Class Param_Value
             a = TryCast(value, String())
         ElseIf type Is GetType(Double()) Then
             a = TryCast(value, Double())
+        ElseIf type Is GetType(Single()) Then
+            a = TryCast(value, Single())
         ElseIf type Is GetType(NumberOrString()) Then
             Dim N As NumberOrString() = value
             ' The first element decides the array's element type. Later numbers contribute their

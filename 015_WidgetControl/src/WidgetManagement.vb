@@ -88,8 +88,10 @@ Public Module WidgetManagement
                     For Each t As Type In LoadableTypes(asm)
                         If t.IsClass AndAlso Not t.IsAbstract AndAlso GetType(IWidget).IsAssignableFrom(t) Then
                             Dim prop As PropertyInfo = t.GetProperty("WidgetName", BindingFlags.Public Or BindingFlags.Static)
-                            Dim widgetName As String = TryCast(prop?.GetValue(Nothing, Nothing), String)
-                            If Not String.IsNullOrEmpty(widgetName) AndAlso Not s_widgetTypes.ContainsKey(widgetName) Then s_widgetTypes.Add(widgetName, t)
+                            If prop IsNot Nothing Then
+                                Dim widgetName As String = TryCast(prop.GetValue(Nothing, Nothing), String)
+                                If Not String.IsNullOrEmpty(widgetName) AndAlso Not s_widgetTypes.ContainsKey(widgetName) Then s_widgetTypes.Add(widgetName, t)
+                            End If
                         End If
                     Next
                 Next
@@ -104,7 +106,11 @@ Public Module WidgetManagement
         Try
             Return asm.GetTypes()
         Catch ex As ReflectionTypeLoadException
-            Return Array.FindAll(ex.Types, Function(t) t IsNot Nothing)
+            Dim found As New List(Of Type)
+            For Each t As Type In ex.Types
+                If t IsNot Nothing Then found.Add(t)
+            Next
+            Return found.ToArray()
         Catch ex As Exception
             Return New Type() {}
         End Try
@@ -176,6 +182,11 @@ Public Module WidgetManagement
             Return value.FloatValue
         ElseIf target Is GetType(String) Then
             If isText Then Return value.s
+            If t Is GetType(Complex_Number) Then
+                Dim text As String = String.Empty
+                WidgetSharedLibrary.FormatComplex(value.c, text)
+                Return text
+            End If
             Return value.FloatValue.ToString()
         ElseIf target Is GetType(Boolean) Then
             Return value.FloatValue <> 0 OrElse (t Is GetType(Boolean) AndAlso value.intg <> 0)
@@ -192,17 +203,13 @@ Public Module WidgetManagement
             If t Is GetType(Complex_Number) Then Return value.c
             Return New Complex_Number(value.FloatValue, 0)
         ElseIf target Is GetType(String()) Then
-            If isArray Then Return Array.ConvertAll(Of Object, String)(value.a.Cast(Of Object).ToArray(), Function(o) o.ToString())
+            If isArray Then Return ConvertElements(value.a, target)
             Return New String() {value.s}
-        ElseIf target Is GetType(Integer()) Then
-            Return Array.ConvertAll(Of Object, Integer)(value.a.Cast(Of Object).ToArray(), Function(o) CInt(o))
-        ElseIf target Is GetType(Double()) Then
-            Return Array.ConvertAll(Of Object, Double)(value.a.Cast(Of Object).ToArray(), Function(o) CDbl(o))
+        ElseIf target Is GetType(Integer()) OrElse target Is GetType(Double()) OrElse target Is GetType(Single()) OrElse target Is GetType(NumberOrString()) Then
+            Return ConvertElements(value.a, target)
         ElseIf target Is GetType(NumberOrString) Then
             If isText Then Return New NumberOrString(value.s)
             Return New NumberOrString(value.FloatValue)
-        ElseIf target Is GetType(NumberOrString()) Then
-            Return Array.ConvertAll(Of Object, NumberOrString)(value.a.Cast(Of Object).ToArray(), Function(o) New NumberOrString(o))
         ElseIf target Is GetType(Number) Then
             If isText Then Return New Number(value.s)
             Return New Number(value.FloatValue)
@@ -217,6 +224,28 @@ Public Module WidgetManagement
         End If
         ' The integer types.
         Return Convert.ChangeType(Math.Round(value.FloatValue), target)
+    End Function
+
+    ''' <summary>
+    ''' The elements of an array record, each converted to the element type of the target array.
+    ''' </summary>
+    Private Function ConvertElements(ByVal a As Array, ByVal target As Type) As Array
+        Dim result As Array = Array.CreateInstance(target.GetElementType(), a.Length)
+        For i As Integer = 0 To a.Length - 1
+            Dim o As Object = a.GetValue(i)
+            If target Is GetType(String()) Then
+                result.SetValue(o.ToString(), i)
+            ElseIf target Is GetType(Integer()) Then
+                result.SetValue(CInt(o), i)
+            ElseIf target Is GetType(Single()) Then
+                result.SetValue(CSng(o), i)
+            ElseIf target Is GetType(NumberOrString()) Then
+                result.SetValue(New NumberOrString(o), i)
+            Else
+                result.SetValue(CDbl(o), i)
+            End If
+        Next
+        Return result
     End Function
 #End Region
 
@@ -254,9 +283,13 @@ Public Module WidgetManagement
         form.Name = "Dialog" & id.ToString()
         form.Visible = False
         GetClientWindow().Controls.Add(form)
-        AddHandler form.SystemMenuClicked, Sub(widg As IWidget) BPW_log_event(widg, EVENT_SYSTEM_MENU, "SYSTEM MENU")
+        AddHandler form.SystemMenuClicked, AddressOf SystemMenuEvent
         Return form
     End Function
+
+    Private Sub SystemMenuEvent(ByVal widg As IWidget)
+        BPW_log_event(widg, EVENT_SYSTEM_MENU, "SYSTEM MENU")
+    End Sub
 
     ''' <summary>
     ''' Shows or hides the window of a level-0 widget (the client window too, for a contained one).
@@ -280,10 +313,15 @@ Public Module WidgetManagement
     End Sub
 
     ''' <summary>
-    ''' The close command of a widget's window: the window stays and the caller gets a CLOSE event.
+    ''' The close command of a widget's window: the window stays and the caller gets a CLOSE event
+    ''' of the window's level-0 widget, the widget on the form itself.
     ''' </summary>
     Public Sub SystemCloseEvent(ByVal form As WidgetForm)
-        Dim widg As Object = If(form.TopControl, If(form.Controls.Count > 0, form.Controls(0), Nothing))
+        Dim widg As Object = Nothing
+        For Each c As Control In form.Controls
+            If widg Is Nothing AndAlso TypeOf c Is IWidget Then widg = c
+        Next
+        If widg Is Nothing AndAlso form.Controls.Count > 0 Then widg = form.Controls(0)
         BPW_log_event(widg, EVENT_CLOSE, "CLOSE")
     End Sub
 
@@ -314,7 +352,8 @@ Public Module WidgetManagement
         SyncLock s_lock
             s_fontSpecs.TryGetValue(hFont, spec)
         End SyncLock
-        Return If(spec, String.Empty)
+        If spec Is Nothing Then Return String.Empty
+        Return spec
     End Function
 
     ''' <summary>
@@ -323,7 +362,8 @@ Public Module WidgetManagement
     ''' has none. A bad spec reports ERR_BPLUS_BADVALUE and gives Nothing.
     ''' </summary>
     Public Function WidgetCreateFont(ByVal spec As String, ByRef hFont As IntPtr) As Font
-        Dim text As String = If(spec, String.Empty).Trim().ToUpperInvariant()
+        If spec Is Nothing Then spec = String.Empty
+        Dim text As String = spec.Trim().ToUpperInvariant()
         Dim flags As String = String.Empty
         Dim comma As Integer = text.IndexOf(","c)
         If comma >= 0 Then
@@ -340,7 +380,8 @@ Public Module WidgetManagement
         If flags.Contains("BOLD") Then style = style Or FontStyle.Bold
         If flags.Contains("ITALIC") Then style = style Or FontStyle.Italic
         If flags.Contains("UNDERLINE") Then style = style Or FontStyle.Underline
-        Dim charSet As Byte = If(flags.Contains("KATAKANA"), CByte(128), CByte(0))
+        Dim charSet As Byte = 0
+        If flags.Contains("KATAKANA") Then charSet = 128
         SyncLock s_lock
             If hFont = IntPtr.Zero Then
                 s_nextFont += 1
