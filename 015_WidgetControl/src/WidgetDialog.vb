@@ -86,6 +86,11 @@ Partial Public Class WidgetDialog : Inherits WidgetForm
         If w < MinWidth Then w = MinWidth
 
         Me.Size = New Size(w, h)
+        ' Mono's layout docks no panel while AutoSize finds the dialog big enough, so one pass is
+        ' made with AutoSize off.
+        Me.AutoSize = False
+        Me.PerformLayout()
+        Me.AutoSize = True
 
     End Sub
     ''' <summary>
@@ -195,6 +200,9 @@ Partial Public Class WidgetDialog : Inherits WidgetForm
             m_buttonPanel.PerformLayout()
             AdjustBPSize()
             If intButtonTotalWidth > m_buttonPanel.Size.Width Then ClientSize = New Size(intButtonTotalWidth, ClientSize.Height)
+            Me.AutoSize = False
+            Me.PerformLayout()
+            Me.AutoSize = True
 
             DefaultButton = def
 
