@@ -60,6 +60,17 @@ Public Class ComboTests
     End Sub
 
     <Fact>
+    Public Sub DropDownButtonInsideAPanel()
+        Using f As New Form()
+            Dim c As New WCombo.WCombo()
+            PanelTests.NewPanel(f).Controls.Add(c)
+            c.Attribute("DropDownButton") = False
+            c.Attribute("DropDownButton") = True
+            Assert.Equal(ComboBoxStyle.DropDownList, c.DropDownStyle)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub PropertyGridShowsAndTakesPenNumbers()
         Using f As New Form()
             Dim c = NewCombo(f), pen = TypeDescriptor.GetProperties(c)("ListPen")

@@ -628,9 +628,11 @@ Public Class WCombo
                 Else
                     DropDownStyle = ComboBoxStyle.DropDownList
                 End If
-                ' Parent must be a Form (or Nothing); with any other container, CType throws. The
-                ' dialog height adds the title bar height to the base height.
-                WidgetSharedLibrary.DialogHeight(Me) = MyBase.Height + WidgetSharedLibrary.GetTitlebarHeight(CType(Parent, System.Windows.Forms.Form))
+                ' The dialog height adds the title bar height of a parent form to the base height.
+                Dim titleBar As Integer = 0
+                Dim f As System.Windows.Forms.Form = TryCast(Parent, System.Windows.Forms.Form)
+                If f IsNot Nothing Then titleBar = WidgetSharedLibrary.GetTitlebarHeight(f)
+                WidgetSharedLibrary.DialogHeight(Me) = MyBase.Height + titleBar
             Else
                 DropDownStyle = ComboBoxStyle.Simple
                 ' In Simple style the list is always shown, so the dialog height becomes the list
