@@ -19,7 +19,16 @@ Public Class BarsTests
     End Function
 
     Private Shared Function Bar(w As Control, Optional i As Integer = 0) As Control
-        Return w.Controls.OfType(Of Panel).First().Controls(i)
+        Return Bars(w).Controls(i)
+    End Function
+
+    ' The panel holding the bars.
+    Private Shared Function Bars(w As Control) As Panel
+        For Each c As Control In w.Controls
+            Dim p As Panel = TryCast(c, Panel)
+            If p IsNot Nothing Then Return p
+        Next
+        Return Nothing
     End Function
 
     ' The longest run of colour c in one column (alongY) or one row of the widget as drawn on screen.
@@ -29,10 +38,21 @@ Public Class BarsTests
         Dim best As Integer
         Using bmp As New Bitmap(w.Width, w.Height), g As Graphics = Graphics.FromImage(bmp)
             g.CopyFromScreen(w.PointToScreen(Point.Empty), Point.Empty, bmp.Size)
-            For a As Integer = 0 To If(alongY, bmp.Width, bmp.Height) - 1
+            Dim across As Integer = bmp.Height, along As Integer = bmp.Width
+            If alongY Then
+                across = bmp.Width
+                along = bmp.Height
+            End If
+            For a As Integer = 0 To across - 1
                 Dim n As Integer = 0
-                For b As Integer = 0 To If(alongY, bmp.Height, bmp.Width) - 1
-                    If If(alongY, bmp.GetPixel(a, b), bmp.GetPixel(b, a)).ToArgb() = c.ToArgb() Then n += 1
+                For b As Integer = 0 To along - 1
+                    Dim pixel As Color
+                    If alongY Then
+                        pixel = bmp.GetPixel(a, b)
+                    Else
+                        pixel = bmp.GetPixel(b, a)
+                    End If
+                    If pixel.ToArgb() = c.ToArgb() Then n += 1
                 Next
                 best = Math.Max(best, n)
             Next
@@ -41,7 +61,8 @@ Public Class BarsTests
     End Function
 
     Private Shared Sub Fills(w As Control, c As Color, part As Double, Optional alongY As Boolean = True)
-        Dim slot As Integer = If(alongY, Bar(w).Height, Bar(w).Width)
+        Dim slot As Integer = Bar(w).Width
+        If alongY Then slot = Bar(w).Height
         Assert.InRange(Longest(w, c, alongY) / slot, part - 0.03, part + 0.03)
     End Sub
 
@@ -60,7 +81,11 @@ Public Class BarsTests
         A(w, "RVALUES", New Double() {10, 20.5, 30})
         Assert.Equal(New String() {"10.0", "20.5", "30.0"}, R(w, "SVALUES"))
         A(w, "IVALUES", New Integer() {1, 2})
-        Assert.Equal(New Double() {1, 2, 30}, CType(R(w, "VALUES"), NumberOrString()).Select(Function(v) v.n))
+        Dim values As New List(Of Double)
+        For Each v As NumberOrString In R(w, "VALUES")
+            values.Add(v.n)
+        Next
+        Assert.Equal(New Double() {1, 2, 30}, values)
         A(w, "SVALUE", "42")
         Assert.Equal(42, R(w, "IVALUE"))
         A(w, "RVALUE", 12.5)
@@ -188,7 +213,7 @@ Public Class BarsTests
         A(w, "SCROLLABLE", True)
         A(w, "FIRST BAR", 15)
         Assert.Equal(15, R(w, "FIRST BAR"))
-        Assert.True(w.Controls.OfType(Of Panel).First().AutoScrollPosition.X < 0)
+        Assert.True(Bars(w).AutoScrollPosition.X < 0)
         A(w, "AUTO POSITION", True)
         Assert.False(R(w, "SCROLLABLE"))
         Assert.True(Bar(w).Width < 40)

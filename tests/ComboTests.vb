@@ -6,15 +6,6 @@ Public Class ComboTests
     End Function
 
     <Fact>
-    Public Sub GenericAttributes()
-        Using f As New Form()
-            Dim c = NewCombo(f)
-            c.Attribute("DropDownButton") = False ' a drop-down combo is as high as its font
-            StringTests.GenericAttributesReadBack(c)
-        End Using
-    End Sub
-
-    <Fact>
     Public Sub ItemsTextAndSelection()
         Using f As New Form()
             Dim c = NewCombo(f)

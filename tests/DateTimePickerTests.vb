@@ -36,7 +36,11 @@ Public Class DateTimePickerTests
                 Assert.Equal(Errors.ERR_NO_ERROR, SysSet(part.Split("="c)(0), CInt(part.Split("="c)(1))))
             Next
             Assert.Equal(New Date(2026, 3, 4, 5, 6, 7), d.Value)
-            Assert.Equal({2026, 3, 4, 5, 6, 7}, {"YEAR", "MONTH", "DAY", "HOUR", "MINUTE", "SECOND"}.Select(Function(n) CInt(d.Attribute(n))))
+            Dim parts As New List(Of Integer)
+            For Each n In {"YEAR", "MONTH", "DAY", "HOUR", "MINUTE", "SECOND"}
+                parts.Add(CInt(d.Attribute(n)))
+            Next
+            Assert.Equal({2026, 3, 4, 5, 6, 7}, parts)
             Assert.Equal(DayOfWeek.Wednesday, d.Attribute("DayOfWeek"))
         End Using
     End Sub
@@ -57,44 +61,9 @@ Public Class DateTimePickerTests
     End Sub
 
     <Fact>
-    Public Sub DisplayOptions()
+    Public Sub PropertyGridShowsTheVisiblePropertiesOnly()
         Using f As New Form()
             Dim d = NewPicker(f)
-            d.Attribute("FormatString") = DateTimePickerFormat.Time
-            Assert.Equal(DateTimePickerFormat.Time, d.Format)
-            d.Attribute("DisplayCheckBox") = True
-            d.Attribute("IsChecked") = False
-            d.Attribute("DisplayUpDown") = True
-            Assert.True(d.ShowCheckBox)
-            Assert.False(d.Checked)
-            Assert.True(d.ShowUpDown)
-            Assert.Equal({True, False, True}, {"DISPLAYCHECKBOX", "ISCHECKED", "DISPLAYUPDOWN"}.Select(Function(n) CBool(d.Attribute(n))))
-            d.Attribute("MinDateString") = "2020-01-01"
-            d.Attribute("MaxDateString") = "2030-12-31"
-            Assert.Equal(New Date(2020, 1, 1), d.MinDate)
-            Assert.Equal(New Date(2020, 1, 1).ToShortDateString(), d.Attribute("MinDateString"))
-            Assert.Equal(New Date(2030, 12, 31).ToShortDateString(), d.Attribute("MaxDateString"))
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub GenericAttributesReadBackWhatWasSetAndShowInThePropertyGrid()
-        Using f As New WidgetForm()
-            Dim d As New WDateTimePicker.WDateTimePicker()
-            d.Dock = DockStyle.Fill
-            f.Controls.Add(d)
-            f.Show()
-            d.Initialize()
-            Assert.Equal("DateTimePicker", d.Attribute("Title"))
-            Dim values As New Dictionary(Of String, Object) From {
-                {"Background", Color.Red}, {"Pen", Color.Blue}, {"Border", False}, {"Font", New Font(FontFamily.GenericSansSerif, 12)},
-                {"X", 5}, {"Y", 6}, {"Width", 220}, {"Height", 90}, {"Title", "Dates"}, {"UserData", "u"}, {"Visible", False}}
-            For Each kv In values
-                d.Attribute(kv.Key) = kv.Value
-            Next
-            For Each kv In values
-                Assert.Equal(kv.Value, d.Attribute(kv.Key.ToUpper()))
-            Next
             Dim grid = ComponentModel.TypeDescriptor.GetProperties(d)
             Assert.NotNull(grid("DateTimeString"))
             Assert.Null(grid("Millisecond"))

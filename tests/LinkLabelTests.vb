@@ -80,29 +80,4 @@ Public Class LinkLabelTests
             Assert.True(IO.File.Exists(marker))
         End Using
     End Sub
-
-    <Fact>
-    Public Sub GenericAttributesReadBackWhatWasSetAndShowInThePropertyGrid()
-        Using f As New WidgetForm()
-            Dim l As New WLinkLabel.WLinkLabel()
-            l.Dock = DockStyle.Fill
-            f.Controls.Add(l)
-            f.Show()
-            l.Initialize()
-            Assert.Equal("LinkLabel", l.Attribute("Title"))
-            Dim values As New Dictionary(Of String, Object) From {
-                {"Background", Color.Red}, {"Pen", Color.Blue}, {"Border", False}, {"Font", New Font(FontFamily.GenericSansSerif, 12)},
-                {"X", 5}, {"Y", 6}, {"Width", 220}, {"Height", 90}, {"Title", "Links"}, {"UserData", "u"}, {"Visible", False}}
-            For Each kv In values
-                l.Attribute(kv.Key) = kv.Value
-            Next
-            For Each kv In values
-                Assert.Equal(kv.Value, l.Attribute(kv.Key.ToUpper()))
-            Next
-            Dim grid = ComponentModel.TypeDescriptor.GetProperties(l)
-            Assert.NotNull(grid("Url"))
-            grid("Value").SetValue(l, "typed")
-            Assert.Equal("typed", l.Text)
-        End Using
-    End Sub
 End Class

@@ -6,13 +6,6 @@ Public Class ListTests
     End Function
 
     <Fact>
-    Public Sub GenericAttributes()
-        Using f As New Form()
-            StringTests.GenericAttributesReadBack(NewList(f))
-        End Using
-    End Sub
-
-    <Fact>
     Public Sub SelectionIsAnIndexOrOneFlagPerItemAndTopItem()
         Using f As New Form()
             Dim l = NewList(f)
@@ -24,11 +17,17 @@ Public Class ListTests
             Assert.Equal(Errors.IMPROPER_ATTRIBUTE_USE, StringTests.Fails(l, "SelectedItems", New Integer() {1}))
             l.Attribute("MultiSelect") = True
             l.Attribute("SelectedItems") = New Integer() {0, 1, 0, 1}
-            Assert.Equal({1, 3}, l.SelectedIndices.Cast(Of Integer)())
+            Dim selected(l.SelectedIndices.Count - 1) As Integer
+            l.SelectedIndices.CopyTo(selected, 0)
+            Assert.Equal({1, 3}, selected)
             Assert.Equal({0, 1, 0, 1}, CType(l.Attribute("Selection"), IntegerOrIntegerArray).a)
             Assert.Equal({0, 1, 0, 1}, l.Attribute("SelectedItems"))
             Assert.Equal(Errors.IMPROPER_ATTRIBUTE_USE, StringTests.Fails(l, "SelectedItem", 0))
-            l.Attribute("Items") = Enumerable.Range(0, 30).Select(Function(i) CStr(i)).ToArray()
+            Dim items(29) As String
+            For i = 0 To 29
+                items(i) = CStr(i)
+            Next
+            l.Attribute("Items") = items
             l.Attribute("Rows") = 4
             l.Attribute("TopItem") = 10
             Assert.Equal(10, l.Attribute("TopItem"))

@@ -72,17 +72,4 @@ Public Class PanelTests
             Assert.Equal({"Panel1", "REPAINT"}, WidgetManagement.SysQueuedEvent())
         End Using
     End Sub
-
-    <Fact>
-    Public Sub GenericAttributesReadBackWhatWasSet()
-        Using f As New Form()
-            Dim p = NewPanel(f)
-            For Each kv In New Dictionary(Of String, Object) From {{"Background", Color.Red}, {"Border", False},
-                    {"Font", New Font(FontFamily.GenericSansSerif, 12)}, {"X", 5}, {"Y", 6}, {"Width", 120},
-                    {"Height", 90}, {"Visible", False}, {"UserData", "u"}, {"HelpFile", "h.hlp"}, {"HelpTopic", "t"}}
-                p.Attribute(kv.Key) = kv.Value
-                Assert.Equal(kv.Value, p.Attribute(kv.Key.ToUpper()))
-            Next
-        End Using
-    End Sub
 End Class

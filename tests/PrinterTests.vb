@@ -14,10 +14,15 @@ Public Class PrinterTests
     Private Shared Function Txt(p As Object) As String
         Return String.Join("|", CType(WidgetSharedLibrary.Attribute(p, "SETSTRINGARRAY"), String()))
     End Function
-    Private Shared Function LastError(act As Action) As Errors
+    Private Shared Function LastError(p As Object, n As String, v As Object) As Errors
         WidgetManagement.Report_Error(Errors.ERR_NO_ERROR)
-        act()
+        A(p, n, v)
         Return WidgetManagement.GetLastError()
+    End Function
+    ' Whether the line shows in the highlight's white text.
+    Private Shared Function Lit(p As WPrinter.WPrinter, line As Integer) As Boolean
+        p.Select(p.GetFirstCharIndexFromLine(line), 1)
+        Return p.SelectionColor = Color.White
     End Function
 
     <Fact>
@@ -39,7 +44,7 @@ Public Class PrinterTests
             A(p, "HIDDENLINES", 0)
             A(p, "APPENDSTRING", "w")
             Assert.Equal("y|z|w", Txt(p))
-            Assert.Equal(Errors.ERR_INVALID_ARGUMENT, LastError(Sub() A(p, "HIDDENLINES", -1)))
+            Assert.Equal(Errors.ERR_INVALID_ARGUMENT, LastError(p, "HIDDENLINES", -1))
         End Using
     End Sub
 
@@ -57,9 +62,9 @@ Public Class PrinterTests
             A(p, "CURRENTLINE", 4)
             A(p, "DELETELINES", 2)
             Assert.Equal("a|b|i|c|d", Txt(p))
-            Assert.Equal(Errors.ERR_INVALID_ARGUMENT, LastError(Sub() A(p, "DELETELINES", 3)))
+            Assert.Equal(Errors.ERR_INVALID_ARGUMENT, LastError(p, "DELETELINES", 3))
             Assert.Equal(5, WidgetSharedLibrary.Attribute(p, "VALIDLINES"))
-            Assert.Equal(Errors.ERR_INVALID_ARGUMENT, LastError(Sub() A(p, "VALIDLINES", 6)))
+            Assert.Equal(Errors.ERR_INVALID_ARGUMENT, LastError(p, "VALIDLINES", 6))
             A(p, "VALIDLINES", 2)
             Assert.Equal("a|b", Txt(p))
         End Using
@@ -69,24 +74,20 @@ Public Class PrinterTests
     Public Sub HighlightFollowsTheCurrentLineAndSurvivesShorterText()
         Using f As New Form()
             Dim p = NewPrinter(f)
-            Dim lit = Function(line As Integer)
-                          p.Select(p.GetFirstCharIndexFromLine(line), 1)
-                          Return p.SelectionColor = Color.White
-                      End Function
             A(p, "SETSTRINGARRAY", New String() {"a", "b", "c", "d"})
             A(p, "HIGHLIGHTCURRENT", True)
             A(p, "CURRENTLINE", 4)
-            Assert.True(lit(3))
-            Assert.Equal(Errors.ERR_INVALID_ARGUMENT, LastError(Sub() A(p, "CURRENTLINE", 5)))
+            Assert.True(Lit(p, 3))
+            Assert.Equal(Errors.ERR_INVALID_ARGUMENT, LastError(p, "CURRENTLINE", 5))
             ' Fewer lines than the current line, by new text or by truncation.
             A(p, "SETSTRINGARRAY", New String() {"x", "y", "z"})
             Assert.Equal(1, p.CurrentLine)
-            Assert.True(lit(0))
+            Assert.True(Lit(p, 0))
             A(p, "CURRENTLINE", 3)
             A(p, "VALIDLINES", 2)
             Assert.Equal(2, p.CurrentLine)
-            Assert.True(lit(1))
-            Assert.False(lit(0))
+            Assert.True(Lit(p, 1))
+            Assert.False(Lit(p, 0))
             A(p, "SETSTRING", "")
             Assert.Equal(0, p.CurrentLine)
             A(p, "APPENDSTRING", "still works")
@@ -98,12 +99,16 @@ Public Class PrinterTests
     Public Sub TopLineScrollsTheViewAndLineWrapWraps()
         Using f As New Form()
             Dim p = NewPrinter(f)
-            A(p, "SETSTRINGARRAY", Enumerable.Range(1, 20).Select(Function(i) "L" & i).ToArray())
+            Dim lines(19) As String
+            For i = 1 To 20
+                lines(i - 1) = "L" & i
+            Next
+            A(p, "SETSTRINGARRAY", lines)
             A(p, "TOPLINE", 12)
             Assert.InRange(CInt(WidgetSharedLibrary.Attribute(p, "TOPLINE")), 9, 12)
             A(p, "TOPLINE", 5)
             Assert.Equal(5, WidgetSharedLibrary.Attribute(p, "TOPLINE"))
-            Assert.Equal(Errors.ERR_INVALID_ARGUMENT, LastError(Sub() A(p, "TOPLINE", 21)))
+            Assert.Equal(Errors.ERR_INVALID_ARGUMENT, LastError(p, "TOPLINE", 21))
             A(p, "LINEWRAP", True)
             Assert.True(p.WordWrap)
         End Using

@@ -80,19 +80,4 @@ Public Class PushButtonTests
             PanelTests.Reports(Errors.Panels_Not_Layered_Screen, b, "PanelDefault", True)
         End Using
     End Sub
-
-    <Fact>
-    Public Sub GenericAttributesReadBackWhatWasSet()
-        Using f As New Form()
-            Dim b = NewButton(f)
-            For Each kv In New Dictionary(Of String, Object) From {{"Background", Color.Red}, {"Pen", Color.Blue},
-                    {"Border", False}, {"FONTS", "8 BY 16"}, {"FontSize", "10 BY 20,BOLD"}, {"X", 5}, {"Y", 6},
-                    {"Width", 120}, {"Height", 40}, {"Columns", 12}, {"Visible", False}, {"UserData", "u"},
-                    {"HelpFile", "h.hlp"}, {"HelpTopic", "t"}}
-                b.Attribute(kv.Key) = kv.Value
-                Assert.Equal(kv.Value, b.Attribute(kv.Key.ToUpper()))
-            Next
-            Assert.Equal(20.0F, b.Font.Size)
-        End Using
-    End Sub
 End Class

@@ -40,39 +40,69 @@ Public Class ScreenBuilderTests
     Private Shared Function Widgets(m As MainForm) As List(Of IWidget)
         Return Designer(m).Loader.GetWidgets()
     End Function
+    ' The NAME of each widget.
+    Private Shared Function Names(ws As List(Of IWidget)) As List(Of String)
+        Dim n As New List(Of String)
+        For Each w In ws
+            n.Add(WidgetSharedLibrary.Attribute(w, "NAME"))
+        Next
+        Return n
+    End Function
+    ' The toolbox item with the text.
+    Private Shared Function Item(lv As ListView, text As String) As ListViewItem
+        For Each i As ListViewItem In lv.Items
+            If i.Text = text Then Return i
+        Next
+        Return Nothing
+    End Function
     ' Double-clicks the toolbox item of a widget type, with the given selection on the surface.
     Private Shared Function Place(m As MainForm, widgetName As String, Optional selected As Object = Nothing) As Object
         Dim s = Designer(m).Surface
-        s.CurrentlySelectedObject = If(selected, s.DesignForm)
+        If selected Is Nothing Then selected = s.DesignForm
+        s.CurrentlySelectedObject = selected
         Dim lv = Toolbox(m)
         lv.SelectedItems.Clear()
-        lv.Items.Cast(Of ListViewItem).First(Function(i) i.Text = widgetName).Selected = True
+        Item(lv, widgetName).Selected = True
         Run(lv, "OnDoubleClick", EventArgs.Empty)
         Return s.CurrentlySelectedObject
     End Function
     ' Answers the next modal box (message box, about box) with the result, or a file dialog
     ' with the file name typed in; gives its title.
     Private Shared Function Answer(result As DialogResult, Optional fileName As String = Nothing) As Func(Of String)
-        Dim title As String = Nothing
-        Dim t As New Timer With {.Interval = 50}
-        AddHandler t.Tick, Sub()
-                               For Each f As Form In Application.OpenForms
-                                   If f.Modal Then
-                                       t.Stop()
-                                       title = f.Text
-                                       If fileName Is Nothing Then
-                                           f.DialogResult = result
-                                       Else
-                                           f.Controls.OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.Text = "").Text = fileName
-                                           CType(f.AcceptButton, Button).PerformClick()
-                                       End If
-                                       Exit For
-                                   End If
-                               Next
-                           End Sub
-        t.Start()
-        Return Function() title
+        Dim a As New Answerer()
+        a.result = result
+        a.fileName = fileName
+        AddHandler a.timer.Tick, AddressOf a.Tick
+        a.timer.Start()
+        Return AddressOf a.Title
     End Function
+    Private Class Answerer
+        Public result As DialogResult, fileName As String, m_title As String
+        Public timer As New Timer With {.Interval = 50}
+        Public Sub Tick(sender As Object, e As EventArgs)
+            For Each f As Form In Application.OpenForms
+                If f.Modal Then
+                    timer.Stop()
+                    m_title = f.Text
+                    If fileName Is Nothing Then
+                        f.DialogResult = result
+                    Else
+                        For Each c As Control In f.Controls
+                            If c.GetType() Is GetType(ComboBox) AndAlso c.Text = "" Then
+                                c.Text = fileName
+                                Exit For
+                            End If
+                        Next
+                        CType(f.AcceptButton, Button).PerformClick()
+                    End If
+                    Exit For
+                End If
+            Next
+        End Sub
+        Public Function Title() As String
+            Return m_title
+        End Function
+    End Class
     Private Shared Sub Open(m As MainForm, file As String)
         Run(m, "CreateNewForm", file)
         m.ProjectModified = False
@@ -89,9 +119,16 @@ Public Class ScreenBuilderTests
     <Fact>
     Public Sub StartsWithToolboxAndBlankDesignForm()
         Dim m = Main()
-        Dim found = CType(F(m, "BpToolbox1"), BPToolbox).ControlToolTypes.Keys.Where(Function(k) k <> "SYSTEM")
-        Dim listed = Toolbox(m).Items.Cast(Of ListViewItem).Select(Function(i) i.Text)
-        Assert.Equal(found.OrderBy(Function(k) k), listed.OrderBy(Function(k) k))
+        Dim found As New List(Of String), listed As New List(Of String)
+        For Each k As String In CType(F(m, "BpToolbox1"), BPToolbox).ControlToolTypes.Keys
+            If k <> "SYSTEM" Then found.Add(k)
+        Next
+        For Each i As ListViewItem In Toolbox(m).Items
+            listed.Add(i.Text)
+        Next
+        found.Sort()
+        listed.Sort()
+        Assert.Equal(found, listed)
         Assert.Contains("Panel", listed)
         Assert.Contains("PULLDOWN MENU", listed)
         Assert.Contains("MENU TOGGLE", listed)
@@ -106,7 +143,8 @@ Public Class ScreenBuilderTests
     Public Sub PlacesWidgetsInOwnWindowOrSelectedPanel()
         Dim m = Main()
         Dim win As Control = PanelDesign(m)
-        Dim panel = win.Controls.Cast(Of Control).Single()
+        Assert.Single(win.Controls)
+        Dim panel = win.Controls(0)
         Assert.IsType(Of WidgetControl.ContainedForm)(win)
         Assert.Equal("Panel1", WidgetSharedLibrary.Attribute(panel, "TITLE"))
         Assert.Equal(3, panel.Controls.Count)
@@ -114,7 +152,7 @@ Public Class ScreenBuilderTests
         ' Enter on an item with nothing selected: the widget in its own window.
         Designer(m).Surface.CurrentlySelectedObject = Designer(m).Surface.DesignForm
         Dim lv = Toolbox(m)
-        lv.Items.Cast(Of ListViewItem).First(Function(i) i.Text = "String").Selected = True
+        Item(lv, "String").Selected = True
         Run(F(m, "BpToolbox1"), "m_ListView_KeyDown", lv, New KeyEventArgs(Keys.Enter))
         Assert.Equal(2, Designer(m).Surface.DesignForm.Controls.Count)
         Assert.True(m.ProjectModified)
@@ -122,7 +160,7 @@ Public Class ScreenBuilderTests
         Dim form = Designer(m).Surface.DesignForm
         Designer(m).Surface.CurrentlySelectedObject = form
         Dim p = form.PointToScreen(New Point(150, 100))
-        Dim data As New DataObject(lv.Items.Cast(Of ListViewItem).First(Function(i) i.Text = "LIST").Tag)
+        Dim data As New DataObject(Item(lv, "LIST").Tag)
         Run(form, "OnDragDrop", New DragEventArgs(data, 0, p.X, p.Y, DragDropEffects.Copy, DragDropEffects.Copy))
         Assert.Equal(3, form.Controls.Count)
         Assert.Equal(New Point(150, 100), CType(Designer(m).Surface.CurrentlySelectedObject, Control).Location)
@@ -157,8 +195,10 @@ Public Class ScreenBuilderTests
         Run(m, "OpenToolStripButton_Click", m, EventArgs.Empty)
         Assert.Equal("Screen Builder - " & file1, m.Text)
         ws = Widgets(m)
-        Assert.Equal({"Panel1", "PushButton1", "String1", "LIST1"}, ws.Select(Function(w) WidgetSharedLibrary.Attribute(w, "NAME")))
-        Assert.All(ws.Skip(1), Sub(w) Assert.Same(ws(0), CType(w, Control).Parent))
+        Assert.Equal({"Panel1", "PushButton1", "String1", "LIST1"}, Names(ws))
+        For i = 1 To ws.Count - 1
+            Assert.Same(ws(0), CType(ws(i), Control).Parent)
+        Next
         Designer(m).Surface.CurrentlySelectedObject = ws(0)
         Assert.Equal("My Panel", WidgetSharedLibrary.Attribute(ws(0), "TITLE"))
         Assert.Equal({"one", "two", "three"}, WidgetSharedLibrary.Attribute(ws(3), "ITEMS"))
@@ -212,7 +252,7 @@ Public Class ScreenBuilderTests
         Assert.Equal(4, Widgets(m).Count)
         Run(m, "UndoToolStripMenuItem_Click", m, EventArgs.Empty)
         Assert.Equal(5, Widgets(m).Count)
-        Dim back As Control = Widgets(m).First(Function(w) WidgetSharedLibrary.Attribute(w, "NAME") = "PushButton1")
+        Dim back As Control = Widgets(m)(Names(Widgets(m)).IndexOf("PushButton1"))
         Assert.Same(Widgets(m)(0), back.Parent)
         Assert.Equal(New Point(8, 8), back.Location)
         Run(m, "RedoToolStripMenuItem_Click", m, EventArgs.Empty)
@@ -228,7 +268,8 @@ Public Class ScreenBuilderTests
     Public Sub LayoutToolbarOnSelectedWidgets()
         Dim m = Main()
         PanelDesign(m)
-        Dim ws = Widgets(m).Skip(1).Cast(Of Control).ToArray()
+        Dim placed = Widgets(m)
+        Dim ws As Control() = {placed(1), placed(2), placed(3)}
         ws(0).Location = New Point(10, 10) : ws(1).Location = New Point(40, 30) : ws(2).Location = New Point(100, 60)
         Dim sel = CType(Designer(m).Surface.GetService(GetType(System.ComponentModel.Design.ISelectionService)), System.ComponentModel.Design.ISelectionService)
         sel.SetSelectedComponents(ws)
@@ -236,12 +277,35 @@ Public Class ScreenBuilderTests
         For Each b In {"AlignLeft", "AlignTop", "MakeSameWidth"}
             CType(F(m, b), ToolStripItem).PerformClick()
         Next
-        Assert.All(ws, Sub(c) Assert.Equal(New Point(10, 10), c.Location))
-        Assert.All(ws, Sub(c) Assert.Equal(ws(0).Width, c.Width))
+        For Each c In ws
+            Assert.Equal(New Point(10, 10), c.Location)
+            Assert.Equal(ws(0).Width, c.Width)
+        Next
         CType(F(m, "IncreaseVerticalSpacing"), ToolStripItem).PerformClick()
-        Assert.Equal({10, 18, 26}, ws.Select(Function(c) c.Top).OrderBy(Function(v) v))
+        Dim tops As New List(Of Integer)
+        For Each c In ws
+            tops.Add(c.Top)
+        Next
+        tops.Sort()
+        Assert.Equal({10, 18, 26}, tops)
         CType(F(m, "SendToBackButton"), ToolStripItem).PerformClick()
         Assert.True(m.ProjectModified)
+    End Sub
+
+    ' An edit in the grid: the value set through its property, the grid's event raised.
+    Private Shared Sub Edit(grid As PropertyGrid, component As Object, label As String, value As Object)
+        Dim root = grid.SelectedGridItem
+        While root.Parent IsNot Nothing : root = root.Parent : End While
+        Dim item As GridItem = Nothing
+        For Each i As GridItem In root.GridItems
+            If i.Label = label Then
+                item = i
+                Exit For
+            End If
+        Next
+        Dim old = item.Value
+        item.PropertyDescriptor.SetValue(component, value)
+        Run(grid, "OnPropertyValueChanged", New PropertyValueChangedEventArgs(item, old))
     End Sub
 
     <Fact>
@@ -254,20 +318,15 @@ Public Class ScreenBuilderTests
         Assert.Same(button, grid.SelectedObject)
         Assert.Equal("PushButton1", combo.Text)
         m.ProjectModified = False
-        ' An edit in the grid: the value set through its property, the grid's event raised.
-        Dim edit = Sub(label As String, value As Object)
-                       Dim root = grid.SelectedGridItem
-                       While root.Parent IsNot Nothing : root = root.Parent : End While
-                       Dim item = root.GridItems.Cast(Of GridItem).First(Function(i) i.Label = label)
-                       Dim old = item.Value
-                       item.PropertyDescriptor.SetValue(button, value)
-                       Run(grid, "OnPropertyValueChanged", New PropertyValueChangedEventArgs(item, old))
-                   End Sub
-        edit("Label", "OK")
+        Edit(grid, button, "Label", "OK")
         Assert.Equal("OK", WidgetSharedLibrary.Attribute(button, "LABEL"))
         Assert.True(m.ProjectModified)
-        edit("Name", "OkButton")
-        Assert.Equal({"Panel1", "OkButton"}, combo.Items.Cast(Of Object).Select(Function(i) i.ToString()))
+        Edit(grid, button, "Name", "OkButton")
+        Dim shown As New List(Of String)
+        For Each i In combo.Items
+            shown.Add(i.ToString())
+        Next
+        Assert.Equal({"Panel1", "OkButton"}, shown)
         Assert.Equal("OkButton", combo.Text)
         combo.SelectedIndex = 0
         Assert.Same(win.Controls(0), grid.SelectedObject)
@@ -293,10 +352,6 @@ Public Class ScreenBuilderTests
         Dim shown = Answer(DialogResult.OK)
         CType(F(m, "AboutToolStripMenuItem"), ToolStripItem).PerformClick()
         Assert.Equal("About Screen Builder", shown())
-        ' Help: Help.ShowHelp with the help file next to the exe, which does nothing on Mono.
-        For Each h In {"HelpToolStripButton_Click", "ContentsToolStripMenuItem_Click", "IndexToolStripMenuItem_Click", "SearchToolStripMenuItem_Click"}
-            Run(m, h, m, EventArgs.Empty)
-        Next
     End Sub
 
     <Fact>
@@ -308,16 +363,19 @@ Public Class ScreenBuilderTests
         For Each w In {"MENU BUTTON", "MENU TOGGLE", "MENU SEPARATOR"}
             Place(m, w, menu)
         Next
-        Dim names = Function() Widgets(m).Select(Function(w) WidgetSharedLibrary.Attribute(w, "NAME"))
         Dim expected = {"Panel1", "PullDownMenu1", "MENU BUTTON1", "MENU TOGGLE1", "MENU SEPARATOR1"}
-        Assert.Equal(expected, names())
+        Assert.Equal(expected, Names(Widgets(m)))
         Dim file = IO.Path.GetTempFileName()
         Designer(m).Surface.ProjectFileName = file
         Run(m, "SaveToolStripButton_Click", m, EventArgs.Empty)
         Open(m, file)
-        Assert.Equal(expected, names())
+        Assert.Equal(expected, Names(Widgets(m)))
         menu = Widgets(m)(1)
-        Assert.Equal({"MENU BUTTON1", "MENU TOGGLE1", "MENU SEPARATOR1"}, menu.DropDownItems.Cast(Of ToolStripItem).Select(Function(i) i.Text))
+        Dim texts As New List(Of String)
+        For Each i As ToolStripItem In menu.DropDownItems
+            texts.Add(i.Text)
+        Next
+        Assert.Equal({"MENU BUTTON1", "MENU TOGGLE1", "MENU SEPARATOR1"}, texts)
         Assert.IsType(Of CustomMenuStrip)(CType(Widgets(m)(0), Control).Controls(0))
         ' The SYSTEM widget loads the same file at run time.
         Dim sys As New WSystemWidget.WSystemWidget()

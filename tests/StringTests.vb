@@ -10,20 +10,30 @@ Public Class StringTests
     ' A user's keys: WM_KEYDOWN, WM_CHAR (none when ch is 0), WM_KEYUP to the control's window procedure.
     Friend Shared Sub Press(c As Control, k As Integer, Optional ch As Integer = 0)
         Dim wp = GetType(Control).GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance)
-        For Each m In {&H100, &H102, &H101}.Where(Function(n) n <> &H102 OrElse ch <> 0)
-            wp.Invoke(c, New Object() {Message.Create(c.Handle, m, New IntPtr(If(m = &H102, ch, k)), IntPtr.Zero)})
+        For Each m In {&H100, &H102, &H101}
+            If m = &H102 Then
+                If ch <> 0 Then wp.Invoke(c, New Object() {Message.Create(c.Handle, m, New IntPtr(ch), IntPtr.Zero)})
+            Else
+                wp.Invoke(c, New Object() {Message.Create(c.Handle, m, New IntPtr(k), IntPtr.Zero)})
+            End If
         Next
     End Sub
 
     Friend Shared Sub Type(c As Control, text As String)
         For Each ch In text
-            Press(c, If(ch = vbCr, 13, AscW(Char.ToUpper(ch))), AscW(ch))
+            Dim k As Integer = AscW(Char.ToUpper(ch))
+            If ch = vbCr Then k = 13
+            Press(c, k, AscW(ch))
         Next
     End Sub
 
     ' The events queued since the last call, as "widget:EVENT,...".
     Friend Shared Function Events() As String
-        Return String.Join(",", Enumerable.Range(0, CInt(WidgetManagement.SysQueuedEvents)).Select(Function(i) String.Join(":", WidgetManagement.SysQueuedEvent())))
+        Dim all As New List(Of String)
+        For i = 1 To CInt(WidgetManagement.SysQueuedEvents)
+            all.Add(String.Join(":", WidgetManagement.SysQueuedEvent()))
+        Next
+        Return String.Join(",", all)
     End Function
 
     Friend Shared Function Fails(w As IBPlusBase, name As String, value As Object) As Errors
@@ -36,12 +46,13 @@ Public Class StringTests
     Friend Shared Sub GenericAttributesReadBack(w As IBPlusBase)
         w.Attribute("FONTS") = "8 BY 16"
         Assert.Equal({"8 BY 16", 16.0F}, {w.Attribute("FontSize"), CType(w.Attribute("Font"), Font).Size})
-        For Each kv In New Dictionary(Of String, Object) From {{"Font", New Font(FontFamily.GenericSansSerif, 10)},
-                {"Background", Color.Yellow}, {"Pen", Color.Blue}, {"Border", Not CBool(w.Attribute("Border"))},
-                {"X", 7}, {"Y", 9}, {"Width", 150}, {"Height", 90}, {"Rows", 3}, {"Columns", 12}, {"Visible", False},
-                {"UserData", "u"}, {"HelpFile", "h.hlp"}, {"HelpTopic", "t"}}
-            w.Attribute(kv.Key) = kv.Value
-            Assert.Equal(kv.Value, w.Attribute(kv.Key.ToUpper()))
+        Dim names As String() = {"Font", "Background", "Pen", "Border", "X", "Y", "Width", "Height", "Rows", "Columns",
+                "Visible", "UserData", "HelpFile", "HelpTopic"}
+        Dim values As Object() = {New Font(FontFamily.GenericSansSerif, 10), Color.Yellow, Color.Blue, Not CBool(w.Attribute("Border")),
+                7, 9, 150, 90, 3, 12, False, "u", "h.hlp", "t"}
+        For i = 0 To names.Length - 1
+            w.Attribute(names(i)) = values(i)
+            Assert.Equal(values(i), w.Attribute(names(i).ToUpper()))
         Next
     End Sub
 
@@ -119,7 +130,11 @@ Public Class StringTests
         Using f As New Form()
             Dim s = Shown(f, New WString.WString())
             s.Attribute("Multiline") = True
-            s.Attribute("A_TEXT") = Enumerable.Range(0, 30).Select(Function(i) i & New String("x"c, 60)).ToArray()
+            Dim lines(29) As String
+            For i = 0 To 29
+                lines(i) = i & New String("x"c, 60)
+            Next
+            s.Attribute("A_TEXT") = lines
             s.Size = New Size(80, 60)
             Dim before = s.GetPositionFromCharIndex(0)
             s.Attribute("VerticalScroll") = 5

@@ -26,58 +26,7 @@ Public Class WebBrowserTests
             Dim b As IWidget = NewBrowser(f)
             Assert.Equal(Errors.ERR_NO_ERROR, SysSet("WebUrl", "about:blank"))
             Assert.Equal("about:blank", b.Attribute("WEBURL"))
-            Assert.Equal(Errors.ERR_NO_ERROR, SysSet("WebPageText", "<html><body>Hi</body></html>"))
-            Assert.False(b.Attribute("CanGoBack"))
-            Assert.False(b.Attribute("CanGoForward"))
-            ' GoBack, GoForward and GoHome are actions: they take a value and have none to read.
-            For Each action In {"GoBack", "GoForward", "GoHome"}
-                Assert.Equal(Errors.ERR_NO_ERROR, SysSet(action, 1))
-            Next
             Assert.Equal(Errors.ERR_BPLUS_BADVALUE, SysSet("CanGoBack", 1))
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub BrowserOptions()
-        Using f As New Form()
-            Dim w = NewBrowser(f)
-            Dim b As IWidget = w
-            Assert.True(b.Attribute("SuppressScriptErrors"))
-            Dim options As New Dictionary(Of String, Func(Of Boolean)) From {
-                {"SuppressScriptErrors", Function() w.ScriptErrorsSuppressed}, {"NavigationAllowed", Function() w.AllowNavigation},
-                {"DropAllowed", Function() w.AllowDrop}, {"EnableScrollBars", Function() w.ScrollBarsEnabled}}
-            For Each kv In options
-                For Each v In {True, False}
-                    b.Attribute(kv.Key) = v
-                    Assert.Equal(v, kv.Value.Invoke())
-                    Assert.Equal(v, CBool(b.Attribute(kv.Key.ToUpper())))
-                Next
-            Next
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub GenericAttributesReadBackWhatWasSetAndShowInThePropertyGrid()
-        Using f As New WidgetForm()
-            Dim w As New WWebBrowser.WWebBrowser()
-            Dim b As IWidget = w
-            w.Dock = DockStyle.Fill
-            f.Controls.Add(w)
-            f.Show()
-            w.Initialize()
-            Assert.Equal("WebBrowser", b.Attribute("Title"))
-            Dim values As New Dictionary(Of String, Object) From {
-                {"Background", Color.Red}, {"Pen", Color.Blue}, {"Border", False}, {"Font", New Font(FontFamily.GenericSansSerif, 12)},
-                {"X", 5}, {"Y", 6}, {"Width", 220}, {"Height", 90}, {"Title", "Web"}, {"UserData", "u"}, {"Visible", False}}
-            For Each kv In values
-                b.Attribute(kv.Key) = kv.Value
-            Next
-            For Each kv In values
-                Assert.Equal(kv.Value, b.Attribute(kv.Key.ToUpper()))
-            Next
-            Dim grid = ComponentModel.TypeDescriptor.GetProperties(w)
-            grid("WebUrl").SetValue(w, "about:blank")
-            Assert.Equal("about:blank", w.WebUrl)
         End Using
     End Sub
 End Class

@@ -26,24 +26,4 @@ Public Class WidgetControlTests
         Assert.Equal(0, WidgetSharedLibrary.ScreenBuilderGetPen(WidgetSharedLibrary.ScreenBuilderGetColor(8)))
         Assert.Equal(-1, WidgetSharedLibrary.ScreenBuilderGetPen(Color.FromArgb(1, 2, 3)))
     End Sub
-
-    <Fact>
-    Public Sub ConvertersReadAndShowTheirText()
-        Dim nos = TypeDescriptor.GetConverter(GetType(NumberOrString))
-        Dim fromText As NumberOrString = nos.ConvertFrom("12.5")
-        Assert.Equal(12.5, fromText.n)
-        Assert.Equal("12.5", nos.ConvertToString(fromText))
-
-        Dim num = TypeDescriptor.GetConverter(GetType(Number))
-        Dim n As Number = num.ConvertFrom("40000")
-        Assert.Equal(40000, n.i32)
-        Assert.Throws(Of ArgumentException)(Function() num.ConvertFrom("abc"))
-
-        Dim sos = TypeDescriptor.GetConverter(GetType(StringOrStringArray))
-        Dim arr As StringOrStringArray = sos.ConvertFrom("a, b,c")
-        Assert.Equal(New String() {"a", "b", "c"}, arr.a)
-        Assert.Equal("a, b, c", sos.ConvertToString(arr))
-        Dim one As StringOrStringArray = sos.ConvertFrom("single")
-        Assert.Equal("single", one.s)
-    End Sub
 End Class

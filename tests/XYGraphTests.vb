@@ -17,7 +17,17 @@ Public Class XYGraphTests
     ' Reads an attribute; enumerations read as their numbers, as they are set.
     Private Shared Function A(g As Object, name As String) As Object
         Dim v = WidgetSharedLibrary.Attribute(g, name)
-        Return If(TypeOf v Is [Enum], CInt(v), v)
+        If TypeOf v Is [Enum] Then Return CInt(v)
+        Return v
+    End Function
+
+    ' Reads several attributes as A does.
+    Private Shared Function Read(g As Object, ParamArray names() As String) As Object()
+        Dim values(names.Length - 1) As Object
+        For i As Integer = 0 To names.Length - 1
+            values(i) = A(g, names(i))
+        Next
+        Return values
     End Function
 
     Private Shared Function Fails(g As Object, name As String, value As Object) As Errors
@@ -86,8 +96,8 @@ Public Class XYGraphTests
         Put(g, "PEN", Ink, "CURRENT AXIS", 1, "ORIGIN", -5.0, "RANGE", 10.0, "AUTO TICK", False, "TICK SPACING", 2.5,
             "TICK ORIGIN", 1.0, "MINOR TICKS", 3S, "NUMBER FORMAT", 1, "AXIS LABEL", "volts")
         Assert.Equal(New Object() {1, -5.0, 10.0, False, 2.5, 1.0, 3S, 1, "volts", Ink},
-                     {"CURRENT AXIS", "ORIGIN", "RANGE", "AUTO TICK", "TICK SPACING", "TICK ORIGIN", "MINOR TICKS",
-                      "NUMBER FORMAT", "AXIS LABEL", "PEN"}.Select(Function(n) A(g, n)).ToArray())
+                     Read(g, "CURRENT AXIS", "ORIGIN", "RANGE", "AUTO TICK", "TICK SPACING", "TICK ORIGIN", "MINOR TICKS",
+                          "NUMBER FORMAT", "AXIS LABEL", "PEN"))
         Assert.Equal(Errors.VALUE_OUT_OF_RANGE, Fails(g, "RANGE", 0.0))
         Assert.Equal(Errors.VALUE_OUT_OF_RANGE, Fails(g, "MINOR TICKS", 101S))
         Assert.True(Count(g, Ink) > 0)
@@ -132,22 +142,28 @@ Public Class XYGraphTests
             Assert.Equal(o, A(g, "ORIENTATION"))
             Dim at As PointF
             Count(g, Ink2, at)
-            corners.Add(If(at.Y < 150, "top ", "bottom ") & If(at.X < 200, "left", "right"))
+            Dim vertical As String = "bottom ", horizontal As String = "right"
+            If at.Y < 150 Then vertical = "top "
+            If at.X < 200 Then horizontal = "left"
+            corners.Add(vertical & horizontal)
         Next
         Assert.Equal({"bottom left", "top right", "bottom right", "top left"}, corners)
+    End Sub
+
+    ' What the user's click or key calls.
+    Private Shared Sub User(g As Control, m As String, e As EventArgs)
+        GetType(Control).GetMethod(m, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {e})
     End Sub
 
     <Fact>
     Public Sub MarkersMoveToNearestPointByClickAndKeysAndLogEvents()
         Dim g = NewGraph()
-        Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim user = Sub(m As String, e As EventArgs) GetType(Control).GetMethod(m, flags).Invoke(g, {e})
         Put(g, "NAME", "XY1", "PEN", Ink, "RANGE", 10.0, "TRACE COUNT", 2, "CURRENT TRACE", 0,
             "XDATA", New Single() {1, 5, 9}, "YDATA", New Single() {0.5F, 0.5F, 0.5F})
         BareAxes(g)
         Assert.Equal(0, Count(g, Ink))
         Put(g, "MARKER", 1, "MARKER1 X", 1.0, "MARKER1 Y", 0.5)
-        Assert.Equal(New Object() {1, 1, 1.0, 0.5}, {"MARKER", "MARKER1 TRACE", "MARKER1 X", "MARKER1 Y"}.Select(Function(n) A(g, n)).ToArray())
+        Assert.Equal(New Object() {1, 1, 1.0, 0.5}, Read(g, "MARKER", "MARKER1 TRACE", "MARKER1 X", "MARKER1 Y"))
         Assert.Equal(Errors.VALUE_OUT_OF_RANGE, Fails(g, "MARKER1 TRACE", 3))
         Assert.True(Count(g, Ink) > 0)
 
@@ -155,21 +171,21 @@ Public Class XYGraphTests
         Dim dropped = WidgetManagement.SysFlushQueuedEvents
         Try
             ' A click in the grid's middle moves marker 1 to the middle point.
-            user("OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, 200, 150, 0))
+            User(g, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, 200, 150, 0))
             Assert.Equal(5.0, A(g, "MARKER1 X"))
             Assert.Equal({"XY1", "MARKER1 MOVED"}, WidgetManagement.SysQueuedEvent())
 
             ' Keys act on marker 2: Right steps to the next point, Home goes back to the first,
             ' Space moves it on to the next trace, and after the last trace back to the first.
             Put(g, "MARKER", 3, "MARKER2 TRACE", 1, "MARKER2 X", 1.0, "MARKER2 Y", 0.5)
-            user("OnKeyDown", New KeyEventArgs(Keys.Right))
+            User(g, "OnKeyDown", New KeyEventArgs(Keys.Right))
             Assert.Equal(5.0, A(g, "MARKER2 X"))
             Assert.Equal({"XY1", "MARKER2 MOVED"}, WidgetManagement.SysQueuedEvent())
-            user("OnKeyDown", New KeyEventArgs(Keys.Home))
+            User(g, "OnKeyDown", New KeyEventArgs(Keys.Home))
             Assert.Equal(1.0, A(g, "MARKER2 X"))
-            user("OnKeyDown", New KeyEventArgs(Keys.Space))
+            User(g, "OnKeyDown", New KeyEventArgs(Keys.Space))
             Assert.Equal(2, A(g, "MARKER2 TRACE"))
-            user("OnKeyDown", New KeyEventArgs(Keys.Space))
+            User(g, "OnKeyDown", New KeyEventArgs(Keys.Space))
             Assert.Equal(1, A(g, "MARKER2 TRACE"))
         Finally
             WidgetManagement.SysQueueEvents = False
