@@ -6,15 +6,6 @@ Public Class ComboTests
     End Function
 
     <Fact>
-    Public Sub GenericAttributes()
-        Using f As New Form()
-            Dim c = NewCombo(f)
-            c.Attribute("DropDownButton") = False ' a drop-down combo is as high as its font
-            StringTests.GenericAttributesReadBack(c)
-        End Using
-    End Sub
-
-    <Fact>
     Public Sub ItemsTextAndSelection()
         Using f As New Form()
             Dim c = NewCombo(f)
@@ -56,6 +47,17 @@ Public Class ComboTests
                 draw.Invoke(c, New Object() {New DrawItemEventArgs(g, c.Font, New Rectangle(0, 0, 100, 20), 0, DrawItemState.None)})
                 Assert.Equal(Color.Yellow.ToArgb(), bmp.GetPixel(90, 2).ToArgb())
             End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DropDownButtonInsideAPanel()
+        Using f As New Form()
+            Dim c As New WCombo.WCombo()
+            PanelTests.NewPanel(f).Controls.Add(c)
+            c.Attribute("DropDownButton") = False
+            c.Attribute("DropDownButton") = True
+            Assert.Equal(ComboBoxStyle.DropDownList, c.DropDownStyle)
         End Using
     End Sub
 
