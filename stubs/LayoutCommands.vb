@@ -29,19 +29,58 @@ Public Class LayoutCommands
         Dim id As System.ComponentModel.Design.CommandID = CType(sender, System.ComponentModel.Design.MenuCommand).CommandID
         Dim selection = CType(m_services.GetService(GetType(System.ComponentModel.Design.ISelectionService)), System.ComponentModel.Design.ISelectionService)
         Dim changes = CType(m_services.GetService(GetType(System.ComponentModel.Design.IComponentChangeService)), System.ComponentModel.Design.IComponentChangeService)
+        Dim root As Object = CType(m_services.GetService(GetType(System.ComponentModel.Design.IDesignerHost)), System.ComponentModel.Design.IDesignerHost).RootComponent
         Dim primary As Control = TryCast(selection.PrimarySelection, Control)
         If primary Is Nothing Then Return
+        ' The selected controls by left edge, by top edge and in the order the z-order commands take
+        ' them (the front-most last to the front, the back-most last to the back), equal keys in
+        ' selection order. The design form (which Mono's Select All selects too) takes no part, and
+        ' a control whose container is also selected, as a widget docked in its window, moves with it.
+        Dim byX As New List(Of Control), byY As New List(Of Control), byZ As New List(Of Control)
+        Dim keysX As New List(Of Integer), keysY As New List(Of Integer), keysZ As New List(Of Integer)
+        Dim first As Control = Nothing
+        For Each o As Object In selection.GetSelectedComponents()
+            Dim c As Control = TryCast(o, Control)
+            If c IsNot Nothing AndAlso c IsNot root AndAlso c.Parent IsNot Nothing Then
+                If c.Parent Is root OrElse Not selection.GetComponentSelected(c.Parent) Then
+                    If first Is Nothing Then first = c
+                    InsertBy(byX, keysX, c, c.Left)
+                    Dim z As Integer = c.Parent.Controls.GetChildIndex(c)
+                    If id Is System.ComponentModel.Design.StandardCommands.BringToFront OrElse id Is System.ComponentModel.Design.StandardCommands.BringForward Then z = -z
+                    InsertBy(byZ, keysZ, c, z)
+                End If
+            End If
+        Next
+        For Each c As Control In byX
+            InsertBy(byY, keysY, c, c.Top)
+        Next
+        ' The reference is the primary selection, else the window or container it moves with, else
+        ' the first control moved (Mono's Select All makes the design form the primary selection).
+        While primary IsNot Nothing AndAlso Not byX.Contains(primary)
+            primary = primary.Parent
+        End While
+        If primary Is Nothing Then primary = first
+        If primary Is Nothing Then Return
         Dim p As Rectangle = primary.Bounds
-        Dim byX As List(Of Control) = selection.GetSelectedComponents().OfType(Of Control)().OrderBy(Function(c) c.Left).ToList()
-        Dim byY As List(Of Control) = byX.OrderBy(Function(c) c.Top).ToList()
         ' The gaps that spread the controls evenly between the first and the last.
         Dim gapX As Integer = 0, gapY As Integer = 0
         If byX.Count > 1 Then
-            gapX = (byX.Max(Function(c) c.Right) - byX(0).Left - byX.Sum(Function(c) c.Width)) \ (byX.Count - 1)
-            gapY = (byY.Max(Function(c) c.Bottom) - byY(0).Top - byY.Sum(Function(c) c.Height)) \ (byY.Count - 1)
+            Dim right As Integer = byX(0).Right, bottom As Integer = byY(0).Bottom, widths As Integer = 0, heights As Integer = 0
+            For Each c As Control In byX
+                right = Math.Max(right, c.Right)
+                bottom = Math.Max(bottom, c.Bottom)
+                widths += c.Width
+                heights += c.Height
+            Next
+            gapX = (right - byX(0).Left - widths) \ (byX.Count - 1)
+            gapY = (bottom - byY(0).Top - heights) \ (byY.Count - 1)
         End If
-        Dim x As Integer = If(byX.Count > 0, byX(0).Left, 0), y As Integer = If(byY.Count > 0, byY(0).Top, 0)
-        For Each c As Control In byX
+        Dim order As List(Of Control) = byX
+        If id Is System.ComponentModel.Design.StandardCommands.BringToFront OrElse id Is System.ComponentModel.Design.StandardCommands.SendToBack OrElse _
+            id Is System.ComponentModel.Design.StandardCommands.BringForward OrElse id Is System.ComponentModel.Design.StandardCommands.SendBackward Then
+            order = byZ
+        End If
+        For Each c As Control In order
             Dim b As Rectangle = c.Bounds
             Dim i As Integer = byX.IndexOf(c), j As Integer = byY.IndexOf(c)
             If id Is System.ComponentModel.Design.StandardCommands.AlignLeft Then
@@ -62,13 +101,27 @@ Public Class LayoutCommands
             ElseIf id Is System.ComponentModel.Design.StandardCommands.SizeToControlHeight Then
                 b.Height = p.Height
             ElseIf id Is System.ComponentModel.Design.StandardCommands.HorizSpaceMakeEqual Then
-                b.X = byX(0).Left + byX.Take(i).Sum(Function(o) o.Width + gapX)
+                b.X = byX(0).Left
+                For k As Integer = 0 To i - 1
+                    b.X += byX(k).Width + gapX
+                Next
             ElseIf id Is System.ComponentModel.Design.StandardCommands.HorizSpaceIncrease OrElse id Is System.ComponentModel.Design.StandardCommands.HorizSpaceDecrease Then
-                b.X += If(id Is System.ComponentModel.Design.StandardCommands.HorizSpaceIncrease, i, -i) * GridStep
+                If id Is System.ComponentModel.Design.StandardCommands.HorizSpaceIncrease Then
+                    b.X += i * GridStep
+                Else
+                    b.X -= i * GridStep
+                End If
             ElseIf id Is System.ComponentModel.Design.StandardCommands.VertSpaceMakeEqual Then
-                b.Y = byY(0).Top + byY.Take(j).Sum(Function(o) o.Height + gapY)
+                b.Y = byY(0).Top
+                For k As Integer = 0 To j - 1
+                    b.Y += byY(k).Height + gapY
+                Next
             ElseIf id Is System.ComponentModel.Design.StandardCommands.VertSpaceIncrease OrElse id Is System.ComponentModel.Design.StandardCommands.VertSpaceDecrease Then
-                b.Y += If(id Is System.ComponentModel.Design.StandardCommands.VertSpaceIncrease, j, -j) * GridStep
+                If id Is System.ComponentModel.Design.StandardCommands.VertSpaceIncrease Then
+                    b.Y += j * GridStep
+                Else
+                    b.Y -= j * GridStep
+                End If
             Else
                 ' Z-order: the front of a parent's controls is index 0.
                 If id Is System.ComponentModel.Design.StandardCommands.BringToFront Then c.BringToFront()
@@ -81,5 +134,16 @@ Public Class LayoutCommands
             If b.Location <> c.Location Then TypeDescriptor.GetProperties(c)("Location").SetValue(c, b.Location)
             If b.Size <> c.Size Then TypeDescriptor.GetProperties(c)("Size").SetValue(c, b.Size)
         Next
+    End Sub
+
+    ' Puts c into the list before the first control with a greater key, so equal keys keep their
+    ' order.
+    Private Shared Sub InsertBy(ByVal list As List(Of Control), ByVal keys As List(Of Integer), ByVal c As Control, ByVal key As Integer)
+        Dim i As Integer = 0
+        While i < keys.Count AndAlso keys(i) <= key
+            i += 1
+        End While
+        list.Insert(i, c)
+        keys.Insert(i, key)
     End Sub
 End Class

@@ -327,4 +327,72 @@ Public Class ScreenBuilderTests
         Assert.Equal(Errors.ERR_NO_ERROR, WidgetManagement.GetLastError())
         Assert.Equal(5, sys.Widgets)
     End Sub
+
+    <Fact>
+    Public Sub AddToCurrentWidgetFromTheToolboxMenu()
+        Dim m = Main()
+        Dim win As Control = Place(m, "Panel")
+        Designer(m).Surface.CurrentlySelectedObject = win
+        For Each i As ListViewItem In Toolbox(m).Items
+            i.Selected = i.Text = "String"
+        Next
+        Run(F(m, "BpToolbox1"), "m_addWidgetMenuItem_Click", Nothing, EventArgs.Empty)
+        Assert.Equal("String1", WidgetSharedLibrary.Attribute(win.Controls(0).Controls(0), "NAME"))
+    End Sub
+
+    <Fact>
+    Public Sub LayoutOfWindowsAfterSelectAllAndZOrderOfSeveral()
+        Dim m = Main()
+        Dim win1 As Control = Place(m, "String"), win2 As Control = Place(m, "LIST")
+        win1.Location = New Point(40, 100)
+        win2.Location = New Point(120, 60)
+        m.PerformAction("SelectAll")
+        CType(F(m, "AlignLeft"), ToolStripItem).PerformClick()
+        Assert.Equal({100, 60}, {win1.Top, win2.Top})
+        Assert.Equal(win1.Left, win2.Left)
+        ' Three widgets of a panel, the front-most on the right: the order among them is kept.
+        Dim panel As Control = PanelDesign(m).Controls(0)
+        Dim ws As Control() = {panel.Controls(0), panel.Controls(1), panel.Controls(2)}
+        For i = 0 To 2
+            ws(i).Location = New Point(100 - 40 * i, 10)
+        Next
+        Dim sel = CType(Designer(m).Surface.GetService(GetType(System.ComponentModel.Design.ISelectionService)), System.ComponentModel.Design.ISelectionService)
+        sel.SetSelectedComponents(ws)
+        For Each b In {"SendToBackButton", "BringToFrontButton"}
+            CType(F(m, b), ToolStripItem).PerformClick()
+            For i = 0 To 2
+                Assert.Same(ws(i), panel.Controls(i))
+            Next
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub PenShownAndTypedAsItsNumberInTheGrid()
+        Dim m = Main()
+        Dim button As Control = Place(m, "PushButton", Place(m, "Panel"))
+        Dim grid As PropertyGrid = F(m, "PropertyGrid1")
+        Dim root = grid.SelectedGridItem
+        While root.Parent IsNot Nothing
+            root = root.Parent
+        End While
+        Dim pen As GridItem = Nothing
+        For Each item As GridItem In root.GridItems
+            If item.Label = "Pen" Then pen = item
+        Next
+        ' As the pen editor gives it: the swatch colour of pen 2.
+        pen.PropertyDescriptor.SetValue(button, Color.FromArgb(255, 0, 0))
+        Assert.Equal("2", F(pen, "ValueText"))
+        Run(pen, "SetValue", "4", Nothing)
+        Assert.Equal(Color.FromArgb(0, 255, 0), button.ForeColor)
+    End Sub
+
+    <Fact>
+    Public Sub ClickOnAComboLeavesTheMouseFree()
+        Dim m = Main()
+        Dim combo As ComboBox = Place(m, "Combo").Controls(0)
+        ' The press reaches the combo's text box, which hands it to the combo.
+        Dim text As Control = GetType(ComboBox).GetField("textbox_ctrl", All).GetValue(combo)
+        Run(text, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0))
+        Assert.False(combo.Capture)
+    End Sub
 End Class

@@ -846,6 +846,17 @@ Public Class WCombo
         End If
     End Sub
 
+    ''' <summary>
+    ''' At design time a press on the combo's text box does not reach the combo's own handler,
+    ''' which takes the mouse (Capture): Mono's designer never hands the combo the release, so the
+    ''' mouse would stay with it.
+    ''' </summary>
+    Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
+        If Not DesignMode Then
+            MyBase.OnMouseDown(e)
+        End If
+    End Sub
+
     Private Sub WCombo_SelectedValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Me.SelectedValueChanged
         If Not m_suspendSelectEvent Then
             If m_PassEvents Then

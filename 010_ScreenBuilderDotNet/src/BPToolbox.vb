@@ -228,7 +228,7 @@ SkipNoPush:
             Dim item As ListViewItem = m_listView.GetItemAt(e.X, e.Y)
             If item Is Nothing = False Then
                 ' Stops LostFocus, which fires when the popup opens, from clearing the item the
-                ' menu acts on. It goes back to False only at the end of the level-zero handler.
+                ' menu acts on. It goes back to False in the menu's handlers.
                 m_suppressfocusLost = True
                 ' Adding to the current widget needs an open designer, so that entry is hidden
                 ' without one.
@@ -245,6 +245,9 @@ SkipNoPush:
         End If
     End Sub
     Private Sub m_addWidgetMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles m_addWidgetMenuItem.Click
+        ' The right-clicked item goes into the selected widget as on a double-click.
+        m_ListView_DoubleClick(sender, e)
+        m_suppressfocusLost = False
     End Sub
     Private Sub m_addLevelZeroMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles m_addLevelZeroMenuItem.Click
         If DesignerHost Is Nothing Then

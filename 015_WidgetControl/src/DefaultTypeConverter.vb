@@ -200,7 +200,7 @@ Public Class PhysicalPenColorUITypeEditor
 End Class
 
 ''' <summary>
-''' Shows known colours through ScreenBuilderGetPen and reads integer strings back through
+''' Shows pen colours as their pen number (ScreenBuilderGetPen) and reads integer strings back through
 ''' ScreenBuilderGetColor.
 ''' </summary>
 Public Class ColorNameTypeConverter
@@ -212,14 +212,23 @@ Public Class ColorNameTypeConverter
 
     Public Overrides Function ConvertTo(context As ITypeDescriptorContext, culture As CultureInfo, value As Object, destinationType As Type) As Object
         If (destinationType Is GetType(String)) AndAlso (value.GetType Is GetType(Color)) Then
-            Dim col As Color = DirectCast(value, Color)
-            ' Colours that are not known colours, and all other conversions, go to the base
-            ' converter.
-            If col.IsKnownColor = True Then
-                Return WidgetSharedLibrary.ScreenBuilderGetPen(col).ToString(culture)
+            Dim pen As Integer = WidgetSharedLibrary.ScreenBuilderGetPen(DirectCast(value, Color))
+            ' Colours that are no pen, and all other conversions, go to the base converter.
+            If pen >= 0 Then
+                Return pen.ToString(culture)
             End If
         End If
         Return MyBase.ConvertTo(context, culture, value, destinationType)
+    End Function
+
+    ''' <summary>
+    ''' Without this the grid takes no typed pen number.
+    ''' </summary>
+    Public Overrides Function CanConvertFrom(context As ITypeDescriptorContext, sourceType As Type) As Boolean
+        If sourceType Is GetType(String) Then
+            Return True
+        End If
+        Return MyBase.CanConvertFrom(context, sourceType)
     End Function
 
     Public Overrides Function ConvertFrom(context As ITypeDescriptorContext, culture As CultureInfo, value As Object) As Object
