@@ -337,6 +337,7 @@ Public Class ScreenBuilderTests
             i.Selected = i.Text = "String"
         Next
         Run(F(m, "BpToolbox1"), "m_addWidgetMenuItem_Click", Nothing, EventArgs.Empty)
+        Application.DoEvents()
         Assert.Equal("String1", WidgetSharedLibrary.Attribute(win.Controls(0).Controls(0), "NAME"))
     End Sub
 

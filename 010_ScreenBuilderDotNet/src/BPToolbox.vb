@@ -245,8 +245,10 @@ SkipNoPush:
         End If
     End Sub
     Private Sub m_addWidgetMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles m_addWidgetMenuItem.Click
-        ' The right-clicked item goes into the selected widget as on a double-click.
-        m_ListView_DoubleClick(sender, e)
+        ' The right-clicked item goes into the selected widget as on a double-click, once the
+        ' right-click has ended: Mono's list selects the item again after the menu closes, and a
+        ' tool left selected is placed again by the next click on the design form.
+        BeginInvoke(New EventHandler(AddressOf m_ListView_DoubleClick), sender, e)
         m_suppressfocusLost = False
     End Sub
     Private Sub m_addLevelZeroMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles m_addLevelZeroMenuItem.Click
