@@ -200,8 +200,8 @@ Public Class PhysicalPenColorUITypeEditor
 End Class
 
 ''' <summary>
-''' Shows pen colours as their pen number (ScreenBuilderGetPen) and reads integer strings back through
-''' ScreenBuilderGetColor.
+''' Shows pen colours as their pen number (ScreenBuilderGetPen) and reads integer strings back
+''' through ScreenBuilderGetColor.
 ''' </summary>
 Public Class ColorNameTypeConverter
     Inherits TypeConverter
