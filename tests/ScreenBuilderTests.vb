@@ -327,4 +327,83 @@ Public Class ScreenBuilderTests
         Assert.Equal(Errors.ERR_NO_ERROR, WidgetManagement.GetLastError())
         Assert.Equal(5, sys.Widgets)
     End Sub
+
+    <Fact>
+    Public Sub DeleteClearsTheGrid()
+        Dim m = Main()
+        Place(m, "String")
+        Dim grid As PropertyGrid = F(m, "PropertyGrid1")
+        Assert.NotNull(grid.SelectedObject)
+        Run(m, "DeleteButton_Click", m, EventArgs.Empty)
+        Assert.Null(grid.SelectedObject)
+    End Sub
+
+    <Fact>
+    Public Sub MenusWithNoPanelOrPullDownAreRefused()
+        Dim m = Main()
+        Dim box = CType(F(m, "BpToolbox1"), BPToolbox)
+        Dim lv = Toolbox(m)
+        Dim asked = Answer(DialogResult.OK)
+        Place(m, "PULLDOWN MENU")
+        Assert.Equal("Cannot Add Widget", asked())
+        Assert.False(box.WillParentSupport(New MenuToolboxItem(), Designer(m).Surface.DesignerHost, False))
+        ' Enter places without that check: the menu items refuse it themselves.
+        For Each w In {"PULLDOWN MENU", "MENU BUTTON"}
+            For Each i As ListViewItem In lv.Items
+                i.Selected = (i.Text = w)
+            Next
+            Answer(DialogResult.OK)
+            Run(box, "m_ListView_KeyDown", lv, New KeyEventArgs(Keys.Enter))
+        Next
+        Assert.Empty(Widgets(m))
+    End Sub
+
+    <Fact>
+    Public Sub PastedStringKeepsItsValueAndUndoTakesItAway()
+        Dim m = Main()
+        PanelDesign(m)
+        Dim str = Widgets(m)(2)
+        WidgetSharedLibrary.Attribute(str, "VALUE") = New StringOrStringArray("hello")
+        Designer(m).Surface.CurrentlySelectedObject = str
+        m.PerformAction("Copy")
+        m.PerformAction("Paste")
+        Dim copy As Control = Widgets(m)(4)
+        Assert.NotNull(copy.Parent)
+        Assert.Equal("hello", CType(WidgetSharedLibrary.Attribute(copy, "VALUE"), StringOrStringArray).s)
+        Run(m, "UndoToolStripMenuItem_Click", m, EventArgs.Empty)
+        Assert.Equal(4, Widgets(m).Count)
+        Assert.False(Widgets(m).Contains(copy))
+    End Sub
+
+    <Fact>
+    Public Sub PasteGoesIntoTheSelectedPanel()
+        Dim m = Main()
+        Dim win As Control = PanelDesign(m)
+        Dim s = Designer(m).Surface
+        s.CurrentlySelectedObject = Widgets(m)(1)
+        m.PerformAction("Copy")
+        s.CurrentlySelectedObject = win
+        m.PerformAction("Paste")
+        Assert.Same(Widgets(m)(0), CType(Widgets(m)(4), Control).Parent)
+        Assert.Equal(1, s.DesignForm.Controls.Count)
+    End Sub
+
+    <Fact>
+    Public Sub DropWithAWindowSelectedMakesANewWindow()
+        Dim m = Main()
+        Dim win As Control = Place(m, "String")
+        Dim at = win.Location
+        Dim form = Designer(m).Surface.DesignForm
+        Dim p = form.PointToScreen(New Point(150, 100))
+        Dim tool As Object = Nothing
+        For Each i As ListViewItem In Toolbox(m).Items
+            If i.Text = "LIST" Then
+                tool = i.Tag
+            End If
+        Next
+        Run(form, "OnDragDrop", New DragEventArgs(New DataObject(tool), 0, p.X, p.Y, DragDropEffects.Copy, DragDropEffects.Copy))
+        Assert.Equal(at, win.Location)
+        Assert.Equal(1, win.Controls.Count)
+        Assert.Equal(New Point(150, 100), CType(Designer(m).Surface.CurrentlySelectedObject, Control).Location)
+    End Sub
 End Class

@@ -277,14 +277,15 @@ Public Class WPanel
     End Property
     Public Shadows Property StackingOrder() As Integer Implements WidgetControl.IGenericAttributes.StackingOrder
         Get
-            ' With no parent, the getter falls through and returns 0. The setter requires a
-            ' parent.
+            ' With no parent, the getter falls through and returns 0 and the setter does nothing.
             If (Not Parent Is Nothing AndAlso Not Parent.Controls Is Nothing) Then
                 Return Parent.Controls.IndexOf(Me)
             End If
         End Get
         Set(ByVal value As Integer)
-            Parent.Controls.SetChildIndex(Me, value)
+            If Not Parent Is Nothing Then
+                Parent.Controls.SetChildIndex(Me, value)
+            End If
         End Set
     End Property
     Public Shadows Property UserData() As String Implements WidgetControl.IGenericAttributes.UserData

@@ -369,14 +369,16 @@ Public Class WCombo
 
     Public Property StackingOrder() As Integer Implements WidgetControl.IGenericAttributes.StackingOrder
         Get
-            ' With no parent, the getter ends without a Return, so VB returns 0. The setter needs
-            ' a parent and throws without one.
+            ' With no parent, the getter ends without a Return, so VB returns 0, and the setter
+            ' does nothing.
             If Parent IsNot Nothing AndAlso Parent.Controls IsNot Nothing Then
                 Return Parent.Controls.IndexOf(Me)
             End If
         End Get
         Set(ByVal value As Integer)
-            Me.Parent.Controls.SetChildIndex(Me, value)
+            If Parent IsNot Nothing Then
+                Me.Parent.Controls.SetChildIndex(Me, value)
+            End If
         End Set
     End Property
 

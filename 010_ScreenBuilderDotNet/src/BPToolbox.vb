@@ -153,7 +153,7 @@ SkipNoPush:
             Dim parent As Control = TryCast(sel.PrimarySelection, Control)
             If parent IsNot Nothing Then
                 'parent is a not a menu but child tyoe mnenu
-                If tbi.GetType().Name = "ScreenBuilderDotNet.MenuToolboxItem" AndAlso parent.GetType IsNot GetType(WidgetControl.ContainedForm) Then
+                If tbi.GetType().FullName = "ScreenBuilderDotNet.MenuToolboxItem" AndAlso parent.GetType IsNot GetType(WidgetControl.ContainedForm) Then
                     Return False
                 End If
                 'parent is not pulldown but child type is menu
@@ -604,6 +604,10 @@ Public Class MenuToolboxItem
                 System.Windows.Forms.MessageBox.Show("The selected widget does not support this child type and this type cannot be added as a level zero widget.", "Cannot Add Widget", MessageBoxButtons.OK, MessageBoxIcon.Information)
             End If
         End If
+        ' No strip: nothing is created.
+        If strip Is Nothing Then
+            Return New System.ComponentModel.IComponent() {}
+        End If
         Return New System.ComponentModel.IComponent() {strip}
     End Function
 End Class
@@ -634,9 +638,10 @@ Public Class ChildMenuToolboxItem
                 If Not pdm Is Nothing Then
                     pdm.DropDownItems.Add(m)
                 Else
-                    ' Returns Nothing here instead of an array when no pull-down menu is selected.
+                    ' With no pull-down menu selected, the item is destroyed and nothing is created.
                     System.Windows.Forms.MessageBox.Show("A Pulldown Menu must be selected to create menu item widgets.", "Unable to Create Menu Widget", MessageBoxButtons.OK, MessageBoxIcon.Information)
-                    Return Nothing
+                    host.DestroyComponent(m)
+                    Return New System.ComponentModel.IComponent() {}
                 End If
             End If
         End If

@@ -331,9 +331,20 @@ Public Class HostSurface
             End If
 
             ' Menu sub-items are shown in the grid without changing the designer selection. All
-            ' other components become the selection.
+            ' other components become the selection, but for copies being pasted.
             If IsMenuSubItem(cont) Then
                 m_PropertyGrid.SelectedObject = cont
+            ElseIf DesignerHost.TransactionDescription = "Paste" Then
+                ' Mono's Paste puts each copy into the selected container, so the selection stays
+                ' on a panel (or its window) and is otherwise the design form, as when placing.
+                Dim target As Object = m_SelectionService.PrimarySelection
+                Dim win = TryCast(target, ContainedForm)
+                If Not win Is Nothing AndAlso win.Controls.Count > 0 Then
+                    target = win.Controls(0)
+                End If
+                If Not TypeOf target Is WPanel.WPanel Then
+                    m_SelectionService.SetSelectedComponents(New Object() {m_DesignForm})
+                End If
             Else
                 m_SelectionService.SetSelectedComponents(New System.ComponentModel.Component() {cont})
             End If
@@ -383,6 +394,10 @@ Public Class HostSurface
             If cont IsNot m_DesignForm AndAlso cont.Parent Is m_DesignForm Then
 
             End If
+        End If
+        ' A grid left showing a removed component throws when it next paints it.
+        If PropGrid.SelectedObject Is e.Component Then
+            PropGrid.SelectedObject = Nothing
         End If
         MainForm.PopulateWidgetDropdown()
         MainForm.ProjectModified = True

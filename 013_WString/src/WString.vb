@@ -351,7 +351,9 @@ Designer(GetType(WidgetControl.CustomControlDesigner))> Public Class WString
             End If
         End Get
         Set(ByVal Value As Integer)
-            Me.Parent.Controls.SetChildIndex(Me, Value)
+            If Me.Parent IsNot Nothing Then
+                Me.Parent.Controls.SetChildIndex(Me, Value)
+            End If
         End Set
     End Property
 

@@ -439,7 +439,7 @@ Public Class WPrinter
 
     Public Property StackingOrder() As Integer Implements WidgetControl.IGenericAttributes.StackingOrder
         Get
-            ' With no parent the default Integer 0 is returned. The setter needs a parent.
+            ' With no parent the default Integer 0 is returned and the setter does nothing.
             If Not MyBase.Parent Is Nothing AndAlso Not MyBase.Parent.Controls Is Nothing Then
                 Return MyBase.Parent.Controls.IndexOf(Me)
             End If
@@ -449,7 +449,9 @@ Public Class WPrinter
         End Get
 
         Set(ByVal value As Integer)
-            MyBase.Parent.Controls.SetChildIndex(Me, value)
+            If Not MyBase.Parent Is Nothing Then
+                MyBase.Parent.Controls.SetChildIndex(Me, value)
+            End If
         End Set
     End Property
 
