@@ -329,13 +329,19 @@ Public Class ScreenBuilderTests
     End Sub
 
     <Fact>
-    Public Sub DeleteClearsTheGrid()
+    Public Sub DeleteUndoAndRedoLeaveNoRemovedWidgetInTheGrid()
         Dim m = Main()
-        Place(m, "String")
         Dim grid As PropertyGrid = F(m, "PropertyGrid1")
-        Assert.NotNull(grid.SelectedObject)
-        Run(m, "DeleteButton_Click", m, EventArgs.Empty)
-        Assert.Null(grid.SelectedObject)
+        ' Undo gives a STRING and a COMBO their Dock before their window.
+        For Each w In {"String", "Combo"}
+            Place(m, w)
+            Run(m, "DeleteButton_Click", m, EventArgs.Empty)
+            Assert.Null(grid.SelectedObject)
+            Run(m, "UndoToolStripMenuItem_Click", m, EventArgs.Empty)
+            Assert.Single(Widgets(m))
+            Run(m, "RedoToolStripMenuItem_Click", m, EventArgs.Empty)
+            Assert.Null(grid.SelectedObject)
+        Next
     End Sub
 
     <Fact>
@@ -359,20 +365,22 @@ Public Class ScreenBuilderTests
     End Sub
 
     <Fact>
-    Public Sub PastedStringKeepsItsValueAndUndoTakesItAway()
+    Public Sub PastedStringAndComboKeepTheirValueAndUndoTakesThemAway()
         Dim m = Main()
-        PanelDesign(m)
-        Dim str = Widgets(m)(2)
-        WidgetSharedLibrary.Attribute(str, "VALUE") = New StringOrStringArray("hello")
-        Designer(m).Surface.CurrentlySelectedObject = str
+        Place(m, "Combo", PanelDesign(m))
+        Dim ws = Widgets(m)
+        WidgetSharedLibrary.Attribute(ws(2), "VALUE") = New StringOrStringArray("hello")
+        Dim sel = CType(Designer(m).Surface.GetService(GetType(System.ComponentModel.Design.ISelectionService)), System.ComponentModel.Design.ISelectionService)
+        sel.SetSelectedComponents(New Object() {ws(2), ws(4)})
         m.PerformAction("Copy")
         m.PerformAction("Paste")
-        Dim copy As Control = Widgets(m)(4)
-        Assert.NotNull(copy.Parent)
-        Assert.Equal("hello", CType(WidgetSharedLibrary.Attribute(copy, "VALUE"), StringOrStringArray).s)
+        Dim copies = Widgets(m)
+        Assert.Equal(7, copies.Count)
+        Assert.NotNull(CType(copies(5), Control).Parent)
+        Assert.NotNull(CType(copies(6), Control).Parent)
+        Assert.Equal("hello", CType(WidgetSharedLibrary.Attribute(copies(5), "VALUE"), StringOrStringArray).s)
         Run(m, "UndoToolStripMenuItem_Click", m, EventArgs.Empty)
-        Assert.Equal(4, Widgets(m).Count)
-        Assert.False(Widgets(m).Contains(copy))
+        Assert.Equal(5, Widgets(m).Count)
     End Sub
 
     <Fact>

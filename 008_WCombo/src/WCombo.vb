@@ -630,9 +630,12 @@ Public Class WCombo
                 Else
                     DropDownStyle = ComboBoxStyle.DropDownList
                 End If
-                ' Parent must be a Form (or Nothing); with any other container, CType throws. The
-                ' dialog height adds the title bar height to the base height.
-                WidgetSharedLibrary.DialogHeight(Me) = MyBase.Height + WidgetSharedLibrary.GetTitlebarHeight(CType(Parent, System.Windows.Forms.Form))
+                ' In a window, the dialog height adds the title bar height to the base height; in
+                ' any other container, or none yet, the height is kept.
+                Dim form = TryCast(Parent, System.Windows.Forms.Form)
+                If Not form Is Nothing Then
+                    WidgetSharedLibrary.DialogHeight(Me) = MyBase.Height + WidgetSharedLibrary.GetTitlebarHeight(form)
+                End If
             Else
                 DropDownStyle = ComboBoxStyle.Simple
                 ' In Simple style the list is always shown, so the dialog height becomes the list
@@ -782,7 +785,7 @@ Public Class WCombo
 
     ' fixes issue with combobox with dock style set to "fill"
     Private Sub WCombo_DockChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Me.DockChanged
-        If Dock = DockStyle.Fill Then
+        If Dock = DockStyle.Fill AndAlso Parent IsNot Nothing Then
             ' Assigns through the dialog Height property. Convert.ToInt16 throws OverflowException
             ' if the sum exceeds 32767.
             Height = Convert.ToInt16(MyBase.Height + WidgetSharedLibrary.GetTitlebarHeight(CType(Parent, System.Windows.Forms.Form)))

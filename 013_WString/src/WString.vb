@@ -1054,9 +1054,9 @@ Designer(GetType(WidgetControl.CustomControlDesigner))> Public Class WString
     Const EVENT_RETURN As Integer = 2
 
     Private Sub m_DockChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Me.DockChanged
-        ' Applies only to single-line boxes docked to fill. Their height is increased by the
-        ' parent's title bar height.
-        If Not Multiline AndAlso Me.Dock = DockStyle.Fill Then
+        ' Applies only to single-line boxes docked to fill in a parent (Undo and Paste set Dock
+        ' first). Their height is increased by the parent's title bar height.
+        If Not Multiline AndAlso Me.Dock = DockStyle.Fill AndAlso Me.Parent IsNot Nothing Then
             Me.Height = Convert.ToInt16(MyBase.Height + WidgetSharedLibrary.GetTitlebarHeight(Me.Parent))
         End If
     End Sub
