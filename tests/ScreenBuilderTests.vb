@@ -332,6 +332,7 @@ Public Class ScreenBuilderTests
     Public Sub DeleteUndoAndRedoLeaveNoRemovedWidgetInTheGrid()
         Dim m = Main()
         Dim grid As PropertyGrid = F(m, "PropertyGrid1")
+        Dim sel = CType(Designer(m).Surface.GetService(GetType(System.ComponentModel.Design.ISelectionService)), System.ComponentModel.Design.ISelectionService)
         ' Undo gives a STRING and a COMBO their Dock before their window.
         For Each w In {"String", "Combo"}
             Place(m, w)
@@ -339,6 +340,11 @@ Public Class ScreenBuilderTests
             Assert.Null(grid.SelectedObject)
             Run(m, "UndoToolStripMenuItem_Click", m, EventArgs.Empty)
             Assert.Single(Widgets(m))
+            ' Ctrl held for Ctrl+Z: the restored window and widget were added to the selection.
+            Dim widget As Control = Widgets(m)(0)
+            sel.SetSelectedComponents(New Object() {Designer(m).Surface.DesignForm})
+            sel.SetSelectedComponents(New Object() {widget.Parent}, System.ComponentModel.Design.SelectionTypes.Add)
+            sel.SetSelectedComponents(New Object() {widget}, System.ComponentModel.Design.SelectionTypes.Add)
             Run(m, "RedoToolStripMenuItem_Click", m, EventArgs.Empty)
             Assert.Null(grid.SelectedObject)
         Next

@@ -157,7 +157,8 @@ Public Class HostSurface
                 Dim comp = TryCast(m_SelectionService.PrimarySelection, _
                   Control)
                 ctrl = comp
-                If Not comp Is Nothing Then
+                ' A control that Redo has already disposed may still be the primary selection.
+                If Not comp Is Nothing AndAlso Not comp.IsDisposed Then
                     ' Reading Handle creates the window handle if it does not exist yet.
                     Dim handle As IntPtr = comp.Handle
 
