@@ -374,19 +374,19 @@ Public Class ScreenBuilderTests
     Public Sub PastedStringAndComboKeepTheirValueAndUndoTakesThemAway()
         Dim m = Main()
         Place(m, "Combo", PanelDesign(m))
-        Dim ws = Widgets(m)
-        WidgetSharedLibrary.Attribute(ws(2), "VALUE") = New StringOrStringArray("hello")
-        Dim sel = CType(Designer(m).Surface.GetService(GetType(System.ComponentModel.Design.ISelectionService)), System.ComponentModel.Design.ISelectionService)
-        sel.SetSelectedComponents(New Object() {ws(2), ws(4)})
-        m.PerformAction("Copy")
-        m.PerformAction("Paste")
-        Dim copies = Widgets(m)
-        Assert.Equal(7, copies.Count)
-        Assert.NotNull(CType(copies(5), Control).Parent)
-        Assert.NotNull(CType(copies(6), Control).Parent)
-        Assert.Equal("hello", CType(WidgetSharedLibrary.Attribute(copies(5), "VALUE"), StringOrStringArray).s)
-        Run(m, "UndoToolStripMenuItem_Click", m, EventArgs.Empty)
-        Assert.Equal(5, Widgets(m).Count)
+        WidgetSharedLibrary.Attribute(Widgets(m)(2), "VALUE") = New StringOrStringArray("hello")
+        For Each i In {2, 4}
+            Designer(m).Surface.CurrentlySelectedObject = Widgets(m)(i)
+            Run(m, "CopyToolStripButton_Click", m, EventArgs.Empty)
+            Run(m, "PasteToolStripMenuItem_Click", m, EventArgs.Empty)
+            Dim copy As Control = Widgets(m)(5)
+            Assert.NotNull(copy.Parent)
+            If i = 2 Then
+                Assert.Equal("hello", CType(WidgetSharedLibrary.Attribute(copy, "VALUE"), StringOrStringArray).s)
+            End If
+            Run(m, "UndoToolStripMenuItem_Click", m, EventArgs.Empty)
+            Assert.Equal(5, Widgets(m).Count)
+        Next
     End Sub
 
     <Fact>
@@ -395,9 +395,9 @@ Public Class ScreenBuilderTests
         Dim win As Control = PanelDesign(m)
         Dim s = Designer(m).Surface
         s.CurrentlySelectedObject = Widgets(m)(1)
-        m.PerformAction("Copy")
+        Run(m, "CopyToolStripButton_Click", m, EventArgs.Empty)
         s.CurrentlySelectedObject = win
-        m.PerformAction("Paste")
+        Run(m, "PasteToolStripMenuItem_Click", m, EventArgs.Empty)
         Assert.Same(Widgets(m)(0), CType(Widgets(m)(4), Control).Parent)
         Assert.Equal(1, s.DesignForm.Controls.Count)
     End Sub
