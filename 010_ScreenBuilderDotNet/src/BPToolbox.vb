@@ -153,7 +153,8 @@ SkipNoPush:
             Dim parent As Control = TryCast(sel.PrimarySelection, Control)
             If parent IsNot Nothing Then
                 'parent is a not a menu but child tyoe mnenu
-                If tbi.GetType().FullName = "ScreenBuilderDotNet.MenuToolboxItem" AndAlso parent.GetType IsNot GetType(WidgetControl.ContainedForm) Then
+                ' A pull-down menu goes on a panel, selected itself or through its window.
+                If tbi.GetType().FullName = "ScreenBuilderDotNet.MenuToolboxItem" AndAlso parent.GetType IsNot GetType(WidgetControl.ContainedForm) AndAlso parent.GetType IsNot GetType(WPanel.WPanel) Then
                     Return False
                 End If
                 'parent is not pulldown but child type is menu
