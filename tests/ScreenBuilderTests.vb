@@ -454,4 +454,97 @@ Public Class ScreenBuilderTests
         Run(text, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0))
         Assert.False(combo.Capture)
     End Sub
+
+    <Fact>
+    Public Sub DeleteUndoAndRedoLeaveNoRemovedWidgetInTheGrid()
+        Dim m = Main()
+        Dim grid As PropertyGrid = F(m, "PropertyGrid1")
+        Dim sel = CType(Designer(m).Surface.GetService(GetType(System.ComponentModel.Design.ISelectionService)), System.ComponentModel.Design.ISelectionService)
+        ' Undo gives a STRING and a COMBO their Dock before their window.
+        For Each w In {"String", "Combo"}
+            Place(m, w)
+            Run(m, "DeleteButton_Click", m, EventArgs.Empty)
+            Assert.Null(grid.SelectedObject)
+            Run(m, "UndoToolStripMenuItem_Click", m, EventArgs.Empty)
+            Assert.Single(Widgets(m))
+            ' Ctrl held for Ctrl+Z: the restored window and widget were added to the selection.
+            Dim widget As Control = Widgets(m)(0)
+            sel.SetSelectedComponents(New Object() {Designer(m).Surface.DesignForm})
+            sel.SetSelectedComponents(New Object() {widget.Parent}, System.ComponentModel.Design.SelectionTypes.Add)
+            sel.SetSelectedComponents(New Object() {widget}, System.ComponentModel.Design.SelectionTypes.Add)
+            Run(m, "RedoToolStripMenuItem_Click", m, EventArgs.Empty)
+            Assert.Null(grid.SelectedObject)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub MenusWithNoPanelOrPullDownAreRefused()
+        Dim m = Main()
+        Dim box = CType(F(m, "BpToolbox1"), BPToolbox)
+        Dim lv = Toolbox(m)
+        Dim asked = Answer(DialogResult.OK)
+        Place(m, "PULLDOWN MENU")
+        Assert.Equal("Cannot Add Widget", asked())
+        Assert.False(box.WillParentSupport(New MenuToolboxItem(), Designer(m).Surface.DesignerHost, False))
+        ' Enter places without that check: the menu items refuse it themselves.
+        For Each w In {"PULLDOWN MENU", "MENU BUTTON"}
+            For Each i As ListViewItem In lv.Items
+                i.Selected = (i.Text = w)
+            Next
+            Answer(DialogResult.OK)
+            Run(box, "m_ListView_KeyDown", lv, New KeyEventArgs(Keys.Enter))
+        Next
+        Assert.Empty(Widgets(m))
+    End Sub
+
+    <Fact>
+    Public Sub PastedStringAndComboKeepTheirValueAndUndoTakesThemAway()
+        Dim m = Main()
+        Place(m, "Combo", PanelDesign(m))
+        WidgetSharedLibrary.Attribute(Widgets(m)(2), "VALUE") = New StringOrStringArray("hello")
+        For Each i In {2, 4}
+            Designer(m).Surface.CurrentlySelectedObject = Widgets(m)(i)
+            Run(m, "CopyToolStripButton_Click", m, EventArgs.Empty)
+            Run(m, "PasteToolStripMenuItem_Click", m, EventArgs.Empty)
+            Dim copy As Control = Widgets(m)(5)
+            Assert.NotNull(copy.Parent)
+            If i = 2 Then
+                Assert.Equal("hello", CType(WidgetSharedLibrary.Attribute(copy, "VALUE"), StringOrStringArray).s)
+            End If
+            Run(m, "UndoToolStripMenuItem_Click", m, EventArgs.Empty)
+            Assert.Equal(5, Widgets(m).Count)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub PasteGoesIntoTheSelectedPanel()
+        Dim m = Main()
+        Dim win As Control = PanelDesign(m)
+        Dim s = Designer(m).Surface
+        s.CurrentlySelectedObject = Widgets(m)(1)
+        Run(m, "CopyToolStripButton_Click", m, EventArgs.Empty)
+        s.CurrentlySelectedObject = win
+        Run(m, "PasteToolStripMenuItem_Click", m, EventArgs.Empty)
+        Assert.Same(Widgets(m)(0), CType(Widgets(m)(4), Control).Parent)
+        Assert.Equal(1, s.DesignForm.Controls.Count)
+    End Sub
+
+    <Fact>
+    Public Sub DropWithAWindowSelectedMakesANewWindow()
+        Dim m = Main()
+        Dim win As Control = Place(m, "String")
+        Dim at = win.Location
+        Dim form = Designer(m).Surface.DesignForm
+        Dim p = form.PointToScreen(New Point(150, 100))
+        Dim tool As Object = Nothing
+        For Each i As ListViewItem In Toolbox(m).Items
+            If i.Text = "LIST" Then
+                tool = i.Tag
+            End If
+        Next
+        Run(form, "OnDragDrop", New DragEventArgs(New DataObject(tool), 0, p.X, p.Y, DragDropEffects.Copy, DragDropEffects.Copy))
+        Assert.Equal(at, win.Location)
+        Assert.Equal(1, win.Controls.Count)
+        Assert.Equal(New Point(150, 100), CType(Designer(m).Surface.CurrentlySelectedObject, Control).Location)
+    End Sub
 End Class

@@ -369,14 +369,16 @@ Public Class WCombo
 
     Public Property StackingOrder() As Integer Implements WidgetControl.IGenericAttributes.StackingOrder
         Get
-            ' With no parent, the getter ends without a Return, so VB returns 0. The setter needs
-            ' a parent and throws without one.
+            ' With no parent, the getter ends without a Return, so VB returns 0, and the setter
+            ' does nothing.
             If Parent IsNot Nothing AndAlso Parent.Controls IsNot Nothing Then
                 Return Parent.Controls.IndexOf(Me)
             End If
         End Get
         Set(ByVal value As Integer)
-            Me.Parent.Controls.SetChildIndex(Me, value)
+            If Parent IsNot Nothing Then
+                Me.Parent.Controls.SetChildIndex(Me, value)
+            End If
         End Set
     End Property
 
@@ -782,7 +784,7 @@ Public Class WCombo
 
     ' fixes issue with combobox with dock style set to "fill"
     Private Sub WCombo_DockChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Me.DockChanged
-        If Dock = DockStyle.Fill Then
+        If Dock = DockStyle.Fill AndAlso Parent IsNot Nothing Then
             ' Assigns through the dialog Height property. Convert.ToInt16 throws OverflowException
             ' if the sum exceeds 32767.
             Height = Convert.ToInt16(MyBase.Height + WidgetSharedLibrary.GetTitlebarHeight(CType(Parent, System.Windows.Forms.Form)))
