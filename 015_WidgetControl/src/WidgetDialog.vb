@@ -86,12 +86,17 @@ Partial Public Class WidgetDialog : Inherits WidgetForm
         If w < MinWidth Then w = MinWidth
 
         Me.Size = New Size(w, h)
-        ' Mono's layout docks no panel while AutoSize finds the dialog big enough, so one pass is
-        ' made with AutoSize off.
+        LayoutAfterResize()
+
+    End Sub
+    ''' <summary>
+    ''' Mono's layout docks no panel while AutoSize finds the dialog big enough, so after a resize
+    ''' one pass is made with AutoSize off.
+    ''' </summary>
+    Private Sub LayoutAfterResize()
         Me.AutoSize = False
         Me.PerformLayout()
         Me.AutoSize = True
-
     End Sub
     ''' <summary>
     ''' The span runs from the first button's left edge to the last button's right edge, plus 20.
@@ -200,9 +205,7 @@ Partial Public Class WidgetDialog : Inherits WidgetForm
             m_buttonPanel.PerformLayout()
             AdjustBPSize()
             If intButtonTotalWidth > m_buttonPanel.Size.Width Then ClientSize = New Size(intButtonTotalWidth, ClientSize.Height)
-            Me.AutoSize = False
-            Me.PerformLayout()
-            Me.AutoSize = True
+            LayoutAfterResize()
 
             DefaultButton = def
 
