@@ -33,7 +33,8 @@ Public Class LayoutCommands
         Dim primary As Control = TryCast(selection.PrimarySelection, Control)
         If primary Is Nothing Then Return
         ' The selected controls by left edge, by top edge and in the order the z-order commands take
-        ' them (the front-most last to the front, the back-most last to the back), equal keys in
+        ' them (Bring to Front and Send Backward the back-most first, Send to Back and Bring Forward
+        ' the front-most first, so that no moved control steps over one moved before it), equal keys in
         ' selection order. The design form (which Mono's Select All selects too) takes no part, and
         ' a control whose container is also selected, as a widget docked in its window, moves with it.
         Dim byX As New List(Of Control), byY As New List(Of Control), byZ As New List(Of Control)
@@ -46,7 +47,7 @@ Public Class LayoutCommands
                     If first Is Nothing Then first = c
                     InsertBy(byX, keysX, c, c.Left)
                     Dim z As Integer = c.Parent.Controls.GetChildIndex(c)
-                    If id Is System.ComponentModel.Design.StandardCommands.BringToFront OrElse id Is System.ComponentModel.Design.StandardCommands.BringForward Then z = -z
+                    If id Is System.ComponentModel.Design.StandardCommands.BringToFront OrElse id Is System.ComponentModel.Design.StandardCommands.SendBackward Then z = -z
                     InsertBy(byZ, keysZ, c, z)
                 End If
             End If

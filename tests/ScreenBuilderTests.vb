@@ -423,6 +423,16 @@ Public Class ScreenBuilderTests
                 Assert.Same(ws(i), panel.Controls(i))
             Next
         Next
+        ' One step: each selected widget moves once, and the selected keep their order.
+        sel.SetSelectedComponents({ws(1), ws(2)})
+        CType(F(m, "BringForward"), ToolStripItem).PerformClick()
+        Assert.Equal({ws(1), ws(2), ws(0)}, {panel.Controls(0), panel.Controls(1), panel.Controls(2)})
+        For i = 0 To 2
+            panel.Controls.SetChildIndex(ws(i), i)
+        Next
+        sel.SetSelectedComponents({ws(0), ws(1)})
+        CType(F(m, "SendBackward"), ToolStripItem).PerformClick()
+        Assert.Equal({ws(2), ws(0), ws(1)}, {panel.Controls(0), panel.Controls(1), panel.Controls(2)})
     End Sub
 
     <Fact>
