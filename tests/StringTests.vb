@@ -78,6 +78,8 @@ Public Class StringTests
             s.Attribute("Multiline") = False ' one line keeps the last of the lines given
             s.Attribute("A_TEXT") = {"x", "y"}
             Assert.Equal("y", s.Attribute("S_TEXT"))
+            s.Attribute("A_TEXT") = New String() {}
+            Assert.Equal("", s.Attribute("S_TEXT"))
         End Using
     End Sub
 
@@ -94,6 +96,8 @@ Public Class StringTests
             s.Attribute("PasswordCharacter") = "*"
             Assert.Equal("*"c, s.PasswordChar)
             Assert.Equal(Errors.STRING_VALUE_ERROR, Fails(s, "PasswordCharacter", "**"))
+            s.Attribute("PasswordCharacter") = ""
+            Assert.Equal(Chr(0), s.PasswordChar)
         End Using
     End Sub
 

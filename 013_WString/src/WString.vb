@@ -815,10 +815,12 @@ Designer(GetType(WidgetControl.CustomControlDesigner))> Public Class WString
             Return Me.PasswordChar.ToString
         End Get
         Set(ByVal value As String)
-            ' Strings longer than one character are rejected; otherwise the first character
-            ' becomes the password character.
+            ' Strings longer than one character are rejected; an empty string clears the
+            ' password character; otherwise the first character becomes the password character.
             If value.Length > 1 Then
                 WidgetManagement.Report_Error(Errors.STRING_VALUE_ERROR)
+            ElseIf value.Length = 0 Then
+                Me.PasswordChar = Nothing
             Else
                 Me.PasswordChar = value(0)
             End If
@@ -975,6 +977,8 @@ Designer(GetType(WidgetControl.CustomControlDesigner))> Public Class WString
                         Exit Property
                     End If
                     MyBase.Lines = value.a
+                ElseIf value.a.Length = 0 Then
+                    Me.Text() = ""
                 Else
                     ' A single-line box can show only one line, so only the last array element is
                     ' kept.
@@ -1189,6 +1193,7 @@ Designer(GetType(WidgetControl.CustomControlDesigner))> Public Class WString
                 Me.Text = Me.Text.Remove(Me.Text.Length - 1, 1)
                 textsize = text_graphics.MeasureString(Me.Text, Me.Font)
             End While
+            text_graphics.Dispose()
 
             ' have to reset the selection because remove resets it
             Me.SelectionStart = Position2
