@@ -86,6 +86,13 @@ Public Class BarsTests
             values.Add(v.n)
         Next
         Assert.Equal(New Double() {1, 2, 30}, values)
+        w.Initialize() ' keeps the bars in order, as BAR COUNT adds them
+        Dim right As Control = Bar(w)
+        For Each c As Control In Bars(w).Controls
+            If c.Left > right.Left Then right = c
+        Next
+        Assert.Equal(30.0, CType(right, WBars.SingleBar).Value.n)
+        A(w, "CURRENT BAR", 2)
         A(w, "SVALUE", "42")
         Assert.Equal(42, R(w, "IVALUE"))
         A(w, "RVALUE", 12.5)
@@ -123,18 +130,23 @@ Public Class BarsTests
         Assert.Equal(300.0, R(w, "ORIGIN"))
         Fills(w, Color.Green, 0.375)
 
-        ' Logarithmic: 100 on 1-1000 lies at 2/3; zero and negative values are refused.
+        ' Logarithmic, for every bar and for bars added later: 100 on 1-1000 lies at 2/3 (the
+        ' bars at 1 draw nothing); zero and negative values are refused.
         A(w, "ORIGIN", 1.0)
         A(w, "AUTO SCALE", False)
         A(w, "RMINIMUM", 1.0)
         A(w, "RMAXIMUM", 1000.0)
+        A(w, "BAR COUNT", 2)
         A(w, "LOGARITHMIC", True)
-        A(w, "RVALUE", 100.0)
+        A(w, "RVALUES", New Double() {1, 100})
+        Fills(w, Color.Green, 2 / 3)
+        A(w, "BAR COUNT", 3)
+        A(w, "RVALUES", New Double() {1, 1, 100})
         Fills(w, Color.Green, 2 / 3)
         WidgetManagement.Report_Error(Errors.ERR_NO_ERROR)
         A(w, "VALUE", New NumberOrString(-5))
         Assert.Equal(Errors.LOG_NEGATIVE, WidgetManagement.GetLastError())
-        Assert.Equal(100.0, R(w, "RVALUE"))
+        Assert.Equal(1.0, R(w, "RVALUE"))
         w.FindForm().Close()
     End Sub
 

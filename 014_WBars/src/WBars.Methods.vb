@@ -30,9 +30,9 @@ Partial Class WBars
             ' Can't handle an empty bars container.
             If value <= 0 Or value > 2000 Then WidgetManagement.Report_Error(Errors.DB_ED_RNGOVR)
 
-            ' The range error is reported first. A count of zero or less then changes nothing,
+            ' The range error is reported first. A count out of range then changes nothing,
             ' because the container needs at least one bar.
-            If value > 0 Then
+            If value > 0 And value <= 2000 Then
                 ' Layout is suspended so that adding or removing many bars causes one layout pass
                 ' instead of one per bar.
                 BarsContainer.SuspendLayout()
@@ -44,6 +44,7 @@ Partial Class WBars
                         m_bars.Add(Bar)
                         BarsContainer.Controls.Add(Bar)
                         Bar.Orientation = m_orientation
+                        Bar.Logarithmic = m_logarithmic
                         Select Case Orientation
                             Case BarOrientation.Vertical
                                 Bar.Dock = DockStyle.Top
@@ -126,7 +127,10 @@ Partial Class WBars
             ' skipped. The original string is stored, not the tokens.
             For Each m As String In value.Split(New Char() {" "c, ","c})
                 If Not String.IsNullOrEmpty(m) Then
-                    If m.ToLower <> "high" AndAlso m.ToLower <> "low" AndAlso m.ToLower <> "middle" Then WidgetManagement.Report_Error(Errors.V_SYNTAX)
+                    If m.ToLower <> "high" AndAlso m.ToLower <> "low" AndAlso m.ToLower <> "middle" Then
+                        WidgetManagement.Report_Error(Errors.V_SYNTAX)
+                        Exit Property
+                    End If
                 End If
             Next
             internalCurrentBar.AlarmRanges = value
@@ -323,7 +327,7 @@ Partial Class WBars
             ' Auto-position takes over bar sizing. Scrolling is switched off and the bars are
             ' resized at once to fill the container.
             If value Then
-                m_scrollable = False
+                Scrollable = False
                 Call ResizeBars()
             End If
         End Set
@@ -438,9 +442,9 @@ Partial Class WBars
         Set(ByVal value As Integer)
             m_firstBar = value
             ' FirstBar indexes m_bars from 0, unlike CurrentBar, which counts from 1. The value is
-            ' always stored, but the view only scrolls when scrolling is on and 0 < value <
+            ' always stored, but the view only scrolls when scrolling is on and 0 <= value <
             ' BarCount.
-            If m_scrollable AndAlso value > 0 AndAlso value < BarCount Then
+            If m_scrollable AndAlso value >= 0 AndAlso value < BarCount Then
                 BarsContainer.ScrollControlIntoView(m_bars(value))
             End If
 
@@ -568,7 +572,9 @@ Partial Class WBars
         End Get
         Set(ByVal value As Boolean)
             m_logarithmic = value
-            internalCurrentBar.Logarithmic = value
+            For Each bar As SingleBar In m_bars
+                bar.Logarithmic = value
+            Next
             Invalidate(True)
         End Set
     End Property
@@ -748,11 +754,11 @@ Partial Class WBars
             Return m_showLimits
         End Get
         Set(ByVal value As Boolean)
-            ' ResizeBars runs here even when AutoPosition is off, because showing or hiding the
-            ' limits control changes the space left for the bars.
+            ' Showing or hiding the limits control changes the space left for the bars, which
+            ' AutoPosition fills again; manual bar sizes are kept.
             m_showLimits = value
             m_Limits.Visible = value
-            ResizeBars()
+            If AutoPosition Then ResizeBars()
         End Set
     End Property
 #End Region
@@ -1052,7 +1058,8 @@ Partial Class WBars
         BarsContainer.BorderStyle = BorderStyle.FixedSingle
 
         ' The container is emptied and every bar is added again. Each bar then appears exactly
-        ' once and takes the dock for the current orientation.
+        ' once, after the bars before it as BarCount places them, and takes the dock for the
+        ' current orientation.
         Me.BarsContainer.Controls.Clear()
         ' Add all bars
         For Each bar As SingleBar In m_bars
@@ -1065,6 +1072,7 @@ Partial Class WBars
                 Case Else
                     bar.Dock = DockStyle.Left
             End Select
+            bar.BringToFront()
         Next bar
 
         If AutoPosition Then ResizeBars()
