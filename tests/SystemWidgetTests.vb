@@ -198,6 +198,22 @@ Public Class SystemWidgetTests
     End Sub
 
     <Fact>
+    Public Sub LoadGoesPastABadDefinitionAndReportsABadValue()
+        Dim file As String = IO.Path.GetTempFileName()
+        IO.File.WriteAllText(file, vbCrLf & "3" & vbCrLf &
+            "WIDGET 7:NO SUCH 3:Odd -1 0 0 100 100 1" & vbCrLf & "4::END" & vbCrLf & vbCrLf &
+            "WIDGET 5:PANEL 4:Main -1 20 40 300 200 1" & vbCrLf & "4::END" & vbCrLf & vbCrLf &
+            "WIDGET 10:PUSHBUTTON 2:Go 1 40 100 80 24 1" & vbCrLf & "6:STATES two" & vbCrLf & "4::END" & vbCrLf & vbCrLf,
+            Text.Encoding.UTF7)
+        Dim sys = NewSystem()
+        sys.SetAttributes = {Rec("*LOAD", file)}
+        IO.File.Delete(file)
+        ' The button's parent index still names the panel after the bad block; its bad value is reported.
+        Assert.Equal(New String() {"Main", "Main/Go"}, sys.WidgetNames)
+        Assert.Equal(Errors.ERR_BPLUS_BADOCXFILE, WidgetManagement.GetLastError())
+    End Sub
+
+    <Fact>
     Public Sub ClosingALevel0WindowKeepsIt()
         Dim sys = NewSystem()
         Dim b As IBPlusBase = sys

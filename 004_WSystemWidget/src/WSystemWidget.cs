@@ -602,6 +602,9 @@ namespace WSystemWidget {
                             if (bufLine.StartsWith("WIDGET")) {
                                 m_widgetCreateCount = m_myWidgetList.Count;
                                 w = ProcessWidget(bufLine, m_widgetCreateCount);
+                                // A definition that failed before its name was listed still takes its
+                                // block's place, so later parent indexes keep naming their parents.
+                                if (m_myWidgetList.Count == m_widgetCreateCount) m_myWidgetList.Add(string.Empty);
                             }
                             else {
                                 int attrib = 0;
@@ -627,6 +630,8 @@ namespace WSystemWidget {
                 WidgetManagement.Report_Error(Errors.ERR_BPLUS_NOFREEMEM);
             }
             catch (Exception ex) {
+                // A value that does not parse, or a file that ends inside a value, is a bad file.
+                WidgetManagement.Report_Error(Errors.ERR_BPLUS_BADOCXFILE);
             }
             finally {
                 // The reader is always closed and cleared, so ReadAnotherLine returns an empty
