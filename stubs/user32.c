@@ -79,7 +79,7 @@ int DrawMenuBar(intptr_t hwnd) {
 /* The combo box's parts are Mono's own controls, not native windows: only its handle is known. */
 typedef struct { int left, top, right, bottom; } rect_t;
 typedef struct {
-    int cbSize; rect_t rcItem, rcButton; intptr_t stateButton, hwndCombo, hwndEdit, hwndList;
+    int cbSize; rect_t rcItem, rcButton; int stateButton; intptr_t hwndCombo, hwndEdit, hwndList;
 } comboboxinfo_t;
 
 int GetComboBoxInfo(intptr_t hwnd, comboboxinfo_t *info) {

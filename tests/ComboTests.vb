@@ -37,6 +37,9 @@ Public Class ComboTests
             Assert.Equal(2, c.Attribute("Rows"))
             c.Attribute("ShowList") = True
             Assert.True(c.DroppedDown)
+            ' The list is opened with GetComboBoxInfo, whose COMBOBOXINFO has a DWORD stateButton.
+            Assert.Equal(40, CInt(Runtime.InteropServices.Marshal.OffsetOf(GetType(WCombo.WCombo.ComboBoxInfo), "hwndCombo")))
+            Assert.Equal(40 + 3 * IntPtr.Size, Runtime.InteropServices.Marshal.SizeOf(GetType(WCombo.WCombo.ComboBoxInfo)))
             c.Attribute("ShowList") = False
             Assert.False(c.DroppedDown)
             ' The list draws its items in ListPen on ListBackground.
@@ -46,6 +49,10 @@ Public Class ComboTests
                 Dim draw = GetType(ComboBox).GetMethod("OnDrawItem", BindingFlags.NonPublic Or BindingFlags.Instance)
                 draw.Invoke(c, New Object() {New DrawItemEventArgs(g, c.Font, New Rectangle(0, 0, 100, 20), 0, DrawItemState.None)})
                 Assert.Equal(Color.Yellow.ToArgb(), bmp.GetPixel(90, 2).ToArgb())
+                ' A selected item that also has the focus keeps the selection colours.
+                Dim selected As New DrawItemEventArgs(g, c.Font, New Rectangle(0, 0, 100, 20), 0, DrawItemState.Selected Or DrawItemState.Focus)
+                draw.Invoke(c, New Object() {selected})
+                Assert.Equal(selected.BackColor.ToArgb(), bmp.GetPixel(90, 2).ToArgb())
             End Using
         End Using
     End Sub

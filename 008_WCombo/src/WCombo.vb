@@ -577,7 +577,7 @@ Public Class WCombo
         Public cbSize As Integer
         Public rcItem As RECT
         Public rcButton As RECT
-        Public stateButton As IntPtr
+        Public stateButton As Integer
         Public hwndCombo As IntPtr
         Public hwndEdit As IntPtr
         Public hwndList As IntPtr
@@ -801,9 +801,9 @@ Public Class WCombo
         If e.Index < 0 Then Exit Sub
 
         Dim col, penBrush As SolidBrush
-        ' This is an equality test, so the system selection colours apply only when State is
-        ' exactly Selected; any other combination of flags draws with ListBackground and ListPen.
-        If e.State = DrawItemState.Selected Then
+        ' A selected item, whatever other flags it has, draws in the system selection colours;
+        ' any other item draws with ListBackground and ListPen.
+        If (e.State And DrawItemState.Selected) = DrawItemState.Selected Then
             col = New SolidBrush(e.BackColor)
             penBrush = New SolidBrush(e.ForeColor)
         Else
@@ -812,6 +812,8 @@ Public Class WCombo
         End If
 
         e.Graphics.FillRectangle(col, e.Bounds)
+        ' The fill covers the focus rectangle drawn above, so it is drawn again over the item.
+        e.DrawFocusRectangle()
 
         e.Graphics.SmoothingMode = SmoothingMode.AntiAlias
         ' Text starts 5 pixels in and is centred vertically with integer division, e.g. bounds
