@@ -21,6 +21,11 @@ Public Class PushButtonTests
             PanelTests.Reports(Errors.Index_Range_Error, b, "States", 257)
             PanelTests.Reports(Errors.Index_Range_Error, b, "State", 3)
             Assert.Equal(2, b.Attribute("State"))
+            ' Fewer states than State moves it to the new last state.
+            b.Attribute("States") = 2
+            Assert.Equal(1, b.Attribute("State"))
+            b.Attribute("Label") = "V"
+            Assert.Equal({"X", "V"}, b.Attribute("Labels"))
         End Using
     End Sub
 

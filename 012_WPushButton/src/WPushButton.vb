@@ -772,6 +772,8 @@ Public Class [WPushButton]
                         Return
                     End If
                     m_Labels = temp
+                    ' A State past the new last state moves to that last state.
+                    If m_State >= value Then State = value - 1
                 End If
             End If
         End Set
