@@ -92,6 +92,9 @@ Public Class PrinterTests
             Assert.Equal(0, p.CurrentLine)
             A(p, "APPENDSTRING", "still works")
             Assert.Equal("still works", Txt(p))
+            ' Appending leaves no current line, so there is nothing to delete from.
+            Assert.Equal(Errors.ERR_INVALID_ARGUMENT, LastError(p, "DELETELINES", 1))
+            Assert.Equal("still works", Txt(p))
         End Using
     End Sub
 

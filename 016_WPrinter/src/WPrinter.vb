@@ -990,8 +990,9 @@ Public Class WPrinter
         Set(ByVal value As Integer)
             Dim tempValidLines As Integer = Me.ValidLines
             Dim tempLine As Integer = Me.CurrentLine
-            ' Check to see if the new line is a valid reference
-            If tempValidLines = 0 And value > 0 Or (tempLine - 1) + value > tempValidLines Then
+            ' Check to see if the new line is a valid reference; with no current line (0) there is
+            ' nothing to delete from.
+            If tempValidLines = 0 And value > 0 Or tempLine = 0 Or (tempLine - 1) + value > tempValidLines Then
                 WidgetControl.WidgetManagement.Report_Error(Errors.ERR_INVALID_ARGUMENT)
                 Return
             End If
