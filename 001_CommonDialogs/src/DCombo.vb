@@ -537,7 +537,7 @@ Public Class DCombo
     ''' </summary>
     Public Property S_SYS_MENU() As String Implements WidgetControl.IDialogAttributes.S_SYS_MENU
         Get
-            If Me.SystemMenu.Length = 0 Then Return String.Empty
+            If Me.SystemMenu Is Nothing OrElse Me.SystemMenu.Length = 0 Then Return String.Empty
             Return Me.SystemMenu(0)
         End Get
         Set(ByVal Value As String)
@@ -580,7 +580,7 @@ Public Class DCombo
             If Not ImmediateParentForm Is Nothing Then
                 Return ImmediateParentForm.Title
             End If
-            Return 0
+            Return String.Empty
 
         End Get
         Set(ByVal Value As String)

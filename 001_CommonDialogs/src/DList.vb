@@ -439,7 +439,7 @@ Public Class DList
     ''' </summary>
     Public Property S_SYS_MENU() As String Implements WidgetControl.IDialogAttributes.S_SYS_MENU
         Get
-            If SystemMenu.Length = 0 Then Return String.Empty
+            If SystemMenu Is Nothing OrElse SystemMenu.Length = 0 Then Return String.Empty
             Return SystemMenu(0)
         End Get
         Set(ByVal value As String)
@@ -474,8 +474,8 @@ Public Class DList
 
     Public Property Title() As String Implements WidgetControl.IDialogAttributes.Title
         Get
-            ' Without a host, Title returns the string "0".
-            If ImmediateParentForm Is Nothing Then Return CStr(0)
+            ' Without a host, Title returns an empty string.
+            If ImmediateParentForm Is Nothing Then Return String.Empty
             Return ImmediateParentForm.Title
         End Get
         Set(ByVal value As String)

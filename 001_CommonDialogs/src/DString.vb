@@ -456,7 +456,7 @@ Public Class DString
   Public Property S_SYS_MENU() As String Implements IDialogAttributes.S_SYS_MENU
     Get
       ' An empty menu list reads as an empty string; otherwise only the first entry is returned.
-      If SystemMenu.Length = 0 Then
+      If SystemMenu Is Nothing OrElse SystemMenu.Length = 0 Then
         Return String.Empty
       Else
         Return SystemMenu(0)
@@ -510,9 +510,9 @@ Public Class DString
       If Me.ImmediateParentForm Is Nothing = False Then
         Return Me.ImmediateParentForm.Title
       Else
-        ' Without a host, the title reads as "0", while SystemMenu reads as Nothing and the counts
-        ' read as 0.
-        Return CStr(0)
+        ' Without a host, the title reads as an empty string, while SystemMenu reads as Nothing and
+        ' the counts read as 0.
+        Return String.Empty
       End If
     End Get
   End Property

@@ -464,10 +464,13 @@ Public Class WPanel
             ' and keeps both the previous name and the previous image.
             If value Is Nothing Or value = "" Then
                 m_backgroundImage = ""
+                ' The replaced image is disposed, which also releases its file.
+                If Me.BackgroundImage IsNot Nothing Then Me.BackgroundImage.Dispose()
                 Me.BackgroundImage = Nothing
             ElseIf My.Computer.FileSystem.FileExists(value) Then
                 m_backgroundImage = value
                 Dim anImage As Image = Image.FromFile(m_backgroundImage)
+                If Me.BackgroundImage IsNot Nothing Then Me.BackgroundImage.Dispose()
                 Me.BackgroundImage = anImage
                 ' Refresh forces an immediate repaint with the new image.
                 Me.Refresh()
