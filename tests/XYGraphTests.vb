@@ -77,7 +77,7 @@ Public Class XYGraphTests
         Assert.True(Count(g, Ink) > symbols)
         Put(g, "TRACE VISIBLE", False)
         Assert.Equal(0, Count(g, Ink))
-        Assert.Equal(Errors.VALUE_OUT_OF_RANGE, Fails(g, "VALID POINTS", 101))
+        Assert.Equal(Errors.VALUE_OUT_OF_RANGE, Fails(g, "VALID POINTS", 50))
         Assert.Equal(Errors.VALUE_OUT_OF_RANGE, Fails(g, "POINT SYMBOL", 16))
         Assert.Equal(Errors.VALUE_OUT_OF_RANGE, Fails(g, "TRACE COUNT", 0))
         Assert.Equal(Errors.VALUE_OUT_OF_RANGE, Fails(g, "CURRENT TRACE", 3))
@@ -100,6 +100,7 @@ Public Class XYGraphTests
                           "NUMBER FORMAT", "AXIS LABEL", "PEN"))
         Assert.Equal(Errors.VALUE_OUT_OF_RANGE, Fails(g, "RANGE", 0.0))
         Assert.Equal(Errors.VALUE_OUT_OF_RANGE, Fails(g, "MINOR TICKS", 101S))
+        Assert.Equal(Errors.VALUE_OUT_OF_RANGE, Fails(g, "TICK SPACING", 0.0))
         Assert.True(Count(g, Ink) > 0)
         BareAxes(g)
         Assert.Equal(0, Count(g, Ink))
@@ -108,6 +109,16 @@ Public Class XYGraphTests
         Put(g, "CURRENT AXIS", 0, "AUTO SCALE", True, "XDATA", New Single() {2, 8, -3})
         Assert.Equal(-3.0, A(g, "ORIGIN"))
         Assert.Equal(11.0, A(g, "RANGE"))
+        ' A negative range turns the axis round.
+        Put(g, "AUTO SCALE", False, "RANGE", -10.0)
+        Assert.Equal(-10.0, A(g, "RANGE"))
+
+        ' Time labels pad each part after the first to two digits.
+        Dim axis = GetType(WXYGraph.WXYGraph).GetProperty("m_XAxis", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(g)
+        Dim label = axis.GetType().GetMethod("FormatToString")
+        Assert.Equal("1:05", label.Invoke(axis, New Object() {65.0, WXYGraph.WXYGraph.XYGraphNumberFormat.Minutes, 0}))
+        Assert.Equal("0:01:05", label.Invoke(axis, New Object() {65.0, WXYGraph.WXYGraph.XYGraphNumberFormat.Hours, 0}))
+        Assert.Equal("0:00:01:05", label.Invoke(axis, New Object() {65.0, WXYGraph.WXYGraph.XYGraphNumberFormat.Days, 0}))
 
         ' A logarithmic X axis of 2 decades from 10 shows points up to 1000.
         Put(g, "AUTO SCALE", False, "LOGARITHMIC", True)
@@ -116,6 +127,15 @@ Public Class XYGraphTests
         Put(g, "ORIGIN", 10.0, "RANGE", 2.0, "TRACE PEN", Ink,
             "XDATA", New Single() {200, 500, 800}, "YDATA", New Single() {1, 2, 3})
         Assert.True(Count(g, Ink) > 0)
+
+        ' Its grid reaches the window's end from any origin, and whether it turned logarithmic
+        ' before or after its origin and range were set.
+        Put(g, "TRACE VISIBLE", False, "GRID PEN", Ink2, "SHOW GRID", 1, "ORIGIN", 1.0)
+        Dim grid = Count(g, Ink2)
+        Put(g, "ORIGIN", 100.0)
+        Assert.Equal(grid, Count(g, Ink2))
+        Put(g, "LOGARITHMIC", False, "ORIGIN", 1.0, "RANGE", 2.0, "LOGARITHMIC", True)
+        Assert.Equal(grid, Count(g, Ink2))
     End Sub
 
     <Fact>
@@ -150,6 +170,18 @@ Public Class XYGraphTests
         Assert.Equal({"bottom left", "top right", "bottom right", "top left"}, corners)
     End Sub
 
+    <Fact>
+    Public Sub DisposingLeavesTheFormsInheritedFontUsable()
+        Using f As New Form()
+            f.Font = New Font(FontFamily.GenericSansSerif, 12)
+            Dim g = NewGraph()
+            f.Controls.Add(g)
+            g.Font = Nothing
+            g.Dispose()
+            Assert.True(f.Font.GetHeight() > 0)
+        End Using
+    End Sub
+
     ' What the user's click or key calls.
     Private Shared Sub User(g As Control, m As String, e As EventArgs)
         GetType(Control).GetMethod(m, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {e})
@@ -176,8 +208,9 @@ Public Class XYGraphTests
             Assert.Equal({"XY1", "MARKER1 MOVED"}, WidgetManagement.SysQueuedEvent())
 
             ' Keys act on marker 2: Right steps to the next point, Home goes back to the first,
-            ' Space moves it on to the next trace, and after the last trace back to the first.
-            Put(g, "MARKER", 3, "MARKER2 TRACE", 1, "MARKER2 X", 1.0, "MARKER2 Y", 0.5)
+            ' Space moves it on to the next trace (to the origin on one with no points), and after
+            ' the last trace back to the first.
+            Put(g, "TRACE COUNT", 3, "MARKER", 3, "MARKER2 TRACE", 1, "MARKER2 X", 1.0, "MARKER2 Y", 0.5)
             User(g, "OnKeyDown", New KeyEventArgs(Keys.Right))
             Assert.Equal(5.0, A(g, "MARKER2 X"))
             Assert.Equal({"XY1", "MARKER2 MOVED"}, WidgetManagement.SysQueuedEvent())
@@ -186,7 +219,15 @@ Public Class XYGraphTests
             User(g, "OnKeyDown", New KeyEventArgs(Keys.Space))
             Assert.Equal(2, A(g, "MARKER2 TRACE"))
             User(g, "OnKeyDown", New KeyEventArgs(Keys.Space))
+            Assert.Equal(New Object() {3, 0.0, 0.0}, Read(g, "MARKER2 TRACE", "MARKER2 X", "MARKER2 Y"))
+            User(g, "OnKeyDown", New KeyEventArgs(Keys.Space))
             Assert.Equal(1, A(g, "MARKER2 TRACE"))
+
+            ' Fewer traces take the current trace and the markers to the last one left.
+            Put(g, "CURRENT TRACE", 3, "MARKER2 TRACE", 3, "TRACE COUNT", 2)
+            Assert.Equal(New Object() {2, 2}, Read(g, "CURRENT TRACE", "MARKER2 TRACE"))
+            User(g, "OnKeyDown", New KeyEventArgs(Keys.Home))
+            Assert.Equal(1.0, A(g, "MARKER2 X"))
         Finally
             WidgetManagement.SysQueueEvents = False
         End Try

@@ -17,8 +17,8 @@ Partial Class WXYGraph
         If (m_LabelFont IsNot Nothing AndAlso Not m_LabelFont.IsSystemFont) Then
             m_LabelFont.Dispose()
         End If
-        If Me.Font IsNot Nothing AndAlso Not Me.Font.IsSystemFont Then
-            Me.Font.Dispose()
+        If m_NumberFont IsNot Nothing AndAlso Not m_NumberFont.IsSystemFont Then
+            m_NumberFont.Dispose()
         End If
         MyBase.Dispose(disposing)
     End Sub

@@ -499,6 +499,7 @@ Partial Public Class WXYGraph
     Private WithEvents m_XAxis As New XYGraphAxis
     Private WithEvents m_YAxis As New XYGraphAxis
     Private m_LabelFont As New Font("Consolas", 11, FontStyle.Regular)
+    Private m_NumberFont As New Font("Consolas", 8, FontStyle.Regular)
 
     Private m_appearance As WidgetControl.Appearance = WidgetControl.Appearance.Custom
     ''' <summary>
@@ -582,7 +583,7 @@ Partial Public Class WXYGraph
         SetStyle(ControlStyles.AllPaintingInWmPaint Or ControlStyles.OptimizedDoubleBuffer Or ControlStyles.ResizeRedraw Or ControlStyles.UserPaint, True)
 
         ' Number font
-        Me.Font = New Font("Consolas", 8, FontStyle.Regular)
+        Me.Font = m_NumberFont
 
         ' Double buffering
         Me.DoubleBuffered = True
@@ -973,6 +974,10 @@ Partial Public Class WXYGraph
                 'Set the current traces to the newly listed ones.
                 m_traces.Clear()
                 m_traces.AddRange(newList)
+                ' A current trace or marker trace that was removed moves to the last trace left.
+                If m_currentTrace IsNot Nothing AndAlso Not m_traces.Contains(m_currentTrace) Then m_currentTrace = m_traces(value - 1)
+                m_Marker1Trace = Math.Min(m_Marker1Trace, value)
+                m_Marker2Trace = Math.Min(m_Marker2Trace, value)
             End If
         End Set
     End Property
@@ -1119,9 +1124,9 @@ Partial Public Class WXYGraph
             End If
         End Get
         Set(ByVal Value As Integer)
-            ' The upper bound is the current trace's PointCapacity. With no trace selected that
-            ' reads 0, so only 0 is accepted.
-            If (Value < 0 Or Value > PointCapacity) Then
+            ' The upper bound is the current trace's point count, as a trace keeps only its first
+            ' N points. With no trace selected that reads 0, so only 0 is accepted.
+            If (Value < 0 Or Value > ValidPoints) Then
                 WidgetManagement.Report_Error(Errors.VALUE_OUT_OF_RANGE)
             Else
                 If m_currentTrace IsNot Nothing Then
@@ -1358,8 +1363,13 @@ Partial Public Class WXYGraph
             Return m_currentAxis.TickSpacing
         End Get
         Set(ByVal Value As Double)
-            m_currentAxis.TickSpacing = Value
-            Invalidate(m_dataRect)
+            ' UpdateDecimalPlaces scales the spacing up to 1, so 0 or less is rejected.
+            If Value <= 0 Then
+                WidgetManagement.Report_Error(Errors.VALUE_OUT_OF_RANGE)
+            Else
+                m_currentAxis.TickSpacing = Value
+                Invalidate(m_dataRect)
+            End If
         End Set
     End Property
 
@@ -2494,6 +2504,17 @@ Partial Public Class WXYGraph
     End Function
 
     ''' <summary>
+    ''' The first point of a trace (1-based), or the axis origins when it has no points yet, as Home
+    ''' does.
+    ''' </summary>
+    Private Function FirstPointOrOrigin(ByVal traceNumber As Integer) As PointF
+        If m_traces(traceNumber - 1).ValidPoints > 0 Then
+            Return m_traces(traceNumber - 1).Values(0)
+        End If
+        Return New PointF(m_XAxis.Origin, m_YAxis.Origin)
+    End Function
+
+    ''' <summary>
     ''' ^ returns Double, so large pixel offsets cannot overflow Integer.
     ''' </summary>
     Private Shared Function SquaredDistance(ByVal point1 As Point, ByVal point2 As Point) As Double
@@ -2636,8 +2657,8 @@ Partial Public Class WXYGraph
                         End If
                         ' Each Internal setter logs its own event, so a marker move sends two
                         ' events, one for X and one for Y.
-                        InternalMarker1X = m_traces(m_Marker1Trace - 1).Values(0).X
-                        InternalMarker1Y = m_traces(m_Marker1Trace - 1).Values(0).Y
+                        InternalMarker1X = FirstPointOrOrigin(m_Marker1Trace).X
+                        InternalMarker1Y = FirstPointOrOrigin(m_Marker1Trace).Y
                         Invalidate()
                     Case 2
                         ' Redraw marker 2
@@ -2646,8 +2667,8 @@ Partial Public Class WXYGraph
                         Else
                             m_Marker2Trace = 1
                         End If
-                        InternalMarker2X = m_traces(m_Marker2Trace - 1).Values(0).X
-                        InternalMarker2Y = m_traces(m_Marker2Trace - 1).Values(0).Y
+                        InternalMarker2X = FirstPointOrOrigin(m_Marker2Trace).X
+                        InternalMarker2Y = FirstPointOrOrigin(m_Marker2Trace).Y
                         Invalidate()
                     Case 3
                         ' Change marker delta/ratio style.
@@ -2803,8 +2824,8 @@ Partial Public Class WXYGraph
                             End If
                             ' These assignments write the fields directly, so no marker-moved
                             ' event is logged, unlike the keyboard path.
-                            m_Marker1X = m_traces(m_Marker1Trace - 1).Values(0).X
-                            m_Marker1Y = m_traces(m_Marker1Trace - 1).Values(0).Y
+                            m_Marker1X = FirstPointOrOrigin(m_Marker1Trace).X
+                            m_Marker1Y = FirstPointOrOrigin(m_Marker1Trace).Y
                             Invalidate()
                         End If
                     ElseIf (Marker = XYGraphGraphMarker.Two) Then
@@ -2816,8 +2837,8 @@ Partial Public Class WXYGraph
                             Else
                                 m_Marker1Trace = 1
                             End If
-                            m_Marker1X = m_traces(m_Marker1Trace - 1).Values(0).X
-                            m_Marker1Y = m_traces(m_Marker1Trace - 1).Values(0).Y
+                            m_Marker1X = FirstPointOrOrigin(m_Marker1Trace).X
+                            m_Marker1Y = FirstPointOrOrigin(m_Marker1Trace).Y
                             Invalidate()
                         ElseIf m_marker2Rect.Contains(e.Location) Then
                             ' Change marker 2 trace.
@@ -2827,8 +2848,8 @@ Partial Public Class WXYGraph
                             Else
                                 m_Marker2Trace = 1
                             End If
-                            m_Marker2X = m_traces(m_Marker2Trace - 1).Values(0).X
-                            m_Marker2Y = m_traces(m_Marker2Trace - 1).Values(0).Y
+                            m_Marker2X = FirstPointOrOrigin(m_Marker2Trace).X
+                            m_Marker2Y = FirstPointOrOrigin(m_Marker2Trace).Y
                             Invalidate()
                         End If
                     ElseIf (Marker = XYGraphGraphMarker.Delta) Then
@@ -2841,8 +2862,8 @@ Partial Public Class WXYGraph
                                 m_Marker1Trace = 1
 
                             End If
-                            m_Marker1X = m_traces(m_Marker1Trace - 1).Values(0).X
-                            m_Marker1Y = m_traces(m_Marker1Trace - 1).Values(0).Y
+                            m_Marker1X = FirstPointOrOrigin(m_Marker1Trace).X
+                            m_Marker1Y = FirstPointOrOrigin(m_Marker1Trace).Y
                             Invalidate()
                         ElseIf m_marker2Rect.Contains(e.Location) Then
                             ' Change marker 2 trace.
@@ -2852,8 +2873,8 @@ Partial Public Class WXYGraph
                             Else
                                 m_Marker2Trace = 1
                             End If
-                            m_Marker2X = m_traces(m_Marker2Trace - 1).Values(0).X
-                            m_Marker2Y = m_traces(m_Marker2Trace - 1).Values(0).Y
+                            m_Marker2X = FirstPointOrOrigin(m_Marker2Trace).X
+                            m_Marker2Y = FirstPointOrOrigin(m_Marker2Trace).Y
                             Invalidate()
                         ElseIf m_marker3Rect.Contains(e.Location) Then
                             ' Change marker delta or ratio.
@@ -2872,8 +2893,8 @@ Partial Public Class WXYGraph
                                 m_Marker1Trace = 1
                             End If
                             Invalidate()
-                            m_Marker1X = m_traces(m_Marker1Trace - 1).Values(0).X
-                            m_Marker1Y = m_traces(m_Marker1Trace - 1).Values(0).Y
+                            m_Marker1X = FirstPointOrOrigin(m_Marker1Trace).X
+                            m_Marker1Y = FirstPointOrOrigin(m_Marker1Trace).Y
                         ElseIf m_marker2Rect.Contains(e.Location) Then
                             ' Change marker 2 trace. 
                             m_selectedMarker = 2
@@ -2882,8 +2903,8 @@ Partial Public Class WXYGraph
                             Else
                                 m_Marker2Trace = 1
                             End If
-                            m_Marker2X = m_traces(m_Marker2Trace - 1).Values(0).X
-                            m_Marker2Y = m_traces(m_Marker2Trace - 1).Values(0).Y
+                            m_Marker2X = FirstPointOrOrigin(m_Marker2Trace).X
+                            m_Marker2Y = FirstPointOrOrigin(m_Marker2Trace).Y
                             Invalidate()
                         ElseIf (m_marker3Rect.Contains(e.Location)) Then
                             ' Change marker delta or ratio.
@@ -3096,6 +3117,12 @@ Partial Public Class WXYGraph
                 End If
                 m_tickOrigin = 0
                 UpdateRatio()
+                If (AutoTick) Then
+                    CalculateAutoTick()
+                End If
+                UpdateDecimalPlaces()
+                UpdateChosenFormat()
+                UpdateTicks()
             End Set
         End Property
 
@@ -3358,16 +3385,16 @@ Partial Public Class WXYGraph
                     ' The value is a count of seconds. Example: 4530 seconds shown in Hours gives
                     ' "1:15:30".
                     dspn1 = System.TimeSpan.FromSeconds(d)
-                    Return CInt(Math.Floor(dspn1.TotalMinutes)).ToString & ":" & dspn1.Seconds.ToString()
+                    Return CInt(Math.Floor(dspn1.TotalMinutes)).ToString & ":" & dspn1.Seconds.ToString("00")
                 Case XYGraphNumberFormat.Hours
                     Dim dspn2 As System.TimeSpan
                     dspn2 = System.TimeSpan.FromSeconds(d)
-                    Return CInt(Math.Floor(dspn2.TotalHours)).ToString & ":" & dspn2.Minutes.ToString & ":" & dspn2.Seconds.ToString()
+                    Return CInt(Math.Floor(dspn2.TotalHours)).ToString & ":" & dspn2.Minutes.ToString("00") & ":" & dspn2.Seconds.ToString("00")
                 Case XYGraphNumberFormat.Days
                     Dim dspn3 As System.TimeSpan
                     dspn3 = System.TimeSpan.FromSeconds(d)
-                    Return CInt(Math.Floor(dspn3.TotalDays)).ToString & ":" & dspn3.Hours.ToString & ":" & dspn3.Minutes.ToString & ":" & _
-                    dspn3.Seconds.ToString()
+                    Return CInt(Math.Floor(dspn3.TotalDays)).ToString & ":" & dspn3.Hours.ToString("00") & ":" & dspn3.Minutes.ToString("00") & ":" & _
+                    dspn3.Seconds.ToString("00")
                 Case XYGraphNumberFormat.Clock12
                     Dim dte As System.DateTime
                     ' A default DateTime is midnight on the first day, so only the time of day is
@@ -3539,7 +3566,7 @@ Partial Public Class WXYGraph
                     ' Example: origin 1, range 2 and LogTicks 4 give the majors 0.3, 1, 3, 10, 30,
                     ' 100, 300 and 1000.
                     Dim expStart As Double = System.Math.Log10(m_origin) - 1
-                    Dim expFinish As Double = System.Math.Log10(m_origin + GetRange)
+                    Dim expFinish As Double = System.Math.Log10(m_origin * GetRange)
                     Dim majorTickList As New List(Of Double)
                     Dim minorTickList As New List(Of Double)
 
@@ -3596,7 +3623,7 @@ Partial Public Class WXYGraph
             If (Logarithmic) Then
                 m_tickSpacing = 1
             Else
-                Dim newDifference As Double = m_range / (m_Size.Y / MAJOR_TICK_PIXEL_SPACING) 'this value right here will never change.
+                Dim newDifference As Double = Math.Abs(m_range) / (m_Size.Y / MAJOR_TICK_PIXEL_SPACING) 'this value right here will never change.
                 ' exponent is 10 raised to the digit count of the rounded step, minus one.
                 ' Example: 35 gives 10, so the step becomes 3.5 before snapping.
                 Dim exponent As Double = 10 ^ (CInt(newDifference).ToString.Length - 1)
