@@ -833,7 +833,7 @@ Partial Public Class WXYGraph
             Return CInt(m_Marker2X)
         End Get
         Set(value As Integer)
-            m_Marker2X = value
+            Me.Marker2X = value
         End Set
     End Property
 
@@ -2150,6 +2150,7 @@ Partial Public Class WXYGraph
                         screenPoint = GraphPointToScreenPoint(t.Values(j))
                         g.DrawImage(t.PointImage, New Rectangle(screenPoint.X - 2, screenPoint.Y - 2, 6, 6), 0, 0, t.PointImage.Width, t.PointImage.Height, GraphicsUnit.Pixel, theAttrib)
                     Next
+                    theAttrib.Dispose()
                 End If
             End If
         End If
@@ -2221,6 +2222,7 @@ Partial Public Class WXYGraph
                             For i As Integer = thisRect.Left + 5 To thisRect.Right - 5 Step ((thisRect.Width - 10) / 4)
                                 g.DrawImage(T.PointImage, New Rectangle(i, thisRect.Bottom - 5, 6, 6), 0, 0, 6, 6, GraphicsUnit.Pixel, theAttrib)
                             Next
+                            theAttrib.Dispose()
                         End If
                     End If
                 Next
@@ -2354,7 +2356,7 @@ Partial Public Class WXYGraph
                         ' Delta is marker 1 minus marker 2, and ratio is marker 1 divided by
                         ' marker 2.
                         g.DrawString("DX : " & (m_Marker1X - m_Marker2X).ToString(), Me.Font, m_trueBrush, xRect, theFormat)
-                        g.DrawString("D2 : " & (m_Marker1Y - m_Marker2Y).ToString(), Me.Font, m_trueBrush, yRect, theFormat)
+                        g.DrawString("DY : " & (m_Marker1Y - m_Marker2Y).ToString(), Me.Font, m_trueBrush, yRect, theFormat)
                         ' Draw ratio text.
                     Else
                         g.DrawString("\", Me.Font, theBrush, rectSlash, theFormat)
