@@ -483,11 +483,13 @@ Public Class Param_Value
     End Property
 
     Public Sub SetValue(value As Object)
-        ' type is first taken from the runtime type and then normalised by the wrapper branches.
+        ' type is first taken from the runtime type and then normalised by the Boolean, Short and
+        ' wrapper branches.
         ' Fields are never cleared, so values from an earlier SetValue remain.
         type = value.GetType
         If type Is GetType(Boolean) Then
-            ' A Boolean is stored in intg as 1 or 0, but type stays Boolean.
+            ' A Boolean is stored as the Integer 1 or 0.
+            type = GetType(Integer)
             If value Then
                 intg = 1
             Else
@@ -501,13 +503,13 @@ Public Class Param_Value
             flt = value
         ElseIf type Is GetType(Long) Then
             lng = value
-            ' The implicit narrowing throws OverflowException for a Long outside the Integer
-            ' range.
-            intg = value
+            ' A Long outside the Integer range gives intg the nearest Integer.
+            intg = CInt(Math.Max(Integer.MinValue, Math.Min(Integer.MaxValue, lng)))
             flt = value
         ElseIf type Is GetType(Complex_Number) Then
             c = value
         ElseIf type Is GetType(Short) Then
+            type = GetType(Integer)
             intg = value
             lng = value
             flt = value

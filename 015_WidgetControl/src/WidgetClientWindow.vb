@@ -34,7 +34,6 @@ Partial Public Class WidgetClientWindow : Inherits System.Windows.Forms.Form
                 If Not m_activated Then TopMost = False
             Else
                 If Not TopMost Then TopMost = True
-                m_activated = False
             End If
         End If
     End Sub

@@ -627,14 +627,14 @@ Public NotInheritable Class WidgetSharedLibrary
             If widg Is Nothing Then Return 0
             theControl = DirectCast(widg, System.Windows.Forms.Control)
             If IsLevel0Widget(widg) Then Return WidgetSharedLibrary.GetY(DirectCast(theControl.Parent, System.Windows.Forms.Form))      'if the parent is not a container or the widget type is not a child widget type then the left  is the left  of the widget?
-            ' For a child widget, both the getter and the setter add the height of the first
-            ' MenuStrip found among the parent's controls. Only the exact type MenuStrip counts,
-            ' not derived types.
+            ' For a child widget, the setter adds the height of the first MenuStrip found among
+            ' the parent's controls and the getter takes it off. Only the exact type MenuStrip
+            ' counts, not derived types.
             Dim res As Integer = theControl.Location.Y
             If (theControl.Parent IsNot Nothing) Then
                 For Each ctrl As System.Windows.Forms.Control In theControl.Parent.Controls
                     If ctrl.GetType Is GetType(System.Windows.Forms.MenuStrip) Then
-                        Return (res + ctrl.Height)
+                        Return (res - ctrl.Height)
                     End If
                 Next
             End If
