@@ -58,6 +58,11 @@ Public Class CustomControlDesigner
     Private m_baseInitialized As Boolean
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso internalTimer IsNot Nothing Then
+            internalTimer.Dispose()
+            internalTimer = Nothing
+            internalControl = Nothing
+        End If
         If m_baseInitialized Then MyBase.Dispose(disposing)
     End Sub
 
@@ -329,6 +334,7 @@ Public Class CustomToolStripControlDesigner
     End Sub
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing Then selectionService = Nothing
         MyBase.Dispose(disposing)
     End Sub
 

@@ -15,7 +15,7 @@ Public Class StringArrayTypeConverter
     ' conversion. Typically, this interface is used at design time to 
     ' provide information about the design-time container.
     Public Overloads Overrides Function CanConvertTo(ByVal context As ITypeDescriptorContext, ByVal destinationType As Type) As Boolean
-        If destinationType Is GetType(String()) Then
+        If destinationType Is GetType(String) Then
             Return True
         End If
         Return MyBase.CanConvertTo(context, destinationType)
@@ -165,11 +165,14 @@ Public Class PhysicalPenColorUITypeEditor
         _editorService.DropDownControl(optionsList)
 
         If (optionsList.SelectedItems.Count = 0) Then
+            optionsList.Dispose()
             Return value
         End If
 
         ' The result is the swatch Color itself, not the row number.
-        Return optionsList.SelectedItems(0).SubItems(1).BackColor
+        Dim picked As Color = optionsList.SelectedItems(0).SubItems(1).BackColor
+        optionsList.Dispose()
+        Return picked
     End Function
 
     Public Overrides ReadOnly Property IsDropDownResizable() As Boolean

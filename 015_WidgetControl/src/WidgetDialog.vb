@@ -179,7 +179,12 @@ Partial Public Class WidgetDialog : Inherits WidgetForm
             def = DefaultButton
             Dim msg As String
             Me.m_dialogButtons = value
+            Dim oldButtons(Me.m_buttonPanel.Controls.Count - 1) As Control
+            Me.m_buttonPanel.Controls.CopyTo(oldButtons, 0)
             Me.m_buttonPanel.Controls.Clear()
+            For Each oldButton As Control In oldButtons
+                oldButton.Dispose()
+            Next
             Me.m_buttonPanel.SuspendLayout()
             ' Estimated width is 5 plus each button's width and 10 for its margins. Example: two
             ' 75-wide buttons give 175, and the client is widened to this when the panel is

@@ -194,7 +194,7 @@ Partial Public Class WidgetForm : Inherits System.Windows.Forms.Form
                     ' Example: Width was set to 100 and the system asks for 123, so cx is put back
                     ' to 100. A requested width at or above these values is never altered.
                     If m_NewWidth < WINDOWPOS.cx Then
-                        If (m_NewWidth < MIN_WIDTH_FRAME AndAlso WINDOWPOS.cx = MIN_WIDTH_FRAME) OrElse (m_NewWidth < MIN_WIDTH_FRAME_W7 AndAlso WINDOWPOS.cx = MIN_WIDTH_FRAME_W7) OrElse (m_NewWidth < MIN_WIDTH_FRAME_W7 AndAlso WINDOWPOS.cx = MIN_WIDTH_FRAME_W10) Then
+                        If (m_NewWidth < MIN_WIDTH_FRAME AndAlso WINDOWPOS.cx = MIN_WIDTH_FRAME) OrElse (m_NewWidth < MIN_WIDTH_FRAME_W7 AndAlso WINDOWPOS.cx = MIN_WIDTH_FRAME_W7) OrElse (m_NewWidth < MIN_WIDTH_FRAME_W10 AndAlso WINDOWPOS.cx = MIN_WIDTH_FRAME_W10) Then
                             'We can end up here on restoring from a dialog with a system menu and the override is making the window too narrow
                             WINDOWPOS.cx = m_NewWidth
                         End If
@@ -252,7 +252,7 @@ Partial Public Class WidgetForm : Inherits System.Windows.Forms.Form
                         Case Win32.SC_MOVE
                             If Not m_Movable Then
                                 m.Result = New IntPtr(0)
-                                Exit Select
+                                Return
                             End If
                     End Select
                 End If
