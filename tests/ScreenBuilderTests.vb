@@ -557,4 +557,35 @@ Public Class ScreenBuilderTests
         Assert.Equal(1, win.Controls.Count)
         Assert.Equal(New Point(150, 100), CType(Designer(m).Surface.CurrentlySelectedObject, Control).Location)
     End Sub
+
+    <Fact>
+    Public Sub LoaderKeepsMenusWithTheirPanelAndReadsValueArrays()
+        Dim m = Main()
+        ' Two widgets at the top of the first panel, placed before and after a menu on the second.
+        Dim win1 As Control = Place(m, "Panel"), win2 As Control = Place(m, "Panel")
+        CType(Place(m, "String", win1), Control).Location = New Point(10, 0)
+        Place(m, "PULLDOWN MENU", win2)
+        CType(Place(m, "String", win1), Control).Location = New Point(60, 0)
+        Dim file = IO.Path.GetTempFileName()
+        Designer(m).Surface.ProjectFileName = file
+        Run(m, "SaveToolStripButton_Click", m, EventArgs.Empty)
+        Open(m, file)
+        Dim ws = Widgets(m)
+        Assert.Same(ws(1), CType(ws(3), ToolStripItem).Owner.Parent)
+        Assert.Equal(CType(ws(2), Control).Top, CType(ws(4), Control).Top)
+        ' The SYSTEM widget loads the same file at run time.
+        Dim sys As IBPlusBase = New WSystemWidget.WSystemWidget()
+        CType(sys, IWidget).AddToParent(New Object())
+        sys.Attribute("*LOAD") = file
+        sys.Attribute("*NAME") = "Panel1/String1"
+        Dim y = sys.Attribute("Y")
+        sys.Attribute("*NAME") = "Panel1/String2"
+        Assert.Equal(y, sys.Attribute("Y"))
+        ' A NumberOrString array written by its own name.
+        IO.File.WriteAllText(file, vbCrLf & "1" & vbCrLf & "WIDGET 4:BARS 5:Bars1 -1 20 40 200 100 1" & vbCrLf &
+            "8:BARCOUNT 2" & vbCrLf & "6:VALUES 2 1:5 1:7" & vbCrLf & "4::END" & vbCrLf, Text.Encoding.UTF7)
+        Open(m, file)
+        Dim values As NumberOrString() = WidgetSharedLibrary.Attribute(Widgets(m)(0), "VALUES")
+        Assert.Equal({5.0, 7.0}, {values(0).n, values(1).n})
+    End Sub
 End Class

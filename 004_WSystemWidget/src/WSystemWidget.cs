@@ -739,8 +739,8 @@ namespace WSystemWidget {
                         if (string.Compare(text, "PULLDOWN MENU", false) == 0) {
                             ToolStripMenuItem tsMenu = widg as ToolStripMenuItem;
                             // The menu owner's height is kept and subtracted from the Y of every
-                            // child widget placed after it, so those positions start below the
-                            // menu bar.
+                            // child widget placed after it in the control that holds the menu, so
+                            // those positions start below the menu bar.
                             m_pdmAdjust = tsMenu.Owner.Height;
                         }
                         c = widg as Control;
@@ -755,7 +755,11 @@ namespace WSystemWidget {
                                 Point p = new Point(x,y);
                                 Point p2 = WidgetSharedLibrary.ClientPointToControl(p, c);
                                 WidgetSharedLibrary.set_Attribute(widg, "X", p2.X);
-                                WidgetSharedLibrary.set_Attribute(widg, "Y", p2.Y - m_pdmAdjust);
+                                int pdmAdjust = 0;
+                                foreach (Control s in c.Parent.Controls) {
+                                    if (s.GetType() == typeof(CustomMenuStrip)) pdmAdjust = m_pdmAdjust;
+                                }
+                                WidgetSharedLibrary.set_Attribute(widg, "Y", p2.Y - pdmAdjust);
                             } else {
                                 wForm.Location = new Point(x, y);
                             }

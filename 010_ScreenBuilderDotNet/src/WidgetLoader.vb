@@ -257,8 +257,8 @@ Public Class WidgetLoader
                     End If
                     Dim szName As String = DirectCast(WidgetControl.WidgetSharedLibrary.Attribute(widget, "NAME"), String)
                     ' Menu strip items have no position of their own. They are written with
-                    ' parent 0, zero position and size, and visible.
-                    document.AppendLine(GenerateWidgetLine(px, szName, 0, 0, 0, 0, 0, True))
+                    ' the strip's widget as parent, zero position and size, and visible.
+                    document.AppendLine(GenerateWidgetLine(px, szName, widgetIDs.IndexOf(TryCast(CType(value, CustomMenuStrip).Parent, WidgetControl.IWidget)), 0, 0, 0, 0, True))
                     Dim PropertyNames As New List(Of String)
                     For Each t As String In widget.PropertyNames
                         PropertyNames.Add(t.ToLower)
@@ -919,8 +919,8 @@ Public Class WidgetLoader
                     If name = "PULLDOWN MENU" Then
                         Dim ti As ToolStripMenuItem = TryCast(obj, ToolStripMenuItem)
                         ' The item's Owner is the menu strip it was just added to. Its height
-                        ' stays in m_pdmAdjust for the rest of this and later loads, and is
-                        ' subtracted from the Y of every later child control.
+                        ' is kept in m_pdmAdjust and subtracted from the Y of every later child
+                        ' of the control that holds the strip.
                         m_pdmAdjust = ti.Owner.Height
                     End If
 
@@ -932,10 +932,16 @@ Public Class WidgetLoader
                         Dim pt2 As Point = ClientPointToControl(New Point(posX, posY), ctrl.Parent)
 
                         WidgetSharedLibrary.Attribute(obj, "X") = pt2.X
-                        ' Once a pulldown menu has been loaded, child controls are moved up by
-                        ' the strip height. For example, a saved Y of 40 with a 24-pixel strip
-                        ' becomes 16.
-                        WidgetSharedLibrary.Attribute(obj, "Y") = pt2.Y - m_pdmAdjust
+                        ' Once a pulldown menu has been loaded, the children of the control
+                        ' that holds its strip are moved up by the strip height. For example, a
+                        ' saved Y of 40 with a 24-pixel strip becomes 16.
+                        Dim pdmAdjust As Integer = 0
+                        For Each c As Control In ctrl.Parent.Controls
+                            If c.GetType Is GetType(CustomMenuStrip) Then
+                                pdmAdjust = m_pdmAdjust
+                            End If
+                        Next
+                        WidgetSharedLibrary.Attribute(obj, "Y") = pt2.Y - pdmAdjust
                     End If
 
 
@@ -1053,7 +1059,9 @@ Public Class WidgetLoader
                 ElseIf propType Is GetType(NumberOrString()) Then
                     Dim sArray() As String = ParseStringArray(PropertyName)
                     Dim l As New List(Of NumberOrString)
-                    l.AddRange(DirectCast(CObj(sArray), IEnumerable(Of NumberOrString)))
+                    For Each s As String In sArray
+                        l.Add(New NumberOrString(s))
+                    Next
                     WidgetSharedLibrary.Attribute(widget, attr) = l.ToArray()
 
                 ElseIf propType Is GetType(StringOrStringArray) Then
@@ -1374,7 +1382,8 @@ Public Class WidgetLoader
     Private unsaved As Boolean = False
     Private currentFile As String = String.Empty
     ''' <summary>
-    ''' Kept across widgets and loads. It is set only when a pulldown menu is read.
+    ''' The strip height of the last pulldown menu read. It is set only when a pulldown menu
+    ''' is read.
     ''' </summary>
     Dim m_pdmAdjust As Integer = 0
     ''' <summary>
