@@ -484,7 +484,8 @@ Public Class HostSurface
 
                     If Not targetPanel Is Nothing Then
 
-                        For Each d As Control In cc
+                        ' A copy is walked, because each move takes a control out of cc.
+                        For Each d As Control In New ArrayList(cc)
                             Dim pos = d.Location
 
                             If d IsNot targetPanel Then
