@@ -117,6 +117,15 @@ Public Class ScreenBuilderTests
     End Function
 
     <Fact>
+    Public Sub NewWidgetNotNamedAsAWidgetOfAnotherType()
+        Dim m = Main()
+        Dim button = Place(m, "PushButton", Place(m, "Panel"))
+        Edit(F(m, "PropertyGrid1"), button, "Name", "String1")
+        Place(m, "String")
+        Assert.Equal({"Panel1", "String1", "String2"}, Names(Widgets(m)))
+    End Sub
+
+    <Fact>
     Public Sub StartsWithToolboxAndBlankDesignForm()
         Dim m = Main()
         Dim found As New List(Of String), listed As New List(Of String)

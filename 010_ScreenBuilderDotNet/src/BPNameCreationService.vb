@@ -28,20 +28,18 @@ Public Class BPNameCreationService
                 For i As Integer = 0 To components.Count - 1
                     Dim number As Integer
                     comp = CType(components(i), Component)
-                    ' Only the exact type is counted, so instances of subclasses do not affect
-                    ' numbering.
-                    If comp.GetType Is dataType Then
-                        Dim compName As String = comp.Site.Name
-                        ' The prefix match ignores case, and only names whose remainder parses as
-                        ' an integer are counted.
-                        If (compName.StartsWith(typeName, StringComparison.OrdinalIgnoreCase) AndAlso Int32.TryParse(compName.Substring(typeName.Length), number)) Then
-                            lowerCreated = lowerCreated + 1
-                            If (number < minimum) Then
-                                minimum = number
-                            End If
-                            If (number > maximum) Then
-                                maximum = number
-                            End If
+                    ' Every component's name is counted, whatever its type, so the name given is
+                    ' not one already in use.
+                    Dim compName As String = comp.Site.Name
+                    ' The prefix match ignores case, and only names whose remainder parses as
+                    ' an integer are counted.
+                    If (compName.StartsWith(typeName, StringComparison.OrdinalIgnoreCase) AndAlso Int32.TryParse(compName.Substring(typeName.Length), number)) Then
+                        lowerCreated = lowerCreated + 1
+                        If (number < minimum) Then
+                            minimum = number
+                        End If
+                        If (number > maximum) Then
+                            maximum = number
                         End If
                     End If
                 Next
