@@ -117,6 +117,34 @@ Public Class ScreenBuilderTests
     End Function
 
     <Fact>
+    Public Sub ToolboxEnterClickAndLevelZero()
+        Dim m = Main()
+        Dim box = CType(F(m, "BpToolbox1"), BPToolbox)
+        Dim lv = Toolbox(m)
+        Dim s = Designer(m).Surface
+        ' Enter with no tool selected places nothing.
+        lv.SelectedItems.Clear()
+        Run(box, "m_ListView_KeyDown", lv, New KeyEventArgs(Keys.Enter))
+        Assert.Empty(Widgets(m))
+        ' A tool placed by a click on the design form is not left selected for the next click.
+        Dim d As Object = s.DesignerHost.GetDesigner(s.DesignForm)
+        Dim p = s.DesignForm.PointToScreen(New Point(100, 100))
+        Item(lv, "String").Selected = True
+        For i = 1 To 2
+            Run(d, "OnMouseDragBegin", p.X, p.Y)
+            Run(d, "OnMouseDragEnd", False)
+        Next
+        Assert.Equal({"String1"}, Names(Widgets(m)))
+        ' Add As Level Zero Widget, a panel's window selected: the widget in a window of its own.
+        Dim win As Control = Place(m, "Panel")
+        Item(lv, "LIST").Selected = True
+        Run(box, "m_addLevelZeroMenuItem_Click", Nothing, EventArgs.Empty)
+        Application.DoEvents()
+        Assert.Equal(3, s.DesignForm.Controls.Count)
+        Assert.Empty(win.Controls(0).Controls)
+    End Sub
+
+    <Fact>
     Public Sub NewWidgetNotNamedAsAWidgetOfAnotherType()
         Dim m = Main()
         Dim button = Place(m, "PushButton", Place(m, "Panel"))

@@ -96,7 +96,7 @@ Public Class BPToolbox
         Set(ByVal Value As String)
             m_filePath = Value
             ' Every set reruns the whole setup. FindTools adds into the same dictionary each time,
-            ' so names that are already present throw and are skipped.
+            ' so names that are already present are skipped.
             InitializeToolbox()
         End Set
     End Property
@@ -215,7 +215,7 @@ SkipNoPush:
     ''' </summary>
     ''' <param name="sender">ListView</param>
     Private Sub m_ListView_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles m_listView.KeyDown
-        If e.KeyCode = Keys.Enter AndAlso DesignerHost Is Nothing = False Then
+        If e.KeyCode = Keys.Enter AndAlso DesignerHost Is Nothing = False AndAlso m_listView.SelectedItems.Count > 0 Then
             Dim tbu As IToolboxUser = TryCast(DesignerHost.GetDesigner(DesignerHost.RootComponent), IToolboxUser)
             If Not tbu Is Nothing Then
                 tbu.ToolPicked(TryCast(m_listView.SelectedItems(0).Tag, ToolboxItem))
@@ -229,7 +229,7 @@ SkipNoPush:
             Dim item As ListViewItem = m_listView.GetItemAt(e.X, e.Y)
             If item Is Nothing = False Then
                 ' Stops LostFocus, which fires when the popup opens, from clearing the item the
-                ' menu acts on. It goes back to False in the menu's handlers.
+                ' menu acts on. It goes back to False when the menu closes.
                 m_suppressfocusLost = True
                 ' Adding to the current widget needs an open designer, so that entry is hidden
                 ' without one.
@@ -239,6 +239,9 @@ SkipNoPush:
                 m_contextMenu.Show(m_listView, e.Location)
             End If
         End If
+    End Sub
+    Private Sub m_contextMenu_Collapse(ByVal sender As Object, ByVal e As EventArgs) Handles m_contextMenu.Collapse
+        m_suppressfocusLost = False
     End Sub
     Private Sub m_listView_LostFocus(ByVal sender As Object, ByVal e As EventArgs) Handles m_listView.LostFocus
         If Not m_suppressfocusLost Then
@@ -253,24 +256,26 @@ SkipNoPush:
         m_suppressfocusLost = False
     End Sub
     Private Sub m_addLevelZeroMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles m_addLevelZeroMenuItem.Click
-        If DesignerHost Is Nothing Then
-            MainForm.DoNew()
-            'This needs to add the selected widget to level zero on new project
-            If m_listView.SelectedItems.Count > 0 AndAlso m_listView.SelectedItems(0) Is Nothing = False Then
-                Dim ihost As IDesignerHost = TryCast(DesignerHost.GetService(GetType(IDesignerHost)), IDesignerHost)
-                Dim tbu As IToolboxUser = TryCast(ihost.GetDesigner(ihost.RootComponent), IToolboxUser)
-                If Not tbu Is Nothing Then
-                    tbu.ToolPicked(TryCast(m_listView.SelectedItems(0).Tag, ToolboxItem))
-                    m_listView.SelectedItems.Clear()
-                    If Not m_hostSurface Is Nothing Then
-                        Dim widget As Control = TryCast(m_hostSurface.CurrentlySelectedObject, Control)
-                        ' The widget added at level zero is made to fill its parent.
-                        If Not widget Is Nothing Then widget.Dock = DockStyle.Fill
-                    End If
-                End If
+        If DesignerHost Is Nothing Then MainForm.DoNew()
+        'This needs to add the selected widget to level zero
+        If m_listView.SelectedItems.Count > 0 AndAlso m_listView.SelectedItems(0) Is Nothing = False Then
+            Dim ihost As IDesignerHost = TryCast(DesignerHost.GetService(GetType(IDesignerHost)), IDesignerHost)
+            Dim tbu As IToolboxUser = TryCast(ihost.GetDesigner(ihost.RootComponent), IToolboxUser)
+            If Not tbu Is Nothing Then
+                ' At level zero the widget gets its own window, whatever is selected.
+                If Not m_hostSurface Is Nothing Then m_hostSurface.CurrentlySelectedObject = m_hostSurface.DesignForm
+                tbu.ToolPicked(TryCast(m_listView.SelectedItems(0).Tag, ToolboxItem))
                 m_listView.SelectedItems.Clear()
-                m_suppressfocusLost = False
+                If Not m_hostSurface Is Nothing Then
+                    Dim widget As Control = TryCast(m_hostSurface.CurrentlySelectedObject, Control)
+                    ' The widget added at level zero is made to fill its parent.
+                    If Not widget Is Nothing Then widget.Dock = DockStyle.Fill
+                End If
             End If
+            ' Cleared once the right-click has ended: Mono's list selects the item again after the
+            ' menu closes, and the next click on the design form places a tool left selected.
+            BeginInvoke(New MethodInvoker(AddressOf m_listView.SelectedItems.Clear))
+            m_suppressfocusLost = False
         End If
     End Sub
     Private Sub UpdateToolboxItems()
@@ -329,16 +334,14 @@ SkipNoPush:
                             If Not t.GetInterface("IWidget") Is Nothing Then
                                 ' The getter is invoked with no target, so WidgetName has to be a
                                 ' Shared property. An instance getter throws, and that assembly's
-                                ' remaining types are skipped. If the getter is absent, tempName
-                                ' keeps the name found for the previous type.
+                                ' remaining types are skipped. A type without the getter is skipped.
                                 method = t.GetMethod("get_WidgetName")
                                 If Not method Is Nothing Then
                                     tempName = CType(method.Invoke(Nothing, Nothing), String)
+                                    ' Keys compare case-insensitively, so "Button" and "BUTTON"
+                                    ' collide. A repeated name keeps the type found first.
+                                    If Not ControlToolTypes.ContainsKey(tempName) Then ControlToolTypes.Add(tempName, t)
                                 End If
-                                ' Keys compare case-insensitively, so "Button" and "BUTTON"
-                                ' collide. A repeated name throws here, and the empty Catch below
-                                ' then skips the remaining types of that assembly.
-                                ControlToolTypes.Add(tempName, t)
                             End If
                         Next
                     End If
@@ -511,8 +514,6 @@ SkipNoPush:
     Public Sub SelectedToolboxItemUsed() Implements System.Drawing.Design.IToolboxService.SelectedToolboxItemUsed
         'called when a toolbox item was added to the host and deselects the item in the toolbox.
         m_listView.SelectedItems.Clear()
-        ' Reselects the first entry, so the list must hold at least one item.
-        m_listView.Items(0).Selected = True
     End Sub
 
     ''' <summary>
