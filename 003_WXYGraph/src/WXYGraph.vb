@@ -3118,13 +3118,8 @@ Partial Public Class WXYGraph
                     If (m_origin <= 0) Then m_origin = 1
                 End If
                 m_tickOrigin = 0
-                UpdateRatio()
-                If (AutoTick) Then
-                    CalculateAutoTick()
-                End If
-                UpdateDecimalPlaces()
-                UpdateChosenFormat()
-                UpdateTicks()
+                ' The ratio, spacing, format and ticks are rebuilt as a new range rebuilds them.
+                Range = m_range
             End Set
         End Property
 
