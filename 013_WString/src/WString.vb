@@ -155,12 +155,10 @@ Designer(GetType(WidgetControl.CustomControlDesigner))> Public Class WString
 
     Public Property FONTS() As String
         Get
-            Dim temp As String = WidgetManagement.WidgetGetFontSpec(Me.m_hFont)
-            Return temp
+            Return WidgetManagement.WidgetGetFontSpec(Me.m_hFont)
         End Get
         Set(ByVal Value As String)
-            Dim temp As Font = WidgetManagement.WidgetCreateFont(Value, Me.m_hFont)
-            Me.Font = temp
+            Me.Font = WidgetManagement.WidgetCreateFont(Value, Me.m_hFont)
         End Set
     End Property
 
@@ -709,7 +707,6 @@ Designer(GetType(WidgetControl.CustomControlDesigner))> Public Class WString
             Dim Beginning As Integer
             Dim CurrentLine As Integer
             Dim LineEnding As Integer
-            Dim LineText As String = ""
 
             Beginning = Me.GetFirstCharIndexOfCurrentLine
             CurrentLine = MyBase.GetLineFromCharIndex(Beginning)
@@ -719,8 +716,7 @@ Designer(GetType(WidgetControl.CustomControlDesigner))> Public Class WString
             Do While (MyBase.GetLineFromCharIndex(LineEnding) = CurrentLine And LineEnding < MyBase.TextLength)
                 LineEnding += 1
             Loop
-            LineText = Me.Text.Substring(Beginning, LineEnding - Beginning)
-            Return LineText
+            Return Me.Text.Substring(Beginning, LineEnding - Beginning)
         End Get
     End Property
 #End Region
@@ -997,8 +993,7 @@ Designer(GetType(WidgetControl.CustomControlDesigner))> Public Class WString
             Return Me.Value.s
         End Get
         Set(ByVal value As String)
-            Dim temp1 As New StringOrStringArray(value)
-            Me.Value() = temp1
+            Me.Value() = New StringOrStringArray(value)
         End Set
 
     End Property
@@ -1008,8 +1003,7 @@ Designer(GetType(WidgetControl.CustomControlDesigner))> Public Class WString
             Return Me.Value.a
         End Get
         Set(ByVal value As String())
-            Dim temp1 As New StringOrStringArray(value)
-            Me.Value() = temp1
+            Me.Value() = New StringOrStringArray(value)
         End Set
     End Property
 #End Region
