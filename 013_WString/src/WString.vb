@@ -1051,7 +1051,7 @@ Designer(GetType(WidgetControl.CustomControlDesigner))> Public Class WString
     Const EVENT_KEYSTROKE As Integer = 1
     Const EVENT_RETURN As Integer = 2
 
-    Private Sub m_DockChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Me.DockChanged
+    Private Sub WString_DockChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Me.DockChanged
         ' Applies only to single-line boxes docked to fill in a parent (Undo and Paste set Dock
         ' first). Their height is increased by the parent's title bar height.
         If Not Multiline AndAlso Me.Dock = DockStyle.Fill AndAlso Me.Parent IsNot Nothing Then
@@ -1171,7 +1171,7 @@ Designer(GetType(WidgetControl.CustomControlDesigner))> Public Class WString
         ' if the autoscroll property is false, remove as necessary to prevent scrolling
         ' (don't kill the backspace key or other control characters)
         If Not m_AutoScroll And Not MyBase.Multiline And Not Char.IsControl(e.KeyChar) Then
-            Dim Position2 As Integer = Me.SelectionStart
+            Dim CaretPosition As Integer = Me.SelectionStart
 
             ' vars for text size
             Dim text_graphics As Graphics = Me.CreateGraphics
@@ -1190,7 +1190,7 @@ Designer(GetType(WidgetControl.CustomControlDesigner))> Public Class WString
             text_graphics.Dispose()
 
             ' have to reset the selection because remove resets it
-            Me.SelectionStart = Position2
+            Me.SelectionStart = CaretPosition
             Me.ResumeLayout()
         End If
     End Sub
@@ -1223,21 +1223,21 @@ Designer(GetType(WidgetControl.CustomControlDesigner))> Public Class WString
         CheckForScrollbars()
     End Sub
 
-    Private Sub tbScroll(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ClientSizeChanged
+    Private Sub WString_ClientSizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ClientSizeChanged
         CheckForScrollbars()
     End Sub
 
-    Private m_InTextScroll As Boolean
+    Private m_InCheckForScrollbars As Boolean
     ''' <summary>
     ''' Runs only while the Scrollbars property is true; otherwise the base ScrollBars setting is
     ''' left as it is. Changing MyBase.ScrollBars changes ClientSize, which raises ClientSizeChanged
-    ''' and calls back into this method. m_InTextScroll stops that nested call from measuring and
+    ''' and calls back into this method. m_InCheckForScrollbars stops that nested call from measuring and
     ''' switching again.
     ''' </summary>
     Private Sub CheckForScrollbars()
         If Me.Scrollbars = True Then
-            If m_InTextScroll = True Then Exit Sub
-            m_InTextScroll = True 'prevents recursive calls
+            If m_InCheckForScrollbars = True Then Exit Sub
+            m_InCheckForScrollbars = True 'prevents recursive calls
             Dim sz As Size = TextRenderer.MeasureText(MyBase.Text, MyBase.Font)
             ' The vertical test adds the font size as a margin, so a vertical bar appears a little
             ' before the text fully fills the height.
@@ -1252,7 +1252,7 @@ Designer(GetType(WidgetControl.CustomControlDesigner))> Public Class WString
             Else
                 MyBase.ScrollBars = System.Windows.Forms.ScrollBars.Horizontal
             End If
-            m_InTextScroll = False
+            m_InCheckForScrollbars = False
         End If
     End Sub
 
