@@ -287,8 +287,7 @@ Partial Class WBars
             Return internalCurrentBar.Value.n
         End Get
         Set(ByVal value As Double)
-            Dim v As New NumberOrString(value)
-            internalCurrentBar.Value = v
+            internalCurrentBar.Value = New NumberOrString(value)
         End Set
     End Property
 
@@ -297,8 +296,7 @@ Partial Class WBars
             Return internalCurrentBar.Value.s
         End Get
         Set(ByVal value As String)
-            Dim v As New NumberOrString(value)
-            internalCurrentBar.Value = v
+            internalCurrentBar.Value = New NumberOrString(value)
         End Set
     End Property
 
@@ -309,8 +307,7 @@ Partial Class WBars
             Return CInt(internalCurrentBar.Value.n)
         End Get
         Set(ByVal value As Integer)
-            Dim v As New NumberOrString(value)
-            internalCurrentBar.Value = v
+            internalCurrentBar.Value = New NumberOrString(value)
         End Set
     End Property
 #End Region
@@ -608,8 +605,7 @@ Partial Class WBars
             Return m_maximum.n
         End Get
         Set(ByVal value As Double)
-            Dim v As New NumberOrString(value)
-            Maximum = v
+            Maximum = New NumberOrString(value)
         End Set
     End Property
 
@@ -618,8 +614,7 @@ Partial Class WBars
             Return m_maximum.s
         End Get
         Set(ByVal value As String)
-            Dim v As New NumberOrString(value)
-            Maximum = v
+            Maximum = New NumberOrString(value)
         End Set
     End Property
 
@@ -629,8 +624,7 @@ Partial Class WBars
             Return CInt(m_maximum.n)
         End Get
         Set(ByVal value As Integer)
-            Dim v As New NumberOrString(value)
-            Maximum = v
+            Maximum = New NumberOrString(value)
         End Set
     End Property
 #End Region
@@ -659,8 +653,7 @@ Partial Class WBars
             Return m_minimum.n
         End Get
         Set(ByVal value As Double)
-            Dim v As New NumberOrString(value)
-            Minimum = v
+            Minimum = New NumberOrString(value)
         End Set
     End Property
 
@@ -669,8 +662,7 @@ Partial Class WBars
             Return m_minimum.s
         End Get
         Set(ByVal value As String)
-            Dim v As New NumberOrString(value)
-            Minimum = v
+            Minimum = New NumberOrString(value)
         End Set
     End Property
 
@@ -679,8 +671,7 @@ Partial Class WBars
             Return CInt(m_minimum.n)
         End Get
         Set(ByVal value As Integer)
-            Dim v As New NumberOrString(value)
-            Minimum = v
+            Minimum = New NumberOrString(value)
         End Set
     End Property
 #End Region
@@ -1039,7 +1030,7 @@ Partial Class WBars
 
     Public Sub Initialize() Implements IWidget.Initialize
         ' This needs at least one bar in m_bars, because indexing an empty list throws.
-        m_currentBar = CType(m_bars(0), SingleBar)
+        m_currentBar = m_bars(0)
 
         'Set essential properties whose values come from Widgetboard.
         Me.m_barSeparation = Me.BarsContainer.ClientRectangle.Width - Me.BarWidth
