@@ -314,9 +314,9 @@ Partial Public Class WBars
         End Get
         Set(ByVal value As String)
             ' Setting the single-string form replaces the whole system menu with one entry.
-            Dim AL As New List(Of String)
-            AL.Add(value)
-            SystemMenu = AL.ToArray
+            Dim entries As New List(Of String)
+            entries.Add(value)
+            SystemMenu = entries.ToArray
         End Set
     End Property
 

@@ -61,11 +61,11 @@ Partial Class WBars
                     Do While value < m_bars.Count
                         ' Bars are removed from the end, so the first bars and their values
                         ' survive a shrink.
-                        Dim obj As Control = m_bars(m_bars.Count - 1)
+                        Dim lastBar As Control = m_bars(m_bars.Count - 1)
                         ' A removed current bar gives way to the first bar.
-                        If obj Is m_currentBar Then m_currentBar = Nothing
+                        If lastBar Is m_currentBar Then m_currentBar = Nothing
                         m_bars.RemoveAt(m_bars.Count - 1)
-                        BarsContainer.Controls.Remove(obj)
+                        BarsContainer.Controls.Remove(lastBar)
                     Loop
                 End If
 
@@ -873,11 +873,11 @@ Partial Class WBars
         Set(ByVal value As Double())
             ' The values are converted one by one and passed to Values, so the same length and
             ' autoscale rules apply.
-            Dim Only As New List(Of NumberOrString)
+            Dim newValues As New List(Of NumberOrString)
             For Each D As Double In value
-                Only.Add(New NumberOrString(D))
+                newValues.Add(New NumberOrString(D))
             Next
-            Me.Values = Only.ToArray
+            Me.Values = newValues.ToArray
         End Set
     End Property
 
@@ -891,11 +891,11 @@ Partial Class WBars
             Return vals.ToArray
         End Get
         Set(ByVal value As String())
-            Dim Only As New List(Of NumberOrString)
+            Dim newValues As New List(Of NumberOrString)
             For Each S As String In value
-                Only.Add(New NumberOrString(S))
+                newValues.Add(New NumberOrString(S))
             Next
-            Me.Values = Only.ToArray
+            Me.Values = newValues.ToArray
         End Set
     End Property
 
@@ -909,11 +909,11 @@ Partial Class WBars
             Return vals.ToArray
         End Get
         Set(ByVal value As Integer())
-            Dim Only As New List(Of NumberOrString)
+            Dim newValues As New List(Of NumberOrString)
             For Each I As Integer In value
-                Only.Add(New NumberOrString(I))
+                newValues.Add(New NumberOrString(I))
             Next
-            Me.Values = Only.ToArray
+            Me.Values = newValues.ToArray
         End Set
     End Property
 #End Region
@@ -928,13 +928,13 @@ Partial Class WBars
         ' OverflowException, so at least one bar must exist.
         If Orientation = BarOrientation.Vertical Then
             ' calculates the height for the bars
-            Dim auxiliar As Integer = CInt((BarsContainer.ClientRectangle.Height - 2) / m_bars.Count)
+            Dim spacePerBar As Integer = CInt((BarsContainer.ClientRectangle.Height - 2) / m_bars.Count)
 
             ' If the share is larger than the bar width, the extra becomes separation. A share of
             ' 99 with a width of 20 gives a separation of 79. Otherwise the separation drops to 0
             ' and each bar gets only the share, even when that is smaller than BarWidth.
-            If auxiliar > m_barWidth Then
-                m_barSeparation = auxiliar - m_barWidth
+            If spacePerBar > m_barWidth Then
+                m_barSeparation = spacePerBar - m_barWidth
 
                 ' calculates the new height for the bars
                 For Each _sbar As SingleBar In m_bars
@@ -945,16 +945,16 @@ Partial Class WBars
 
                 ' sets al the bars to the biggest posible height
                 For Each _sbar As SingleBar In m_bars
-                    _sbar.Height = auxiliar
+                    _sbar.Height = spacePerBar
                 Next
             End If
         Else
             ' calculates the width for the bars
-            Dim auxiliar As Integer = CInt((BarsContainer.ClientRectangle.Width - 2) / m_bars.Count)
+            Dim spacePerBar As Integer = CInt((BarsContainer.ClientRectangle.Width - 2) / m_bars.Count)
 
             ' Horizontal layout applies the same rule along the container width.
-            If auxiliar > m_barWidth Then
-                m_barSeparation = auxiliar - m_barWidth
+            If spacePerBar > m_barWidth Then
+                m_barSeparation = spacePerBar - m_barWidth
 
                 ' calculates the new width for the bars
                 For Each _sbar As SingleBar In m_bars
@@ -965,7 +965,7 @@ Partial Class WBars
 
                 ' sets al the bars to the biggest posible width
                 For Each _sbar As SingleBar In m_bars
-                    _sbar.Width = auxiliar
+                    _sbar.Width = spacePerBar
                 Next
             End If
         End If
@@ -1021,7 +1021,7 @@ Partial Class WBars
     ''' This handler runs on the container's resize, not the widget's. Manual layouts keep their bar
     ''' sizes.
     ''' </summary>
-    Private Sub WBars_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles BarsContainer.Resize
+    Private Sub BarsContainer_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles BarsContainer.Resize
         If AutoPosition Then ResizeBars()
     End Sub
 #End Region

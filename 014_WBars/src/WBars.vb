@@ -181,14 +181,14 @@ Public Class WBars
     Private Function FilterProperties(ByVal pdc As PropertyDescriptorCollection) As PropertyDescriptorCollection
         ' The names are copied into a list for the Contains lookups below. A property missing from
         ' VisibleProperties is dropped even if it is browsable.
-        Dim AL As New List(Of String)
+        Dim names As New List(Of String)
         For Each name As String In VisibleProperties
-            AL.Add(name)
+            names.Add(name)
         Next
 
         Dim pdcReturn As PropertyDescriptorCollection = New PropertyDescriptorCollection(New PropertyDescriptor() {})
         For Each pd As PropertyDescriptor In pdc
-            If AL.Contains(pd.Name) AndAlso pd.IsBrowsable AndAlso Not pdcReturn.Contains(pd) Then pdcReturn.Add(pd)
+            If names.Contains(pd.Name) AndAlso pd.IsBrowsable AndAlso Not pdcReturn.Contains(pd) Then pdcReturn.Add(pd)
         Next
         Return pdcReturn
     End Function
