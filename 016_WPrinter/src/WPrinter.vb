@@ -181,19 +181,15 @@ Public Class WPrinter
 
     Public Property FONTS() As String
         Get
-            Dim tempString As String
-            tempString = WidgetManagement.WidgetGetFontSpec(m_hFont)
-            Return tempString
+            Return WidgetManagement.WidgetGetFontSpec(m_hFont)
         End Get
         Set(ByVal Value As String)
             Dim rhFont As IntPtr
-            Dim tempfont As Font
             ' The current handle goes in, and the handle WidgetCreateFont returns is kept,
             ' because the getter reads the font spec from m_hFont. Setting Font directly
             ' leaves m_hFont unchanged.
             rhFont = m_hFont
-            tempfont = WidgetManagement.WidgetCreateFont(Value, rhFont)
-            Me.Font = tempfont
+            Me.Font = WidgetManagement.WidgetCreateFont(Value, rhFont)
             m_hFont = rhFont
         End Set
     End Property
@@ -444,8 +440,7 @@ Public Class WPrinter
                 Return MyBase.Parent.Controls.IndexOf(Me)
             End If
 
-            Dim dummy As Integer
-            Return dummy
+            Return 0
         End Get
 
         Set(ByVal value As Integer)
@@ -497,8 +492,7 @@ Public Class WPrinter
         Get
             ' This reports the dialog size through Width and Height rather than the control
             ' size.
-            Dim sz As New Size(Me.Width, Me.Height)
-            Return sz
+            Return New Size(Me.Width, Me.Height)
         End Get
         Set(ByVal value As Size)
             Me.Width = value.Width
@@ -868,7 +862,6 @@ Public Class WPrinter
         End Get
 
         Set(ByVal value As WidgetControl.StringOrStringArray)
-            Dim totalChars As Integer = Me.TextLength
             ' A plain string value appends one line. Any other value is treated as an array.
             If value.t Is GetType(String) Then
                 ' Single line requests
@@ -884,8 +877,7 @@ Public Class WPrinter
             Return Me.AppendText.s
         End Get
         Set(ByVal value As String)
-            Dim tempString As New WidgetControl.StringOrStringArray(value)
-            Me.AppendText = tempString
+            Me.AppendText = New WidgetControl.StringOrStringArray(value)
         End Set
     End Property
     Public Property APPENDSTRINGARRAY() As String()
@@ -893,8 +885,7 @@ Public Class WPrinter
             Return Me.AppendText.a
         End Get
         Set(ByVal value As String())
-            Dim tempString As New WidgetControl.StringOrStringArray(value)
-            Me.AppendText = tempString
+            Me.AppendText = New WidgetControl.StringOrStringArray(value)
         End Set
     End Property
 
@@ -977,8 +968,7 @@ Public Class WPrinter
         Get
             Dim retVal As WidgetControl.StringOrStringArray = Me.CurrentText
             If retVal.a Is Nothing Then
-                Dim dummyList As New List(Of String)(0)
-                Return dummyList.ToArray()
+                Return New String() {}
             Else
                 Return retVal.a
             End If
@@ -1036,10 +1026,9 @@ Public Class WPrinter
 
     Public Property HiddenLines() As Integer
         Get
-            Dim tempTotalLines As Integer = Me.TotalLines
             ' This is the capacity beyond the visible rows. With the Initialize values it is
             ' 32767 - 16 = 32751.
-            Return (tempTotalLines - Me.Rows)
+            Return (Me.TotalLines - Me.Rows)
         End Get
 
         Set(ByVal value As Integer)
@@ -1051,7 +1040,6 @@ Public Class WPrinter
             'With the current BPW widget, highlight will unhighlight if scrolled off screen, therefore check visibility to MT
             Dim curLine As Integer = Me.ValidLines
             Dim scrLines As Integer = Me.Rows
-            Dim tempTotalLines As Integer = Me.TotalLines
             ' The capacity becomes Rows plus the hidden lines. For example, Rows 16 with a
             ' value of 4 gives 20, and a buffer of 25 lines loses its oldest 5.
             Dim newTotalLines As Integer = scrLines + value
@@ -1173,15 +1161,13 @@ Public Class WPrinter
 
     Public WriteOnly Property INSERTSTRING() As String
         Set(ByVal Value As String)
-            Dim tempString As New WidgetControl.StringOrStringArray(Value)
-            Me.InsertText = tempString
+            Me.InsertText = New WidgetControl.StringOrStringArray(Value)
         End Set
     End Property
 
     Public WriteOnly Property INSERTSTRINGARRAY() As String()
         Set(ByVal Value() As String)
-            Dim tempString As New WidgetControl.StringOrStringArray(Value)
-            Me.InsertText = tempString
+            Me.InsertText = New WidgetControl.StringOrStringArray(Value)
         End Set
     End Property
 
@@ -1278,8 +1264,7 @@ Public Class WPrinter
             Return Me.Text.s
         End Get
         Set(ByVal value As String)
-            Dim tempString As New WidgetControl.StringOrStringArray(value)
-            Me.Text = tempString
+            Me.Text = New WidgetControl.StringOrStringArray(value)
         End Set
     End Property
     Public Property SETSTRINGARRAY() As String()
@@ -1287,8 +1272,7 @@ Public Class WPrinter
             Return Me.Text.a
         End Get
         Set(ByVal value As String())
-            Dim tempString As New WidgetControl.StringOrStringArray(value)
-            Me.Text = tempString
+            Me.Text = New WidgetControl.StringOrStringArray(value)
         End Set
     End Property
 
@@ -1423,8 +1407,7 @@ Public Class WPrinter
             Dim CurPos As Integer = Me.SelectionStart
             Dim charAtPos As Integer = GetFirstCharIndex(CurPos)
             Dim lineAtPos As Integer = GetLineFromCharIdx(charAtPos)
-            Dim CurLine As Integer = Me.CurrentLine
-            CurLine = lineAtPos + 1
+            Dim CurLine As Integer = lineAtPos + 1
             ' This clamp keeps the value within the range the CurrentLine setter accepts.
             If CurLine > Me.ValidLines Then CurLine = Me.ValidLines
             Me.CurrentLine = CurLine
