@@ -732,7 +732,7 @@ Public Class WPrinter
         Dim curLineIdx As Integer = Me.CurrentLine - 1
         Dim curTotalLines As Integer = Me.TotalLines
 
-        Dim curline As Integer = 0
+        Dim caretPos As Integer = 0
         Dim updLineHilite As Boolean = False
         ' Before adding a line to the buffer, remove any existing highlighting...however
         ' remember if a change is being made to the highlight.
@@ -770,9 +770,9 @@ Public Class WPrinter
         MyBase.AppendText(newText)
         ' HiliteLine moves SelectionStart to the highlighted line, so the caret left by
         ' AppendText is saved here and restored after highlighting.
-        curline = Me.SelectionStart
+        caretPos = Me.SelectionStart
         If updLineHilite Then HiliteLine(curLineIdx)
-        Me.SelectionStart = curline
+        Me.SelectionStart = caretPos
 
     End Sub
 
@@ -942,20 +942,20 @@ Public Class WPrinter
 
         Get
             Dim tempLine As Integer
-            Dim tempString As New WidgetControl.StringOrStringArray("")
+            Dim result As New WidgetControl.StringOrStringArray("")
 
             tempLine = Me.CurrentLine
 
-            tempString.a = Me.Lines
+            result.a = Me.Lines
 
             If tempLine > 0 Then
                 Dim newLines As New List(Of String)(Me.Lines)
                 newLines.RemoveRange(0, tempLine - 1)
-                tempString.a = newLines.ToArray
-                tempString.s = newLines.Item(0)
+                result.a = newLines.ToArray
+                result.s = newLines.Item(0)
             End If
 
-            Return tempString
+            Return result
 
         End Get
     End Property
@@ -1038,22 +1038,22 @@ Public Class WPrinter
             End If
 
             'With the current BPW widget, highlight will unhighlight if scrolled off screen, therefore check visibility to MT
-            Dim curLine As Integer = Me.ValidLines
+            Dim curValidLines As Integer = Me.ValidLines
             Dim scrLines As Integer = Me.Rows
             ' The capacity becomes Rows plus the hidden lines. For example, Rows 16 with a
             ' value of 4 gives 20, and a buffer of 25 lines loses its oldest 5.
             Dim newTotalLines As Integer = scrLines + value
             Me.TotalLines = newTotalLines
-            If curLine > newTotalLines Then
+            If curValidLines > newTotalLines Then
                 Dim curLineIdx As Integer = Me.CurrentLine - 1
                 UnHiliteLine(curLineIdx)
 
                 ' Each trimmed top line moves the current line up one so it stays on the same
                 ' text.
-                While curLine > newTotalLines
+                While curValidLines > newTotalLines
                     Me.TrimLine()
                     curLineIdx -= 1
-                    curLine = Me.ValidLines
+                    curValidLines = Me.ValidLines
                 End While
 
                 If curLineIdx < 0 Then curLineIdx = 0
@@ -1142,14 +1142,14 @@ Public Class WPrinter
     Public WriteOnly Property InsertText() As WidgetControl.StringOrStringArray
         'Inserts text into the current line
         Set(ByVal value As WidgetControl.StringOrStringArray)
-            Dim stemp As String
+            Dim lineText As String
 
             ' Each array line is inserted before the current line, which then moves down. The
             ' lines therefore appear in array order above the current line.
             If value.t Is GetType(String()) Then
-                For Each stemp In value.a
+                For Each lineText In value.a
                     'Insert Line one at a time
-                    InsertLine(stemp)
+                    InsertLine(lineText)
                 Next
             Else
                 'handle just one line
@@ -1216,14 +1216,14 @@ Public Class WPrinter
     Public Property Text() As WidgetControl.StringOrStringArray
         Get
 
-            Dim tempString As New WidgetControl.StringOrStringArray("")
-            tempString.a = Me.Lines
+            Dim result As New WidgetControl.StringOrStringArray("")
+            result.a = Me.Lines
 
             If Me.Lines.Length > 0 Then
-                tempString.s = Me.Lines(0)
+                result.s = Me.Lines(0)
             End If
 
-            Return tempString
+            Return result
         End Get
         Set(ByVal value As WidgetControl.StringOrStringArray)
 
