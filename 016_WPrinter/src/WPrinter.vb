@@ -181,19 +181,15 @@ Public Class WPrinter
 
     Public Property FONTS() As String
         Get
-            Dim tempString As String
-            tempString = WidgetManagement.WidgetGetFontSpec(m_hFont)
-            Return tempString
+            Return WidgetManagement.WidgetGetFontSpec(m_hFont)
         End Get
         Set(ByVal Value As String)
             Dim rhFont As IntPtr
-            Dim tempfont As Font
             ' The current handle goes in, and the handle WidgetCreateFont returns is kept,
             ' because the getter reads the font spec from m_hFont. Setting Font directly
             ' leaves m_hFont unchanged.
             rhFont = m_hFont
-            tempfont = WidgetManagement.WidgetCreateFont(Value, rhFont)
-            Me.Font = tempfont
+            Me.Font = WidgetManagement.WidgetCreateFont(Value, rhFont)
             m_hFont = rhFont
         End Set
     End Property
@@ -444,8 +440,7 @@ Public Class WPrinter
                 Return MyBase.Parent.Controls.IndexOf(Me)
             End If
 
-            Dim dummy As Integer
-            Return dummy
+            Return 0
         End Get
 
         Set(ByVal value As Integer)
@@ -497,8 +492,7 @@ Public Class WPrinter
         Get
             ' This reports the dialog size through Width and Height rather than the control
             ' size.
-            Dim sz As New Size(Me.Width, Me.Height)
-            Return sz
+            Return New Size(Me.Width, Me.Height)
         End Get
         Set(ByVal value As Size)
             Me.Width = value.Width
@@ -738,7 +732,7 @@ Public Class WPrinter
         Dim curLineIdx As Integer = Me.CurrentLine - 1
         Dim curTotalLines As Integer = Me.TotalLines
 
-        Dim curline As Integer = 0
+        Dim caretPos As Integer = 0
         Dim updLineHilite As Boolean = False
         ' Before adding a line to the buffer, remove any existing highlighting...however
         ' remember if a change is being made to the highlight.
@@ -776,9 +770,9 @@ Public Class WPrinter
         MyBase.AppendText(newText)
         ' HiliteLine moves SelectionStart to the highlighted line, so the caret left by
         ' AppendText is saved here and restored after highlighting.
-        curline = Me.SelectionStart
+        caretPos = Me.SelectionStart
         If updLineHilite Then HiliteLine(curLineIdx)
-        Me.SelectionStart = curline
+        Me.SelectionStart = caretPos
 
     End Sub
 
@@ -868,7 +862,6 @@ Public Class WPrinter
         End Get
 
         Set(ByVal value As WidgetControl.StringOrStringArray)
-            Dim totalChars As Integer = Me.TextLength
             ' A plain string value appends one line. Any other value is treated as an array.
             If value.t Is GetType(String) Then
                 ' Single line requests
@@ -884,8 +877,7 @@ Public Class WPrinter
             Return Me.AppendText.s
         End Get
         Set(ByVal value As String)
-            Dim tempString As New WidgetControl.StringOrStringArray(value)
-            Me.AppendText = tempString
+            Me.AppendText = New WidgetControl.StringOrStringArray(value)
         End Set
     End Property
     Public Property APPENDSTRINGARRAY() As String()
@@ -893,8 +885,7 @@ Public Class WPrinter
             Return Me.AppendText.a
         End Get
         Set(ByVal value As String())
-            Dim tempString As New WidgetControl.StringOrStringArray(value)
-            Me.AppendText = tempString
+            Me.AppendText = New WidgetControl.StringOrStringArray(value)
         End Set
     End Property
 
@@ -951,20 +942,20 @@ Public Class WPrinter
 
         Get
             Dim tempLine As Integer
-            Dim tempString As New WidgetControl.StringOrStringArray("")
+            Dim result As New WidgetControl.StringOrStringArray("")
 
             tempLine = Me.CurrentLine
 
-            tempString.a = Me.Lines
+            result.a = Me.Lines
 
             If tempLine > 0 Then
                 Dim newLines As New List(Of String)(Me.Lines)
                 newLines.RemoveRange(0, tempLine - 1)
-                tempString.a = newLines.ToArray
-                tempString.s = newLines.Item(0)
+                result.a = newLines.ToArray
+                result.s = newLines.Item(0)
             End If
 
-            Return tempString
+            Return result
 
         End Get
     End Property
@@ -977,8 +968,7 @@ Public Class WPrinter
         Get
             Dim retVal As WidgetControl.StringOrStringArray = Me.CurrentText
             If retVal.a Is Nothing Then
-                Dim dummyList As New List(Of String)(0)
-                Return dummyList.ToArray()
+                Return New String() {}
             Else
                 Return retVal.a
             End If
@@ -1036,10 +1026,9 @@ Public Class WPrinter
 
     Public Property HiddenLines() As Integer
         Get
-            Dim tempTotalLines As Integer = Me.TotalLines
             ' This is the capacity beyond the visible rows. With the Initialize values it is
             ' 32767 - 16 = 32751.
-            Return (tempTotalLines - Me.Rows)
+            Return (Me.TotalLines - Me.Rows)
         End Get
 
         Set(ByVal value As Integer)
@@ -1049,23 +1038,22 @@ Public Class WPrinter
             End If
 
             'With the current BPW widget, highlight will unhighlight if scrolled off screen, therefore check visibility to MT
-            Dim curLine As Integer = Me.ValidLines
+            Dim curValidLines As Integer = Me.ValidLines
             Dim scrLines As Integer = Me.Rows
-            Dim tempTotalLines As Integer = Me.TotalLines
             ' The capacity becomes Rows plus the hidden lines. For example, Rows 16 with a
             ' value of 4 gives 20, and a buffer of 25 lines loses its oldest 5.
             Dim newTotalLines As Integer = scrLines + value
             Me.TotalLines = newTotalLines
-            If curLine > newTotalLines Then
+            If curValidLines > newTotalLines Then
                 Dim curLineIdx As Integer = Me.CurrentLine - 1
                 UnHiliteLine(curLineIdx)
 
                 ' Each trimmed top line moves the current line up one so it stays on the same
                 ' text.
-                While curLine > newTotalLines
+                While curValidLines > newTotalLines
                     Me.TrimLine()
                     curLineIdx -= 1
-                    curLine = Me.ValidLines
+                    curValidLines = Me.ValidLines
                 End While
 
                 If curLineIdx < 0 Then curLineIdx = 0
@@ -1154,14 +1142,14 @@ Public Class WPrinter
     Public WriteOnly Property InsertText() As WidgetControl.StringOrStringArray
         'Inserts text into the current line
         Set(ByVal value As WidgetControl.StringOrStringArray)
-            Dim stemp As String
+            Dim lineText As String
 
             ' Each array line is inserted before the current line, which then moves down. The
             ' lines therefore appear in array order above the current line.
             If value.t Is GetType(String()) Then
-                For Each stemp In value.a
+                For Each lineText In value.a
                     'Insert Line one at a time
-                    InsertLine(stemp)
+                    InsertLine(lineText)
                 Next
             Else
                 'handle just one line
@@ -1173,15 +1161,13 @@ Public Class WPrinter
 
     Public WriteOnly Property INSERTSTRING() As String
         Set(ByVal Value As String)
-            Dim tempString As New WidgetControl.StringOrStringArray(Value)
-            Me.InsertText = tempString
+            Me.InsertText = New WidgetControl.StringOrStringArray(Value)
         End Set
     End Property
 
     Public WriteOnly Property INSERTSTRINGARRAY() As String()
         Set(ByVal Value() As String)
-            Dim tempString As New WidgetControl.StringOrStringArray(Value)
-            Me.InsertText = tempString
+            Me.InsertText = New WidgetControl.StringOrStringArray(Value)
         End Set
     End Property
 
@@ -1230,14 +1216,14 @@ Public Class WPrinter
     Public Property Text() As WidgetControl.StringOrStringArray
         Get
 
-            Dim tempString As New WidgetControl.StringOrStringArray("")
-            tempString.a = Me.Lines
+            Dim result As New WidgetControl.StringOrStringArray("")
+            result.a = Me.Lines
 
             If Me.Lines.Length > 0 Then
-                tempString.s = Me.Lines(0)
+                result.s = Me.Lines(0)
             End If
 
-            Return tempString
+            Return result
         End Get
         Set(ByVal value As WidgetControl.StringOrStringArray)
 
@@ -1278,8 +1264,7 @@ Public Class WPrinter
             Return Me.Text.s
         End Get
         Set(ByVal value As String)
-            Dim tempString As New WidgetControl.StringOrStringArray(value)
-            Me.Text = tempString
+            Me.Text = New WidgetControl.StringOrStringArray(value)
         End Set
     End Property
     Public Property SETSTRINGARRAY() As String()
@@ -1287,8 +1272,7 @@ Public Class WPrinter
             Return Me.Text.a
         End Get
         Set(ByVal value As String())
-            Dim tempString As New WidgetControl.StringOrStringArray(value)
-            Me.Text = tempString
+            Me.Text = New WidgetControl.StringOrStringArray(value)
         End Set
     End Property
 
@@ -1423,8 +1407,7 @@ Public Class WPrinter
             Dim CurPos As Integer = Me.SelectionStart
             Dim charAtPos As Integer = GetFirstCharIndex(CurPos)
             Dim lineAtPos As Integer = GetLineFromCharIdx(charAtPos)
-            Dim CurLine As Integer = Me.CurrentLine
-            CurLine = lineAtPos + 1
+            Dim CurLine As Integer = lineAtPos + 1
             ' This clamp keeps the value within the range the CurrentLine setter accepts.
             If CurLine > Me.ValidLines Then CurLine = Me.ValidLines
             Me.CurrentLine = CurLine
