@@ -311,17 +311,11 @@ Public Class DCombo
     ''' </summary>
     Public Property FONTS() As String
         Get
-            Dim Fnt As String
-
-            Fnt = WidgetManagement.WidgetGetFontSpec(Me.m_hFont)
-            Return Fnt
+            Return WidgetManagement.WidgetGetFontSpec(Me.m_hFont)
         End Get
         Set(ByVal value As String)
-            Dim cFont As System.Drawing.Font
-
-            cFont = WidgetManagement.WidgetCreateFont(value, Me.m_hFont)
             ' Routed through SetFont so the icon size and label padding survive the font change.
-            SetFont(cFont)
+            SetFont(WidgetManagement.WidgetCreateFont(value, Me.m_hFont))
         End Set
     End Property
 
@@ -360,80 +354,56 @@ Public Class DCombo
     End Function
 
     Public Function GetAttributes() As System.ComponentModel.AttributeCollection Implements System.ComponentModel.ICustomTypeDescriptor.GetAttributes
-        Dim ReturnVal As System.ComponentModel.AttributeCollection
         ' Passing True bypasses this class's own ICustomTypeDescriptor. Without it, the
         ' TypeDescriptor calls would recurse back into these methods.
-        ReturnVal = System.ComponentModel.TypeDescriptor.GetAttributes(Me, True)
-        Return ReturnVal
+        Return System.ComponentModel.TypeDescriptor.GetAttributes(Me, True)
     End Function
 
     Public Function GetClassName() As String Implements System.ComponentModel.ICustomTypeDescriptor.GetClassName
-        Dim ReturnVal As System.String
-        ReturnVal = System.ComponentModel.TypeDescriptor.GetClassName(Me, True)
-        Return ReturnVal
+        Return System.ComponentModel.TypeDescriptor.GetClassName(Me, True)
     End Function
 
     Public Function GetComponentName() As String Implements System.ComponentModel.ICustomTypeDescriptor.GetComponentName
-        Dim ReturnVal As System.String
-        ReturnVal = System.ComponentModel.TypeDescriptor.GetComponentName(Me, True)
-        Return ReturnVal
+        Return System.ComponentModel.TypeDescriptor.GetComponentName(Me, True)
     End Function
 
     Public Function GetConverter() As System.ComponentModel.TypeConverter Implements System.ComponentModel.ICustomTypeDescriptor.GetConverter
-        Dim ReturnVal As System.ComponentModel.TypeConverter
-        ReturnVal = System.ComponentModel.TypeDescriptor.GetConverter(Me, True)
-        Return ReturnVal
+        Return System.ComponentModel.TypeDescriptor.GetConverter(Me, True)
     End Function
 
     Public Function GetDefaultEvent() As System.ComponentModel.EventDescriptor Implements System.ComponentModel.ICustomTypeDescriptor.GetDefaultEvent
-        Dim ReturnVal As System.ComponentModel.EventDescriptor
-        ReturnVal = System.ComponentModel.TypeDescriptor.GetDefaultEvent(Me, True)
-        Return ReturnVal
+        Return System.ComponentModel.TypeDescriptor.GetDefaultEvent(Me, True)
     End Function
 
     Public Function GetDefaultProperty() As System.ComponentModel.PropertyDescriptor Implements System.ComponentModel.ICustomTypeDescriptor.GetDefaultProperty
-        Dim ReturnVal As System.ComponentModel.PropertyDescriptor
-        ReturnVal = System.ComponentModel.TypeDescriptor.GetDefaultProperty(Me, True)
-        Return ReturnVal
+        Return System.ComponentModel.TypeDescriptor.GetDefaultProperty(Me, True)
     End Function
 
     Public Function GetEditor(ByVal editorBaseType As System.Type) As Object Implements System.ComponentModel.ICustomTypeDescriptor.GetEditor
-        Dim ReturnVal As Object
-        ReturnVal = System.ComponentModel.TypeDescriptor.GetEditor(Me, editorBaseType, True)
-        Return ReturnVal
+        Return System.ComponentModel.TypeDescriptor.GetEditor(Me, editorBaseType, True)
     End Function
 
     Public Overloads Function GetEvents(ByVal attributes() As System.Attribute) As System.ComponentModel.EventDescriptorCollection Implements System.ComponentModel.ICustomTypeDescriptor.GetEvents
-        Dim ReturnVal As System.ComponentModel.EventDescriptorCollection
-        ReturnVal = System.ComponentModel.TypeDescriptor.GetEvents(Me, attributes, True)
-        Return ReturnVal
+        Return System.ComponentModel.TypeDescriptor.GetEvents(Me, attributes, True)
     End Function
 
     Public Overloads Function GetEvents() As System.ComponentModel.EventDescriptorCollection Implements System.ComponentModel.ICustomTypeDescriptor.GetEvents
-        Dim ReturnVal As System.ComponentModel.EventDescriptorCollection
-        ReturnVal = System.ComponentModel.TypeDescriptor.GetEvents(Me, True)
-        Return ReturnVal
+        Return System.ComponentModel.TypeDescriptor.GetEvents(Me, True)
     End Function
 
     Public Overloads Function GetProperties(ByVal attributes() As System.Attribute) As System.ComponentModel.PropertyDescriptorCollection Implements System.ComponentModel.ICustomTypeDescriptor.GetProperties
-        Dim dps As System.ComponentModel.PropertyDescriptorCollection
-        dps = System.ComponentModel.TypeDescriptor.GetProperties(Me, attributes, True)
         ' Filtering applies to both GetProperties overloads, so attribute-filtered queries also
         ' see only the listed names.
-        Return FilterProperties(dps)
+        Return FilterProperties(System.ComponentModel.TypeDescriptor.GetProperties(Me, attributes, True))
     End Function
 
     Public Overloads Function GetProperties() As System.ComponentModel.PropertyDescriptorCollection Implements System.ComponentModel.ICustomTypeDescriptor.GetProperties
-        Dim dps As System.ComponentModel.PropertyDescriptorCollection
-        dps = System.ComponentModel.TypeDescriptor.GetProperties(Me, True)
-        Return FilterProperties(dps)
+        Return FilterProperties(System.ComponentModel.TypeDescriptor.GetProperties(Me, True))
     End Function
 
     Public Function GetPropertyOwner(ByVal pd As System.ComponentModel.PropertyDescriptor) As Object Implements System.ComponentModel.ICustomTypeDescriptor.GetPropertyOwner
-        Dim ReturnVal As Object
         ' Every exposed descriptor belongs to this control itself.
-        ReturnVal = Me
-        Return ReturnVal
+        Return Me
     End Function
 
     ''' <summary>
@@ -443,8 +413,7 @@ Public Class DCombo
     ''' </summary>
     Private ReadOnly Property ImmediateParentForm() As WidgetControl.WidgetDialog
         Get
-            ImmediateParentForm = TryCast(Me.FindForm, WidgetControl.WidgetDialog)
-            Return ImmediateParentForm
+            Return TryCast(Me.FindForm, WidgetControl.WidgetDialog)
         End Get
     End Property
 
@@ -653,8 +622,7 @@ Public Class DCombo
     ''' </summary>
     Public Overloads Shared ReadOnly Property WidgetName() As String
         Get
-            WidgetName = "Combo"
-            Return WidgetName
+            Return "Combo"
         End Get
     End Property
 
