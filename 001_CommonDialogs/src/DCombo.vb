@@ -133,15 +133,12 @@ Public Class DCombo
         'Assume the button spacing bewtween lines
         With Me.ImmediateParentForm.Bounds
             Dim pf As Drawing.Rectangle = ImmediateParentForm.Bounds
-            Dim fb As Drawing.Rectangle = ImmediateParentForm.ClientRectangle
 
             With Me.Bounds
                 Dim bimg As Drawing.Rectangle = Me.m_ImageBox.Bounds
                 Dim bPrompt As Drawing.Rectangle = Me.m_Label.Bounds
                 Dim bCombo As Drawing.Rectangle = Me.m_ComboBox.Bounds
-                Dim wSpacing As Integer = Math.Max(bCombo.Width, bPrompt.Width)
                 Dim cSpacing As Integer = 36
-                Dim barSpace As Integer = pf.Height - fb.Height
                 Dim vShift1 As Integer
                 Dim yShift As Integer
                 Dim BPHeight As Integer = 0

@@ -35,7 +35,6 @@ Public Class DList
         Dim rPrmpt As Rectangle
         Dim rWidget As Rectangle
 
-        Dim centerWidg As Integer
         Dim nighthWidg As Integer
         Dim promptCenter As Integer
         Dim widgOffset As Integer
@@ -47,7 +46,6 @@ Public Class DList
         rImage = m_ImageBox.Bounds
         rPrmpt = m_Label.Bounds
         rWidget = Bounds
-        centerWidg = CInt(rPform.Size.Width / 2)
         nighthWidg = CInt(rWidget.Size.Width / 2)
         promptCenter = CInt(rPrmpt.Size.Width / 2)
         ' Left = (control width / 2 - label width / 2) + (client width - control width) / 2. For a
@@ -68,7 +66,6 @@ Public Class DList
     Private Sub CenterWidget()
         Dim rPform, rWidget, rPrmpt, rlWidg As Rectangle
 
-        Dim centerWidg As Integer
         Dim nighthWidg As Integer
         Dim centerlWidg As Integer
         Dim widgOffset As Integer
@@ -80,8 +77,6 @@ Public Class DList
         rWidget = Bounds
         rPrmpt = m_Label.Bounds
         rlWidg = m_ListBox.Bounds
-
-        centerWidg = CInt(rPform.Size.Width / 2)
 
         nighthWidg = CInt(rWidget.Size.Width / 2)
         centerlWidg = CInt(rlWidg.Size.Width / 2)
@@ -108,8 +103,6 @@ Public Class DList
         Dim rWidget As Rectangle
         Dim Height, Width As Integer
         Const ImageToPromptGutter As Integer = 4
-        Dim PromptHeight As Integer
-        Dim Visible_Decoration_Height As Integer
         Dim Widget_Decoration_Width As Integer
         Dim BorderWidth As Integer
         Dim Verticalgap As Integer = 0
@@ -121,11 +114,6 @@ Public Class DList
         rImage = m_ImageBox.Bounds
         rPrmpt = m_Label.Bounds
         rlWidg = m_ListBox.Bounds
-
-        PromptHeight = Math.Max(rlWidg.Width, rPrmpt.Width)
-        Visible_Decoration_Height = rPForm.Height - _
-                ImmediateParentForm.ClientRectangle.Height
-
 
         ' The needed height is label top + label height + list height + 10. With the designer
         ' values that is 12 + 23 + 95 + 10 = 140, before the image check.

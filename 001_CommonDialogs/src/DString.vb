@@ -69,7 +69,6 @@ Public Class DString
     Dim widgetRect As Rectangle = Me.Bounds
 
     ' CInt rounds halves to even, so half of 45 is 22 while half of 47 is 24.
-    Dim halfFormWidth As Integer = CInt(formClientRect.Size.Width / 2)
     Dim halfWidgetWidth As Integer = CInt(widgetRect.Size.Width / 2)
     Dim halfLabelWidth As Integer = CInt(labelRect.Size.Width / 2)
     Dim leftOfCenter As Integer = halfWidgetWidth - halfLabelWidth
@@ -93,7 +92,6 @@ Public Class DString
     Dim labelRect As Rectangle = m_Label.Bounds
     Dim textWidgRect As Rectangle = m_TextBox.Bounds
 
-    Dim halfFormWidth As Integer = CInt(formClientRect.Size.Width / 2)
     Dim halfWidgetWidth As Integer = CInt(widgetRect.Size.Width / 2)
     Dim halfWidgWidth As Integer = CInt(textWidgRect.Size.Width / 2)
     Dim leftOfCenter As Integer = halfWidgetWidth - halfWidgWidth
@@ -132,10 +130,8 @@ Public Class DString
     ' 5) Determine the Height (Widget + Widget below + padding)
     ' 6) Set the top border against the form top border
     '---------------------------------------------
-    Dim maxWidth As Integer = Math.Max(widgetBounds2.Width, labelBounds.Width)
     Dim totalHeight As Integer
     Dim widgetMarginHorz As Integer = 36
-    Dim heightValue As Integer = formBounds.Height - Me.ImmediateParentForm.ClientRectangle.Height
     Dim topOfWidget As Integer
 
     ' Calculate Width and Height
