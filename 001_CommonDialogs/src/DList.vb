@@ -35,10 +35,10 @@ Public Class DList
         Dim rPrmpt As Rectangle
         Dim rWidget As Rectangle
 
-        Dim nighthWidg As Integer
-        Dim promptCenter As Integer
+        Dim halfWidth As Integer
+        Dim halfPromptWidth As Integer
         Dim widgOffset As Integer
-        Dim prmptOffset As Integer
+        Dim clientOffset As Integer
         Dim left As Integer
         Dim top As Integer
 
@@ -46,14 +46,14 @@ Public Class DList
         rImage = m_ImageBox.Bounds
         rPrmpt = m_Label.Bounds
         rWidget = Bounds
-        nighthWidg = CInt(rWidget.Size.Width / 2)
-        promptCenter = CInt(rPrmpt.Size.Width / 2)
+        halfWidth = CInt(rWidget.Size.Width / 2)
+        halfPromptWidth = CInt(rPrmpt.Size.Width / 2)
         ' Left = (control width / 2 - label width / 2) + (client width - control width) / 2. For a
         ' client width of 300, a control width of 226 and a label width of 51, that is (113 - 26)
         ' + 37 = 124. CInt rounds halves to even, so 25.5 becomes 26.
-        widgOffset = nighthWidg - promptCenter
-        prmptOffset = CInt((rPform.Width - rWidget.Width) / 2)
-        left = widgOffset + prmptOffset
+        widgOffset = halfWidth - halfPromptWidth
+        clientOffset = CInt((rPform.Width - rWidget.Width) / 2)
+        left = widgOffset + clientOffset
         top = rPrmpt.Y
         ' The label moves only if the new left is to the right of where it is now, or if its top
         ' is below the image bottom. So a centred prompt that sits beside the image never slides
@@ -66,10 +66,10 @@ Public Class DList
     Private Sub CenterWidget()
         Dim rPform, rWidget, rPrmpt, rlWidg As Rectangle
 
-        Dim nighthWidg As Integer
-        Dim centerlWidg As Integer
+        Dim halfWidth As Integer
+        Dim halfListWidth As Integer
         Dim widgOffset As Integer
-        Dim prmptOffset As Integer
+        Dim clientOffset As Integer
         Dim left As Integer
         Dim top As Integer
 
@@ -78,13 +78,13 @@ Public Class DList
         rPrmpt = m_Label.Bounds
         rlWidg = m_ListBox.Bounds
 
-        nighthWidg = CInt(rWidget.Size.Width / 2)
-        centerlWidg = CInt(rlWidg.Size.Width / 2)
-        widgOffset = nighthWidg - centerlWidg
-        prmptOffset = CInt((rPform.Width - rWidget.Width) / 2)
+        halfWidth = CInt(rWidget.Size.Width / 2)
+        halfListWidth = CInt(rlWidg.Size.Width / 2)
+        widgOffset = halfWidth - halfListWidth
+        clientOffset = CInt((rPform.Width - rWidget.Width) / 2)
         ' The list is centred with the same formula as the prompt. Its top is the label bottom, so
         ' the label must be placed before this runs.
-        left = widgOffset + prmptOffset
+        left = widgOffset + clientOffset
         top = rPrmpt.Bottom
         m_ListBox.Location = New Point(left, top)
     End Sub
@@ -101,13 +101,13 @@ Public Class DList
 
         Dim rPForm, rImage, rPrmpt, rlWidg As Rectangle
         Dim rWidget As Rectangle
-        Dim Height, Width As Integer
+        Dim heightDelta, widthDelta As Integer
         Const ImageToPromptGutter As Integer = 4
-        Dim Widget_Decoration_Width As Integer
-        Dim BorderWidth As Integer
-        Dim Verticalgap As Integer = 0
-        Dim WidgetExcesHeight As Integer
-        Dim HeightAdjustment = 36
+        Dim neededWidth As Integer
+        Dim imageOverlap As Integer
+        Dim neededHeight As Integer = 0
+        Dim controlHeight As Integer
+        Dim horizontalMargin = 36
 
         rPForm = ImmediateParentForm.Bounds
         rWidget = Bounds
@@ -117,29 +117,29 @@ Public Class DList
 
         ' The needed height is label top + label height + list height + 10. With the designer
         ' values that is 12 + 23 + 95 + 10 = 140, before the image check.
-        Verticalgap = Verticalgap + rPrmpt.Y
-        Verticalgap = Verticalgap + rPrmpt.Height
-        Verticalgap = Verticalgap + rlWidg.Height
-        Verticalgap = Verticalgap + 10
+        neededHeight = neededHeight + rPrmpt.Y
+        neededHeight = neededHeight + rPrmpt.Height
+        neededHeight = neededHeight + rlWidg.Height
+        neededHeight = neededHeight + 10
 
         ' When the list would start beside the image, twice the overlap is added to the height.
         ' With the designer values, 50 - 38 + 4 = 16, so the height grows by 32.
         If (rlWidg.Top < (rImage.Bottom + ImageToPromptGutter)) Then
-            BorderWidth = rImage.Bottom - rlWidg.Top + ImageToPromptGutter
-            Verticalgap = Verticalgap + BorderWidth * 2
+            imageOverlap = rImage.Bottom - rlWidg.Top + ImageToPromptGutter
+            neededHeight = neededHeight + imageOverlap * 2
         End If
 
-        Widget_Decoration_Width = 0
-        Widget_Decoration_Width = Widget_Decoration_Width + _
+        neededWidth = 0
+        neededWidth = neededWidth + _
                              Math.Max(rPrmpt.Width, rlWidg.Width)
         ' The needed width is the wider of prompt and list plus 72 (36 on each side). With the
         ' designer values, 148 + 72 = 220.
-        Widget_Decoration_Width = Widget_Decoration_Width + HeightAdjustment * 2
+        neededWidth = neededWidth + horizontalMargin * 2
         ' AutoSizeInflate gets deltas, not sizes. A height of 172 against a control height of 137
         ' asks for 35 more.
-        Height = Verticalgap - rWidget.Height
-        Width = Widget_Decoration_Width - rPForm.Width
-        ImmediateParentForm.AutoSizeInflate(Width, Height)
+        heightDelta = neededHeight - rWidget.Height
+        widthDelta = neededWidth - rPForm.Width
+        ImmediateParentForm.AutoSizeInflate(widthDelta, heightDelta)
 
         ' The inflate resizes the host and this control, so bounds are read again before centring.
         rPForm = ImmediateParentForm.Bounds
@@ -147,11 +147,11 @@ Public Class DList
 
         Dim Prompt_listbox_height As Integer
         Prompt_listbox_height = rPrmpt.Height + rlWidg.Height
-        WidgetExcesHeight = rWidget.Height
+        controlHeight = rWidget.Height
         Dim TopOffset As Integer
         ' This centres the label and list pair vertically in the control. For a control height of
         ' 200 with 23 + 95 = 118, the offset is CInt(100 - 59) = 41.
-        TopOffset = CInt(WidgetExcesHeight / 2 - Prompt_listbox_height / 2)
+        TopOffset = CInt(controlHeight / 2 - Prompt_listbox_height / 2)
 
         m_Label.Location = New Point(rPrmpt.X, TopOffset)
         rPrmpt = m_Label.Bounds
@@ -174,11 +174,11 @@ Public Class DList
 
         Dim rPForm, rPrmpt, rlWidg, rImage As Rectangle
         Dim rWidget As Rectangle
-        Dim Width As Integer
+        Dim overflow As Integer
         Const ImageToPromptGutter As Integer = 5
-        Dim Verticalgap As Integer
-        Dim WidgetWidth As Integer
-        Dim BorderWidth As Integer
+        Dim listHeight As Integer
+        Dim listWidth As Integer
+        Dim imageShortfall As Integer
 
         rPForm = ImmediateParentForm.Bounds
         rWidget = Bounds
@@ -188,41 +188,41 @@ Public Class DList
         ' A prompt that runs past the right edge widens the host by the overflow, and then the
         ' bounds are read again.
         If rPrmpt.Right > (rWidget.Right) Then
-            Width = rPrmpt.Right - rWidget.Right
-            ImmediateParentForm.AutoSizeInflate(Width, 0)
+            overflow = rPrmpt.Right - rWidget.Right
+            ImmediateParentForm.AutoSizeInflate(overflow, 0)
 
             rPForm = ImmediateParentForm.Bounds
             rWidget = Bounds
         End If
-        Verticalgap = rWidget.Height
-        Verticalgap = Verticalgap - rPrmpt.Y
-        Verticalgap = Verticalgap - rPrmpt.Height
+        listHeight = rWidget.Height
+        listHeight = listHeight - rPrmpt.Y
+        listHeight = listHeight - rPrmpt.Height
 
         ' When the prompt ends beside the image, twice the shortfall below the image bottom plus
         ' gutter is taken from the list height, so that the list can later be pushed down.
         If (rPrmpt.Bottom < (rImage.Bottom + ImageToPromptGutter)) Then
-            BorderWidth = (rImage.Bottom + ImageToPromptGutter - rPrmpt.Bottom) * 2
-            Verticalgap = Verticalgap - BorderWidth
+            imageShortfall = (rImage.Bottom + ImageToPromptGutter - rPrmpt.Bottom) * 2
+            listHeight = listHeight - imageShortfall
         End If
 
         If m_RowsSet Then
-            If Verticalgap > m_ListBox.Size.Height Then
-                Verticalgap = m_ListBox.Size.Height
+            If listHeight > m_ListBox.Size.Height Then
+                listHeight = m_ListBox.Size.Height
             End If
         End If
 
-        WidgetWidth = rWidget.Width
+        listWidth = rWidget.Width
         ' The list is 20 pixels narrower than the control. CenterWidget then centres it
         ' horizontally.
-        WidgetWidth = WidgetWidth - 20
-        m_ListBox.Size = New System.Drawing.Size(WidgetWidth, Verticalgap)
+        listWidth = listWidth - 20
+        m_ListBox.Size = New System.Drawing.Size(listWidth, listHeight)
         rlWidg = m_ListBox.Bounds
         Dim Prompt_listbox_Height As Integer
         Prompt_listbox_Height = rPrmpt.Height + rlWidg.Height
-        Dim WidgetExcesHeight As Integer = rWidget.Height
+        Dim controlHeight As Integer = rWidget.Height
         Dim TopOffset As Integer
 
-        TopOffset = CInt(WidgetExcesHeight / 2 - Prompt_listbox_Height / 2)
+        TopOffset = CInt(controlHeight / 2 - Prompt_listbox_Height / 2)
         ' This pushes the prompt down so its bottom clears the image bottom plus the 5 pixel
         ' gutter. For example, an offset of 10 with a 23 high label and an image bottom of 50
         ' becomes 10 + (55 - 33) = 32.
