@@ -10,7 +10,7 @@ Public Class DCombo
     Implements WidgetControl.IDialogAttributes
 
     Private m_LabelAnchor As Drawing.Point
-    Private m_cWidgAnchor As Drawing.Point
+    Private m_ComboBoxAnchor As Drawing.Point
 
     Private m_hFont As IntPtr = IntPtr.Zero
 
@@ -41,7 +41,7 @@ Public Class DCombo
         ' Record the designer positions. Both layout passes move the controls back to these
         ' anchors before measuring, so calling FinalizeLayout again starts from the same place.
         m_LabelAnchor = Me.m_Label.Location
-        m_cWidgAnchor = Me.m_ComboBox.Location
+        m_ComboBoxAnchor = Me.m_ComboBox.Location
         MyClass.m_ComboBox.BackColor = SystemColors.Window
         MyClass.m_ComboBox.ListBackground = SystemColors.Window
         MyClass.m_ComboBox.Background = SystemColors.Window
@@ -127,7 +127,7 @@ Public Class DCombo
 
         'Assign the inital location to the controls
         Me.m_Label.Location = m_LabelAnchor
-        Me.m_ComboBox.Location = m_cWidgAnchor
+        Me.m_ComboBox.Location = m_ComboBoxAnchor
 
         'Resize the parent form based on the widget's components
         'Assume the button spacing bewtween lines
@@ -215,7 +215,7 @@ Public Class DCombo
 
         'Initially assign the anchors
         Me.m_Label.Location = m_LabelAnchor
-        Me.m_ComboBox.Location = m_cWidgAnchor
+        Me.m_ComboBox.Location = m_ComboBoxAnchor
 
         'Get the label boundaries
         'Set the edit to a fixed size -- if shift ht up put a scroll bar

@@ -5,7 +5,7 @@ Imports System.ComponentModel
 Public Class DList
     Implements System.ComponentModel.ICustomTypeDescriptor, WidgetControl.IDialog, WidgetControl.IDialogAttributes
 
-    Private m_LabelAnchor, m_lWidgAnchor As Point
+    Private m_LabelAnchor, m_ListBoxAnchor As Point
     Private m_hFont As IntPtr = IntPtr.Zero
 
     Public Sub New()
@@ -13,7 +13,7 @@ Public Class DList
         ' These anchors record the designer positions. Each layout pass resets to them, and
         ' LeftJustPrompt takes its X from here.
         m_LabelAnchor = m_Label.Location
-        m_lWidgAnchor = m_ListBox.Location
+        m_ListBoxAnchor = m_ListBox.Location
     End Sub
 
     ''' <summary>
@@ -97,7 +97,7 @@ Public Class DList
         ' Both layouts start again from the designer positions, so repeated FinalizeLayout calls
         ' do not build on earlier moves.
         m_Label.Location = m_LabelAnchor
-        m_ListBox.Location = m_lWidgAnchor
+        m_ListBox.Location = m_ListBoxAnchor
 
         Dim rPForm, rImage, rPrmpt, rlWidg As Rectangle
         Dim rWidget As Rectangle
@@ -170,7 +170,7 @@ Public Class DList
 
     Private Sub FixedSizeAdjust()
         m_Label.Location = m_LabelAnchor
-        m_ListBox.Location = m_lWidgAnchor
+        m_ListBox.Location = m_ListBoxAnchor
 
         Dim rPForm, rPrmpt, rlWidg, rImage As Rectangle
         Dim rWidget As Rectangle

@@ -11,7 +11,7 @@ Public Class DString
   ''' instead of adding up offsets.
   ''' </summary>
   Private m_LabelAnchor As Point
-  Private m_tWidgAnchor As Point
+  Private m_TextBoxAnchor As Point
   Private m_hFont As IntPtr = IntPtr.Zero
 
   ''' <summary>
@@ -39,7 +39,7 @@ Public Class DString
 
     ' Add any initialization after the InitializeComponent() call.
     m_LabelAnchor = m_Label.Location
-    m_tWidgAnchor = m_TextBox.Location
+    m_TextBoxAnchor = m_TextBox.Location
 
   End Sub
 
@@ -93,8 +93,8 @@ Public Class DString
     Dim textWidgRect As Rectangle = m_TextBox.Bounds
 
     Dim halfWidgetWidth As Integer = CInt(widgetRect.Size.Width / 2)
-    Dim halfWidgWidth As Integer = CInt(textWidgRect.Size.Width / 2)
-    Dim leftOfCenter As Integer = halfWidgetWidth - halfWidgWidth
+    Dim halfTextBoxWidth As Integer = CInt(textWidgRect.Size.Width / 2)
+    Dim leftOfCenter As Integer = halfWidgetWidth - halfTextBoxWidth
     Dim formCenterOffset As Integer = CInt((formClientRect.Width - widgetRect.Width) / 2)
     Dim finalLeft As Integer = leftOfCenter + formCenterOffset
     Dim finalTop As Integer = labelRect.Bottom
@@ -114,13 +114,13 @@ Public Class DString
     ' Temporarily restore the label and widget to their original anchor
     ' points to correctly calculate the AutoSize
     m_Label.Location = m_LabelAnchor
-    m_TextBox.Location = m_tWidgAnchor
+    m_TextBox.Location = m_TextBoxAnchor
 
     Dim formBounds As Rectangle = ImmediateParentForm.Bounds
     Dim widgetBounds As Rectangle = Me.Bounds
     Dim imageBounds As Rectangle = m_ImageBox.Bounds
     Dim labelBounds As Rectangle = m_Label.Bounds
-    Dim widgetBounds2 As Rectangle = m_TextBox.Bounds
+    Dim textBoxBounds As Rectangle = m_TextBox.Bounds
 
     ' Auto Size Algorithm ----------------------
     ' 1) Set the Label left against the Form margin
@@ -140,18 +140,18 @@ Public Class DString
     Dim widthValue As Integer = 0
     totalHeight += labelBounds.Y
     totalHeight += labelBounds.Height
-    totalHeight += widgetBounds2.Height
+    totalHeight += textBoxBounds.Height
     totalHeight += 10
     ' When the text box's top sits less than 4 pixels below the icon's bottom, twice the overlap
     ' is added, which leaves room to push the block clear of the icon and keep it centered. With
     ' the designer layout, the text box top is 32 and the icon bottom is 50, so 50 - 32 + 4 = 22
     ' and 44 is added: 12 + 23 + 20 + 10 + 44 = 109.
-    If (widgetBounds2.Top < (imageBounds.Bottom + 4)) Then
-      heightAdj = imageBounds.Bottom - widgetBounds2.Top + 4
+    If (textBoxBounds.Top < (imageBounds.Bottom + 4)) Then
+      heightAdj = imageBounds.Bottom - textBoxBounds.Top + 4
       totalHeight += (heightAdj * 2)
     End If
 
-    widthValue += Math.Max(labelBounds.Width, widgetBounds2.Width)
+    widthValue += Math.Max(labelBounds.Width, textBoxBounds.Width)
     ' The width is the wider of the label and text box plus a 36 pixel margin on each side. For
     ' the designer sizes this is 148 + 72 = 220.
     widthValue += (2 * widgetMarginHorz)
@@ -161,15 +161,15 @@ Public Class DString
 
     formBounds = ImmediateParentForm.Bounds
     widgetBounds = Me.Bounds
-    Dim labelTotalHeight As Integer = labelBounds.Height + widgetBounds2.Height
+    Dim labelTotalHeight As Integer = labelBounds.Height + textBoxBounds.Height
     Dim heightOfWidget As Integer = widgetBounds.Height
     ' This centers the label and text box as one block within the control's height. For a height
     ' of 109 with a 23 pixel label and a 20 pixel text box, 109/2 - 43/2 = 33.
     topOfWidget = CInt(heightOfWidget / 2 - labelTotalHeight / 2)
     m_Label.Location = New Point(labelBounds.X, topOfWidget)
     labelBounds = m_Label.Bounds
-    m_TextBox.Location = New Point(widgetBounds2.X, labelBounds.Bottom)
-    widgetBounds2 = m_TextBox.Bounds
+    m_TextBox.Location = New Point(textBoxBounds.X, labelBounds.Bottom)
+    textBoxBounds = m_TextBox.Bounds
 
     If Justification = DialogJustification.Centered Then
       CenterPrompt()
@@ -184,12 +184,12 @@ Public Class DString
     ' Temporarily restore the label and widget to their original anchor
     ' points to correctly fix the size
     m_Label.Location = m_LabelAnchor
-    m_TextBox.Location = m_tWidgAnchor
+    m_TextBox.Location = m_TextBoxAnchor
 
     Dim formBounds As Rectangle = ImmediateParentForm.Bounds
     Dim widgetBounds As Rectangle = Me.Bounds
     Dim labelBounds As Rectangle = m_Label.Bounds
-    Dim widgetBounds2 As Rectangle = m_TextBox.Bounds
+    Dim textBoxBounds As Rectangle = m_TextBox.Bounds
     Dim imageBounds As Rectangle = m_ImageBox.Bounds
     Dim adjWidth As Integer
 
@@ -217,8 +217,8 @@ Public Class DString
       heightOfCtl = heightOfCtl - heightAdj
     End If
 
-    If widgetBounds2.Right > widgetBounds.Right Then
-      adjWidth = widgetBounds2.Right - widgetBounds.Right
+    If textBoxBounds.Right > widgetBounds.Right Then
+      adjWidth = textBoxBounds.Right - widgetBounds.Right
       Me.ImmediateParentForm.AutoSizeInflate(adjWidth, 0)
       formBounds = ImmediateParentForm.Bounds
       widgetBounds = Me.Bounds
@@ -228,9 +228,9 @@ Public Class DString
     ' The text box is made 20 pixels narrower than the control.
     widthOfCtl -= 20
     m_TextBox.Size = New Size(widthOfCtl, heightOfCtl)
-    widgetBounds2 = m_TextBox.Bounds
+    textBoxBounds = m_TextBox.Bounds
 
-    Dim compositeHeight As Integer = labelBounds.Height + widgetBounds2.Height
+    Dim compositeHeight As Integer = labelBounds.Height + textBoxBounds.Height
     Dim heightOfWidget As Integer = widgetBounds.Height
     Dim topOfWidget As Integer = CInt(heightOfWidget / 2 - compositeHeight / 2)
     ' This pushes the label down until its bottom is at least 5 pixels below the icon.
@@ -239,8 +239,8 @@ Public Class DString
     End If
     m_Label.Location = New Point(labelBounds.X, topOfWidget)
     labelBounds = m_Label.Bounds
-    m_TextBox.Location = New Point(widgetBounds2.X, labelBounds.Bottom)
-    widgetBounds2 = m_TextBox.Bounds
+    m_TextBox.Location = New Point(textBoxBounds.X, labelBounds.Bottom)
+    textBoxBounds = m_TextBox.Bounds
 
     If Justification = DialogJustification.Centered Then
       CenterPrompt()
