@@ -68,9 +68,6 @@ Public Class DCombo
     Private Sub CenterPrompt()
         Dim iShift, W1, W2, Shift As Integer
 
-        With Me.ImmediateParentForm.ClientRectangle
-            W1 = CInt(.Size.Width / 2)
-        End With
         With Me.m_Label.Bounds
             W2 = CInt(.Size.Width / 2)
         End With
@@ -99,9 +96,6 @@ Public Class DCombo
         Dim w1, w2, w3 As Integer
         Dim X, Y As Integer
 
-        With ImmediateParentForm.ClientRectangle
-            w1 = CInt(.Size.Width / 2)
-        End With
         With Me.Bounds
             w2 = CInt(.Size.Width / 2)
         End With
