@@ -66,23 +66,22 @@ Public Class DCombo
     ''' 226 and label width 51 give 113 - 26 + 6 = 93 (CInt rounds 25.5 to the even 26).
     ''' </summary>
     Private Sub CenterPrompt()
-        Dim iShift, W1, W2, Shift As Integer
+        Dim left, offset, halfLabelWidth, halfWidth As Integer
 
         With Me.m_Label.Bounds
-            W2 = CInt(.Size.Width / 2)
+            halfLabelWidth = CInt(.Size.Width / 2)
         End With
         With Me.Bounds
-            Shift = CInt(.Size.Width / 2)
+            halfWidth = CInt(.Size.Width / 2)
         End With
-        iShift = Shift - W2
-        W1 = 6
+        left = halfWidth - halfLabelWidth
+        offset = 6
 
-        'If the shifts differ then move the control
-        iShift = iShift + W1
+        left = left + offset
         ' The label is only ever moved right, never left of its current X.
-        If iShift > Me.m_Label.Bounds.X Then
+        If left > Me.m_Label.Bounds.X Then
             Me.m_Label.Location = _
-                New Drawing.Point(iShift, Me.m_Label.Bounds.Y)
+                New Drawing.Point(left, Me.m_Label.Bounds.Y)
         End If
 
     End Sub
@@ -93,21 +92,21 @@ Public Class DCombo
     ''' control 226 and combo 148 give 113 - 74 + 37 = 76.
     ''' </summary>
     Private Sub CenterWidget()
-        Dim w1, w2, w3 As Integer
+        Dim clientOffset, halfWidth, halfComboWidth As Integer
         Dim X, Y As Integer
 
         With Me.Bounds
-            w2 = CInt(.Size.Width / 2)
+            halfWidth = CInt(.Size.Width / 2)
         End With
         With Me.m_Label.Bounds
             Y = .Bottom
         End With
         With Me.m_ComboBox.Bounds
-            w3 = CInt(.Size.Width / 2)
+            halfComboWidth = CInt(.Size.Width / 2)
         End With
-        X = w2 - w3
-        w1 = CInt((ImmediateParentForm.ClientRectangle.Width - Me.Bounds.Width) / 2)
-        X = X + w1
+        X = halfWidth - halfComboWidth
+        clientOffset = CInt((ImmediateParentForm.ClientRectangle.Width - Me.Bounds.Width) / 2)
+        X = X + clientOffset
         Me.m_ComboBox.Location = New Drawing.Point(X, Y)
     End Sub
 
@@ -329,15 +328,15 @@ Public Class DCombo
     ''' </summary>
     Private Function FilterProperties(ByVal pdc As System.ComponentModel.PropertyDescriptorCollection) As System.ComponentModel.PropertyDescriptorCollection
         Dim ReturnValue As System.ComponentModel.PropertyDescriptorCollection
-        Dim Result As New System.Collections.Generic.List(Of System.String)
+        Dim visibleNames As New System.Collections.Generic.List(Of System.String)
         For Each aString As String In Me.VisibleProperties
-            Result.Add(aString)
+            visibleNames.Add(aString)
         Next
         ' The collection from TypeDescriptor is read-only. A new collection built from an array
         ' accepts Add.
         ReturnValue = New System.ComponentModel.PropertyDescriptorCollection(New System.ComponentModel.PropertyDescriptor() {})
         For Each pd As System.ComponentModel.PropertyDescriptor In pdc
-            If Result.Contains(pd.Name) Then
+            If visibleNames.Contains(pd.Name) Then
                 ReturnValue.Add(pd)
             End If
         Next

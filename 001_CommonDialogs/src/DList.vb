@@ -496,16 +496,16 @@ Public Class DList
     Private Sub SetFont(ByVal value As Font)
         Dim isz As Size = m_ImageBox.Image.Size
         Dim pad As Padding = m_Label.Padding
-        Dim l As Point = m_Label.Location
-        Dim lw As Point = m_ListBox.Location
+        Dim labelLocation As Point = m_Label.Location
+        Dim listLocation As Point = m_ListBox.Location
 
         MyBase.Font = value
         ImmediateParentForm.Font = value
 
         m_ImageBox.Size = isz
         m_Label.Padding = pad
-        m_Label.Location = l
-        m_ListBox.Location = lw
+        m_Label.Location = labelLocation
+        m_ListBox.Location = listLocation
         ' The host resizes its button panel for the new font after the children are restored.
         ImmediateParentForm.AdjustBPSize()
     End Sub
