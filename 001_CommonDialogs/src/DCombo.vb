@@ -10,7 +10,7 @@ Public Class DCombo
     Implements WidgetControl.IDialogAttributes
 
     Private m_LabelAnchor As Drawing.Point
-    Private m_cWidgAnchor As Drawing.Point
+    Private m_ComboBoxAnchor As Drawing.Point
 
     Private m_hFont As IntPtr = IntPtr.Zero
 
@@ -41,7 +41,7 @@ Public Class DCombo
         ' Record the designer positions. Both layout passes move the controls back to these
         ' anchors before measuring, so calling FinalizeLayout again starts from the same place.
         m_LabelAnchor = Me.m_Label.Location
-        m_cWidgAnchor = Me.m_ComboBox.Location
+        m_ComboBoxAnchor = Me.m_ComboBox.Location
         MyClass.m_ComboBox.BackColor = SystemColors.Window
         MyClass.m_ComboBox.ListBackground = SystemColors.Window
         MyClass.m_ComboBox.Background = SystemColors.Window
@@ -66,26 +66,22 @@ Public Class DCombo
     ''' 226 and label width 51 give 113 - 26 + 6 = 93 (CInt rounds 25.5 to the even 26).
     ''' </summary>
     Private Sub CenterPrompt()
-        Dim iShift, W1, W2, Shift As Integer
+        Dim left, offset, halfLabelWidth, halfWidth As Integer
 
-        With Me.ImmediateParentForm.ClientRectangle
-            W1 = CInt(.Size.Width / 2)
-        End With
         With Me.m_Label.Bounds
-            W2 = CInt(.Size.Width / 2)
+            halfLabelWidth = CInt(.Size.Width / 2)
         End With
         With Me.Bounds
-            Shift = CInt(.Size.Width / 2)
+            halfWidth = CInt(.Size.Width / 2)
         End With
-        iShift = Shift - W2
-        W1 = 6
+        left = halfWidth - halfLabelWidth
+        offset = 6
 
-        'If the shifts differ then move the control
-        iShift = iShift + W1
+        left = left + offset
         ' The label is only ever moved right, never left of its current X.
-        If iShift > Me.m_Label.Bounds.X Then
+        If left > Me.m_Label.Bounds.X Then
             Me.m_Label.Location = _
-                New Drawing.Point(iShift, Me.m_Label.Bounds.Y)
+                New Drawing.Point(left, Me.m_Label.Bounds.Y)
         End If
 
     End Sub
@@ -96,24 +92,21 @@ Public Class DCombo
     ''' control 226 and combo 148 give 113 - 74 + 37 = 76.
     ''' </summary>
     Private Sub CenterWidget()
-        Dim w1, w2, w3 As Integer
+        Dim clientOffset, halfWidth, halfComboWidth As Integer
         Dim X, Y As Integer
 
-        With ImmediateParentForm.ClientRectangle
-            w1 = CInt(.Size.Width / 2)
-        End With
         With Me.Bounds
-            w2 = CInt(.Size.Width / 2)
+            halfWidth = CInt(.Size.Width / 2)
         End With
         With Me.m_Label.Bounds
             Y = .Bottom
         End With
         With Me.m_ComboBox.Bounds
-            w3 = CInt(.Size.Width / 2)
+            halfComboWidth = CInt(.Size.Width / 2)
         End With
-        X = w2 - w3
-        w1 = CInt((ImmediateParentForm.ClientRectangle.Width - Me.Bounds.Width) / 2)
-        X = X + w1
+        X = halfWidth - halfComboWidth
+        clientOffset = CInt((ImmediateParentForm.ClientRectangle.Width - Me.Bounds.Width) / 2)
+        X = X + clientOffset
         Me.m_ComboBox.Location = New Drawing.Point(X, Y)
     End Sub
 
@@ -127,21 +120,18 @@ Public Class DCombo
 
         'Assign the inital location to the controls
         Me.m_Label.Location = m_LabelAnchor
-        Me.m_ComboBox.Location = m_cWidgAnchor
+        Me.m_ComboBox.Location = m_ComboBoxAnchor
 
         'Resize the parent form based on the widget's components
         'Assume the button spacing bewtween lines
         With Me.ImmediateParentForm.Bounds
             Dim pf As Drawing.Rectangle = ImmediateParentForm.Bounds
-            Dim fb As Drawing.Rectangle = ImmediateParentForm.ClientRectangle
 
             With Me.Bounds
                 Dim bimg As Drawing.Rectangle = Me.m_ImageBox.Bounds
                 Dim bPrompt As Drawing.Rectangle = Me.m_Label.Bounds
                 Dim bCombo As Drawing.Rectangle = Me.m_ComboBox.Bounds
-                Dim wSpacing As Integer = Math.Max(bCombo.Width, bPrompt.Width)
                 Dim cSpacing As Integer = 36
-                Dim barSpace As Integer = pf.Height - fb.Height
                 Dim vShift1 As Integer
                 Dim yShift As Integer
                 Dim BPHeight As Integer = 0
@@ -218,7 +208,7 @@ Public Class DCombo
 
         'Initially assign the anchors
         Me.m_Label.Location = m_LabelAnchor
-        Me.m_ComboBox.Location = m_cWidgAnchor
+        Me.m_ComboBox.Location = m_ComboBoxAnchor
 
         'Get the label boundaries
         'Set the edit to a fixed size -- if shift ht up put a scroll bar
@@ -311,17 +301,11 @@ Public Class DCombo
     ''' </summary>
     Public Property FONTS() As String
         Get
-            Dim Fnt As String
-
-            Fnt = WidgetManagement.WidgetGetFontSpec(Me.m_hFont)
-            Return Fnt
+            Return WidgetManagement.WidgetGetFontSpec(Me.m_hFont)
         End Get
         Set(ByVal value As String)
-            Dim cFont As System.Drawing.Font
-
-            cFont = WidgetManagement.WidgetCreateFont(value, Me.m_hFont)
             ' Routed through SetFont so the icon size and label padding survive the font change.
-            SetFont(cFont)
+            SetFont(WidgetManagement.WidgetCreateFont(value, Me.m_hFont))
         End Set
     End Property
 
@@ -344,15 +328,15 @@ Public Class DCombo
     ''' </summary>
     Private Function FilterProperties(ByVal pdc As System.ComponentModel.PropertyDescriptorCollection) As System.ComponentModel.PropertyDescriptorCollection
         Dim ReturnValue As System.ComponentModel.PropertyDescriptorCollection
-        Dim Result As New System.Collections.Generic.List(Of System.String)
+        Dim visibleNames As New System.Collections.Generic.List(Of System.String)
         For Each aString As String In Me.VisibleProperties
-            Result.Add(aString)
+            visibleNames.Add(aString)
         Next
         ' The collection from TypeDescriptor is read-only. A new collection built from an array
         ' accepts Add.
         ReturnValue = New System.ComponentModel.PropertyDescriptorCollection(New System.ComponentModel.PropertyDescriptor() {})
         For Each pd As System.ComponentModel.PropertyDescriptor In pdc
-            If Result.Contains(pd.Name) Then
+            If visibleNames.Contains(pd.Name) Then
                 ReturnValue.Add(pd)
             End If
         Next
@@ -360,80 +344,56 @@ Public Class DCombo
     End Function
 
     Public Function GetAttributes() As System.ComponentModel.AttributeCollection Implements System.ComponentModel.ICustomTypeDescriptor.GetAttributes
-        Dim ReturnVal As System.ComponentModel.AttributeCollection
         ' Passing True bypasses this class's own ICustomTypeDescriptor. Without it, the
         ' TypeDescriptor calls would recurse back into these methods.
-        ReturnVal = System.ComponentModel.TypeDescriptor.GetAttributes(Me, True)
-        Return ReturnVal
+        Return System.ComponentModel.TypeDescriptor.GetAttributes(Me, True)
     End Function
 
     Public Function GetClassName() As String Implements System.ComponentModel.ICustomTypeDescriptor.GetClassName
-        Dim ReturnVal As System.String
-        ReturnVal = System.ComponentModel.TypeDescriptor.GetClassName(Me, True)
-        Return ReturnVal
+        Return System.ComponentModel.TypeDescriptor.GetClassName(Me, True)
     End Function
 
     Public Function GetComponentName() As String Implements System.ComponentModel.ICustomTypeDescriptor.GetComponentName
-        Dim ReturnVal As System.String
-        ReturnVal = System.ComponentModel.TypeDescriptor.GetComponentName(Me, True)
-        Return ReturnVal
+        Return System.ComponentModel.TypeDescriptor.GetComponentName(Me, True)
     End Function
 
     Public Function GetConverter() As System.ComponentModel.TypeConverter Implements System.ComponentModel.ICustomTypeDescriptor.GetConverter
-        Dim ReturnVal As System.ComponentModel.TypeConverter
-        ReturnVal = System.ComponentModel.TypeDescriptor.GetConverter(Me, True)
-        Return ReturnVal
+        Return System.ComponentModel.TypeDescriptor.GetConverter(Me, True)
     End Function
 
     Public Function GetDefaultEvent() As System.ComponentModel.EventDescriptor Implements System.ComponentModel.ICustomTypeDescriptor.GetDefaultEvent
-        Dim ReturnVal As System.ComponentModel.EventDescriptor
-        ReturnVal = System.ComponentModel.TypeDescriptor.GetDefaultEvent(Me, True)
-        Return ReturnVal
+        Return System.ComponentModel.TypeDescriptor.GetDefaultEvent(Me, True)
     End Function
 
     Public Function GetDefaultProperty() As System.ComponentModel.PropertyDescriptor Implements System.ComponentModel.ICustomTypeDescriptor.GetDefaultProperty
-        Dim ReturnVal As System.ComponentModel.PropertyDescriptor
-        ReturnVal = System.ComponentModel.TypeDescriptor.GetDefaultProperty(Me, True)
-        Return ReturnVal
+        Return System.ComponentModel.TypeDescriptor.GetDefaultProperty(Me, True)
     End Function
 
     Public Function GetEditor(ByVal editorBaseType As System.Type) As Object Implements System.ComponentModel.ICustomTypeDescriptor.GetEditor
-        Dim ReturnVal As Object
-        ReturnVal = System.ComponentModel.TypeDescriptor.GetEditor(Me, editorBaseType, True)
-        Return ReturnVal
+        Return System.ComponentModel.TypeDescriptor.GetEditor(Me, editorBaseType, True)
     End Function
 
     Public Overloads Function GetEvents(ByVal attributes() As System.Attribute) As System.ComponentModel.EventDescriptorCollection Implements System.ComponentModel.ICustomTypeDescriptor.GetEvents
-        Dim ReturnVal As System.ComponentModel.EventDescriptorCollection
-        ReturnVal = System.ComponentModel.TypeDescriptor.GetEvents(Me, attributes, True)
-        Return ReturnVal
+        Return System.ComponentModel.TypeDescriptor.GetEvents(Me, attributes, True)
     End Function
 
     Public Overloads Function GetEvents() As System.ComponentModel.EventDescriptorCollection Implements System.ComponentModel.ICustomTypeDescriptor.GetEvents
-        Dim ReturnVal As System.ComponentModel.EventDescriptorCollection
-        ReturnVal = System.ComponentModel.TypeDescriptor.GetEvents(Me, True)
-        Return ReturnVal
+        Return System.ComponentModel.TypeDescriptor.GetEvents(Me, True)
     End Function
 
     Public Overloads Function GetProperties(ByVal attributes() As System.Attribute) As System.ComponentModel.PropertyDescriptorCollection Implements System.ComponentModel.ICustomTypeDescriptor.GetProperties
-        Dim dps As System.ComponentModel.PropertyDescriptorCollection
-        dps = System.ComponentModel.TypeDescriptor.GetProperties(Me, attributes, True)
         ' Filtering applies to both GetProperties overloads, so attribute-filtered queries also
         ' see only the listed names.
-        Return FilterProperties(dps)
+        Return FilterProperties(System.ComponentModel.TypeDescriptor.GetProperties(Me, attributes, True))
     End Function
 
     Public Overloads Function GetProperties() As System.ComponentModel.PropertyDescriptorCollection Implements System.ComponentModel.ICustomTypeDescriptor.GetProperties
-        Dim dps As System.ComponentModel.PropertyDescriptorCollection
-        dps = System.ComponentModel.TypeDescriptor.GetProperties(Me, True)
-        Return FilterProperties(dps)
+        Return FilterProperties(System.ComponentModel.TypeDescriptor.GetProperties(Me, True))
     End Function
 
     Public Function GetPropertyOwner(ByVal pd As System.ComponentModel.PropertyDescriptor) As Object Implements System.ComponentModel.ICustomTypeDescriptor.GetPropertyOwner
-        Dim ReturnVal As Object
         ' Every exposed descriptor belongs to this control itself.
-        ReturnVal = Me
-        Return ReturnVal
+        Return Me
     End Function
 
     ''' <summary>
@@ -443,8 +403,7 @@ Public Class DCombo
     ''' </summary>
     Private ReadOnly Property ImmediateParentForm() As WidgetControl.WidgetDialog
         Get
-            ImmediateParentForm = TryCast(Me.FindForm, WidgetControl.WidgetDialog)
-            Return ImmediateParentForm
+            Return TryCast(Me.FindForm, WidgetControl.WidgetDialog)
         End Get
     End Property
 
@@ -653,8 +612,7 @@ Public Class DCombo
     ''' </summary>
     Public Overloads Shared ReadOnly Property WidgetName() As String
         Get
-            WidgetName = "Combo"
-            Return WidgetName
+            Return "Combo"
         End Get
     End Property
 
