@@ -1068,13 +1068,11 @@ namespace WSystemWidget {
             FontStyle newFontStyle;
             string line;
             string fontName;
-            bool nonAAFlag;
             int weight;
 
             int nChars = 0;
             size_in_pixels = 0;
             weight = 400;
-            nonAAFlag = false;
             bBold = false;
             bItalic = false;
             bUnderLine = false;
@@ -1098,9 +1096,7 @@ namespace WSystemWidget {
                 size_in_pixels = int.Parse(fontName.Substring(starting_index, index - starting_index));
                 fontName = fontName.Substring(index + 1);              // Bold|Italic|UnderLine|Kana
 
-                // The UNDERLINE flag is stored in nonAAFlag, and below it sets the Underline
-                // style.
-                nonAAFlag = fontName.Contains("UNDERLINE");
+                bUnderLine = fontName.Contains("UNDERLINE");
                 bBold = fontName.Contains("BOLD");
                 bItalic = fontName.Contains("ITALIC");
                 if (fontName.Contains("KATAKANA")) kana = true;
@@ -1111,7 +1107,7 @@ namespace WSystemWidget {
             if (bBold) {
                 newFontStyle = newFontStyle | FontStyle.Bold;
             }
-            if (nonAAFlag) {
+            if (bUnderLine) {
                 newFontStyle = newFontStyle | FontStyle.Underline;
             }
             if (bItalic) {
