@@ -325,7 +325,7 @@ namespace WSystemWidget {
                 short parentID;
                 int r;
                 short myID;
-                StringBuilder wid = new StringBuilder(value);
+                StringBuilder typeName = new StringBuilder(value);
 
                 IWidget myWidget = null;
                 short createID;
@@ -346,7 +346,7 @@ namespace WSystemWidget {
                 parentID = GetParentWidgetID(parentName);
                 // The native runtime creates its widget under the parent's runtime ID, and the ID
                 // it returns becomes the managed widget's ID.
-                createID = BPWSysCreateWidget(wid, parentID);
+                createID = BPWSysCreateWidget(typeName, parentID);
 
                 // A parent ID of 0 means there is no containing widget, so a hidden dialog form is
                 // created to host the widget and is recorded under the current create count.
@@ -574,7 +574,7 @@ namespace WSystemWidget {
             bool eofFlag = false;
             string bufLine = null;
 
-            int attrCount = 0;
+            int widgetCount = 0;
             IWidget w = null;
             // Loading a file starts fresh maps; m_widgetCreateCount follows m_myWidgetList.
             m_Forms = new Dictionary<int, ContainedForm>();
@@ -607,9 +607,9 @@ namespace WSystemWidget {
                                 if (m_myWidgetList.Count == m_widgetCreateCount) m_myWidgetList.Add(string.Empty);
                             }
                             else {
-                                int attrib = 0;
-                                if (int.TryParse(bufLine, out attrib)) {
-                                    attrCount = attrib;
+                                int count = 0;
+                                if (int.TryParse(bufLine, out count)) {
+                                    widgetCount = count;
                                 }
                             }
                         }
@@ -681,7 +681,7 @@ namespace WSystemWidget {
                     string controlName;
 
                     int starting_index = index + 1;
-                    string text = definition.Substring(starting_index, definition_size);
+                    string widgetType = definition.Substring(starting_index, definition_size);
                     
                     starting_index += definition_size;
                     index = definition.IndexOf(':', starting_index);
@@ -706,7 +706,7 @@ namespace WSystemWidget {
                         y = int.Parse(parms[2]);
                         width = int.Parse(parms[3]);
                         height = int.Parse(parms[4]);
-                        StringBuilder wid = new StringBuilder(text);
+                        StringBuilder typeName = new StringBuilder(widgetType);
                         parent = string.Empty;
                         controlName = string.Empty;
                         parentWidgetID = 0;
@@ -717,7 +717,7 @@ namespace WSystemWidget {
                         // form placed at x, y; any other value is an index of an earlier widget in
                         // this file.
                         if (parentIndex == -1) {
-                            createID = BPWSysCreateWidget(wid, parentWidgetID);
+                            createID = BPWSysCreateWidget(typeName, parentWidgetID);
                             wForm = WidgetManagement.SysCreateDialog(createID);
                             m_Forms[widgNumber] = wForm;
                             m_currentForm = wForm;
@@ -727,10 +727,10 @@ namespace WSystemWidget {
                             // looked up in the names registered so far.
                             parent = m_myWidgetList[parentIndex];
                             parentWidgetID = GetParentWidgetID(parent);
-                            createID = BPWSysCreateWidget(wid, parentWidgetID);
+                            createID = BPWSysCreateWidget(typeName, parentWidgetID);
                         }
 
-                        widg = createWidget(name, parent, widgNumber, text);
+                        widg = createWidget(name, parent, widgNumber, widgetType);
 
                         Font aNewFont = WidgetManagement.GetSystemFont();
                         if (aNewFont != null) {
@@ -741,7 +741,7 @@ namespace WSystemWidget {
                             }
                         }
 
-                        if (string.Compare(text, "PULLDOWN MENU", false) == 0) {
+                        if (string.Compare(widgetType, "PULLDOWN MENU", false) == 0) {
                             ToolStripMenuItem tsMenu = widg as ToolStripMenuItem;
                             // The menu owner's height is kept and subtracted from the Y of every
                             // child widget placed after it in the control that holds the menu, so
@@ -875,11 +875,11 @@ namespace WSystemWidget {
                         return;
                     }
                     if (t == typeof(System.Drawing.Color)) {
-                        int index_2;
+                        int penNumber;
                         // Colors are stored as a number after ":" and turned into a color by
                         // ScreenBuilderGetColor; non-numeric text leaves the attribute unchanged.
-                        if (int.TryParse(att.Substring(att.IndexOf(":") + 1), out index_2)) {
-                            Color c = WidgetSharedLibrary.ScreenBuilderGetColor(index_2);
+                        if (int.TryParse(att.Substring(att.IndexOf(":") + 1), out penNumber)) {
+                            Color c = WidgetSharedLibrary.ScreenBuilderGetColor(penNumber);
                             WidgetSharedLibrary.set_Attribute(widget, name, c);
                         }
                         return;
