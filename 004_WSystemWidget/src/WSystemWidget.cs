@@ -119,7 +119,6 @@ namespace WSystemWidget {
 
         #region AMBIENT PROPERTIES
         private PropertyDescriptorCollection FilterProperties(PropertyDescriptorCollection pdc) {
-            PropertyDescriptor pd;
             // Only include the properties that we expose
             List<string> _visibleProps = new List<string>();
             foreach (string s in VisibleProperties) _visibleProps.Add(s);
@@ -323,7 +322,6 @@ namespace WSystemWidget {
                 ContainedForm wForm;
                 string parentName;
                 short parentID;
-                int r;
                 short myID;
                 StringBuilder typeName = new StringBuilder(value);
 
@@ -333,7 +331,6 @@ namespace WSystemWidget {
                 string control_name = ParseWidgetName(m_Name);
                 parentName = ParseParentName(m_Name);
 
-                r = 0;
                 parentID = 0;
                 createID = 0;
                 myID = WidgetManagement.GetWidgetID(this);
@@ -366,7 +363,7 @@ namespace WSystemWidget {
                     myWidget.SysID = myID;
                     myWidget.ID = createID;
                     // Links event delivery for the new widget to this system widget's ID.
-                    r = BPWSysSetEvents(myID, createID);
+                    BPWSysSetEvents(myID, createID);
                     WidgetManagement.AddNamedWidget(control_name, createID, myWidget, myID);
                     m_currentWidget = myWidget;
                     m_currentWidgParentID = parentID;
@@ -672,7 +669,6 @@ namespace WSystemWidget {
                 definition_size = 0;
                 index = definition.IndexOf(':');
                 if (int.TryParse(definition.Substring(id_size, index - id_size), out definition_size)) {
-                    int r;
                     int parentIndex;
                     short widgetID, createID, parentWidgetID;
                     int x, y, width, height;
@@ -696,7 +692,6 @@ namespace WSystemWidget {
                         parms = definitionStr.Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
 
                         widgetID = WidgetManagement.GetWidgetID(this);
-                        r = 0;
                         createID = 0;
 
                         // Any missing or non-numeric field throws, and the catch below reports the
@@ -771,7 +766,7 @@ namespace WSystemWidget {
                         }
                         widg.SysID = widgetID;
                         widg.ID = createID;
-                        r = BPWSysSetEvents(widgetID, createID);
+                        BPWSysSetEvents(widgetID, createID);
                         // This reads the name at the create count, so it assumes exactly one name
                         // was added to m_myWidgetList per definition.
                         controlName = m_myWidgetList[widgNumber];
@@ -826,8 +821,7 @@ namespace WSystemWidget {
                         return;
                     }
                     if (t == typeof(double)) {
-                        double d = (double)(double.Parse(att));
-                        WidgetSharedLibrary.set_Attribute(widget, name, d);
+                        WidgetSharedLibrary.set_Attribute(widget, name, double.Parse(att));
                         return;
                     }
                     if (t == typeof(int)) {
@@ -840,7 +834,7 @@ namespace WSystemWidget {
                     }
                     if (t == typeof(Complex_Number)) {
                         Complex_Number r;
-                        string[] parms = att.Substring(0).Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
+                        string[] parms = att.Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
                         r.r = double.Parse(parms[0]);
                         r.i = double.Parse(parms[1]);
                         WidgetSharedLibrary.set_Attribute(widget, name, r);
@@ -979,8 +973,7 @@ namespace WSystemWidget {
             int i = 0;
             string buffer = attributeLine.Substring(index + 1);
             {
-                string[] tmparr = buffer.Substring(0).Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
-                parm = tmparr;
+                parm = buffer.Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
                 nIndex = parm.Length;
             }
             // Every entry on a line is added, so a line holding more entries than the count makes
@@ -991,8 +984,7 @@ namespace WSystemWidget {
                     buffer = ReadAnotherLine();
                     if (buffer != null) {
                         {
-                            string[] tmparr = buffer.Substring(0).Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
-                            parm = tmparr;
+                            parm = buffer.Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
                             nIndex = parm.Length;
                         }                
                     }
@@ -1026,8 +1018,7 @@ namespace WSystemWidget {
             int i = 0;
             string buffer = attributeLine.Substring(index + 1);
             {
-                string[] tmparr = buffer.Substring(0).Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
-                parm = tmparr;
+                parm = buffer.Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
                 nIndex = parm.Length;
             }
             while (i < nRecords) {
@@ -1035,8 +1026,7 @@ namespace WSystemWidget {
                     buffer = ReadAnotherLine();
                     if (buffer != null) {
                         {
-                            string[] tmparr = buffer.Substring(0).Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
-                            parm = tmparr;
+                            parm = buffer.Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
                             nIndex = parm.Length;
                         }
                     }
@@ -1066,13 +1056,10 @@ namespace WSystemWidget {
             Font newFont;
             int index;
             FontStyle newFontStyle;
-            string line;
             string fontName;
-            int weight;
 
             int nChars = 0;
             size_in_pixels = 0;
-            weight = 400;
             bBold = false;
             bItalic = false;
             bUnderLine = false;
