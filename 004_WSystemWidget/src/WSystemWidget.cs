@@ -73,10 +73,10 @@ namespace WSystemWidget {
         public void set_Attribute(string name, object value) {
             WidgetManagement.Report_Error(Errors.ERR_NO_ERROR);
             if (name.StartsWith("*"))
-                WidgetSharedLibrary.set_Attribute(this, name.Remove(0, 1), RuntimeHelpers.GetObjectValue(value));
+                WidgetSharedLibrary.set_Attribute(this, name.Remove(0, 1), value);
             else
                 if (m_currentWidget != null)
-                    WidgetSharedLibrary.set_Attribute(m_currentWidget, name, RuntimeHelpers.GetObjectValue(value));
+                    WidgetSharedLibrary.set_Attribute(m_currentWidget, name, value);
         }
         public Type get_AttributeType(string name) {
             if (name.StartsWith("*"))
@@ -101,7 +101,7 @@ namespace WSystemWidget {
         }
         public Errors AddToParent(object parent) {
             if (parent != null) {
-                m_MyParent = RuntimeHelpers.GetObjectValue(parent);
+                m_MyParent = parent;
                 return Errors.ERR_NO_ERROR;
             }
             else {
@@ -549,7 +549,7 @@ namespace WSystemWidget {
                 int i;
                 // Names come out in Dictionary enumeration order, which the shown code does not
                 // tie to creation order.
-                string[] names = (string[])Array.CreateInstance(typeof(System.String), m_myWidgets.Count);
+                string[] names = new string[m_myWidgets.Count];
                 i = 0;
                 foreach (string s in m_myWidgets.Keys) {
                     names[i] = s;
@@ -803,7 +803,7 @@ namespace WSystemWidget {
             if (!string.IsNullOrEmpty(name) && !string.IsNullOrEmpty(att)) {
                 // The attribute's current value decides how the text is converted; attributes
                 // whose current value is null are skipped.
-                object o = RuntimeHelpers.GetObjectValue(WidgetSharedLibrary.get_Attribute(widget,name));
+                object o = WidgetSharedLibrary.get_Attribute(widget,name);
                 if (o != null) {
                     Type t = o.GetType();
                     //  Handle different object types
