@@ -119,13 +119,10 @@ namespace WWebBrowser {
     // appearance
     public string FONTS {
       get {
-        string styleBuff = WidgetManagement.WidgetGetFontSpec(m_hFont);
-        return styleBuff;
+        return WidgetManagement.WidgetGetFontSpec(m_hFont);
       }
       set {
-        Font newFont;
-        newFont = WidgetControl.WidgetManagement.WidgetCreateFont(value, ref m_hFont);
-        this.Font = newFont;
+        this.Font = WidgetControl.WidgetManagement.WidgetCreateFont(value, ref m_hFont);
       }
     }
     public string FontSize {
@@ -151,13 +148,8 @@ namespace WWebBrowser {
     private PropertyDescriptorCollection FilterProperties(PropertyDescriptorCollection pdc) {
       // Collect the names of the visible properties
       var visibleNames = new List<string>();
-      var index = 0;
-      // The checked add throws on overflow rather than wrapping, although the array length keeps
-      // the index far below that limit.
-      while (index < VisibleProperties.Length) {
-        var name = VisibleProperties[index];
+      foreach (var name in VisibleProperties) {
         visibleNames.Add(name);
-        index = checked(index + 1);
       }
       // Create a new collection object PropertyDescriptorCollection
       var filtered = new PropertyDescriptorCollection(new PropertyDescriptor[0]);
@@ -410,8 +402,7 @@ namespace WWebBrowser {
     /// </summary>
     public new Size Size {
       get {
-        var size = new Size(Width, Height);
-        return size;
+        return new Size(Width, Height);
       }
       set {
         Width = value.Width;
