@@ -302,20 +302,20 @@ namespace WWebBrowser {
     /// </summary>
     public int InsideHeight {
       get {
-        var x = this.ClientSize.Height;
+        var height = this.ClientSize.Height;
         if (WidgetSharedLibrary.IsLevel0Widget(this)) {
-          x = ImmediateParentForm.ClientSize.Height;
+          height = ImmediateParentForm.ClientSize.Height;
         }
-        return x;
+        return height;
       }
     }
     public int InsideWidth {
       get {
-        var x = this.ClientSize.Width;
+        var width = this.ClientSize.Width;
         if (WidgetSharedLibrary.IsLevel0Widget(this)) {
-          x = ImmediateParentForm.ClientSize.Width;
+          width = ImmediateParentForm.ClientSize.Width;
         }
-        return x;
+        return width;
       }
     }
     
@@ -486,9 +486,9 @@ namespace WWebBrowser {
         }
       }
       set {
-        var ol = new List<string>();
-        ol.Add(value);
-        SystemMenu = ol.ToArray();
+        var entries = new List<string>();
+        entries.Add(value);
+        SystemMenu = entries.ToArray();
       }
     }
     
