@@ -547,8 +547,7 @@ namespace WSystemWidget {
         public string[] WidgetNames {
             get {
                 int i;
-                // Names come out in Dictionary enumeration order, which the shown code does not
-                // tie to creation order.
+                // Names come out in Dictionary enumeration order, not necessarily creation order.
                 string[] names = new string[m_myWidgets.Count];
                 i = 0;
                 foreach (string s in m_myWidgets.Keys) {
