@@ -73,10 +73,10 @@ namespace WSystemWidget {
         public void set_Attribute(string name, object value) {
             WidgetManagement.Report_Error(Errors.ERR_NO_ERROR);
             if (name.StartsWith("*"))
-                WidgetSharedLibrary.set_Attribute(this, name.Remove(0, 1), RuntimeHelpers.GetObjectValue(value));
+                WidgetSharedLibrary.set_Attribute(this, name.Remove(0, 1), value);
             else
                 if (m_currentWidget != null)
-                    WidgetSharedLibrary.set_Attribute(m_currentWidget, name, RuntimeHelpers.GetObjectValue(value));
+                    WidgetSharedLibrary.set_Attribute(m_currentWidget, name, value);
         }
         public Type get_AttributeType(string name) {
             if (name.StartsWith("*"))
@@ -101,7 +101,7 @@ namespace WSystemWidget {
         }
         public Errors AddToParent(object parent) {
             if (parent != null) {
-                m_MyParent = RuntimeHelpers.GetObjectValue(parent);
+                m_MyParent = parent;
                 return Errors.ERR_NO_ERROR;
             }
             else {
@@ -119,7 +119,6 @@ namespace WSystemWidget {
 
         #region AMBIENT PROPERTIES
         private PropertyDescriptorCollection FilterProperties(PropertyDescriptorCollection pdc) {
-            PropertyDescriptor pd;
             // Only include the properties that we expose
             List<string> _visibleProps = new List<string>();
             foreach (string s in VisibleProperties) _visibleProps.Add(s);
@@ -323,9 +322,8 @@ namespace WSystemWidget {
                 ContainedForm wForm;
                 string parentName;
                 short parentID;
-                int r;
                 short myID;
-                StringBuilder wid = new StringBuilder(value);
+                StringBuilder typeName = new StringBuilder(value);
 
                 IWidget myWidget = null;
                 short createID;
@@ -333,7 +331,6 @@ namespace WSystemWidget {
                 string control_name = ParseWidgetName(m_Name);
                 parentName = ParseParentName(m_Name);
 
-                r = 0;
                 parentID = 0;
                 createID = 0;
                 myID = WidgetManagement.GetWidgetID(this);
@@ -346,7 +343,7 @@ namespace WSystemWidget {
                 parentID = GetParentWidgetID(parentName);
                 // The native runtime creates its widget under the parent's runtime ID, and the ID
                 // it returns becomes the managed widget's ID.
-                createID = BPWSysCreateWidget(wid, parentID);
+                createID = BPWSysCreateWidget(typeName, parentID);
 
                 // A parent ID of 0 means there is no containing widget, so a hidden dialog form is
                 // created to host the widget and is recorded under the current create count.
@@ -366,7 +363,7 @@ namespace WSystemWidget {
                     myWidget.SysID = myID;
                     myWidget.ID = createID;
                     // Links event delivery for the new widget to this system widget's ID.
-                    r = BPWSysSetEvents(myID, createID);
+                    BPWSysSetEvents(myID, createID);
                     WidgetManagement.AddNamedWidget(control_name, createID, myWidget, myID);
                     m_currentWidget = myWidget;
                     m_currentWidgParentID = parentID;
@@ -550,9 +547,8 @@ namespace WSystemWidget {
         public string[] WidgetNames {
             get {
                 int i;
-                // Names come out in Dictionary enumeration order, which the shown code does not
-                // tie to creation order.
-                string[] names = (string[])Array.CreateInstance(typeof(System.String), m_myWidgets.Count);
+                // Names come out in Dictionary enumeration order, not necessarily creation order.
+                string[] names = new string[m_myWidgets.Count];
                 i = 0;
                 foreach (string s in m_myWidgets.Keys) {
                     names[i] = s;
@@ -574,7 +570,7 @@ namespace WSystemWidget {
             bool eofFlag = false;
             string bufLine = null;
 
-            int attrCount = 0;
+            int widgetCount = 0;
             IWidget w = null;
             // Loading a file starts fresh maps; m_widgetCreateCount follows m_myWidgetList.
             m_Forms = new Dictionary<int, ContainedForm>();
@@ -607,9 +603,9 @@ namespace WSystemWidget {
                                 if (m_myWidgetList.Count == m_widgetCreateCount) m_myWidgetList.Add(string.Empty);
                             }
                             else {
-                                int attrib = 0;
-                                if (int.TryParse(bufLine, out attrib)) {
-                                    attrCount = attrib;
+                                int count = 0;
+                                if (int.TryParse(bufLine, out count)) {
+                                    widgetCount = count;
                                 }
                             }
                         }
@@ -672,7 +668,6 @@ namespace WSystemWidget {
                 definition_size = 0;
                 index = definition.IndexOf(':');
                 if (int.TryParse(definition.Substring(id_size, index - id_size), out definition_size)) {
-                    int r;
                     int parentIndex;
                     short widgetID, createID, parentWidgetID;
                     int x, y, width, height;
@@ -681,7 +676,7 @@ namespace WSystemWidget {
                     string controlName;
 
                     int starting_index = index + 1;
-                    string text = definition.Substring(starting_index, definition_size);
+                    string widgetType = definition.Substring(starting_index, definition_size);
                     
                     starting_index += definition_size;
                     index = definition.IndexOf(':', starting_index);
@@ -696,7 +691,6 @@ namespace WSystemWidget {
                         parms = definitionStr.Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
 
                         widgetID = WidgetManagement.GetWidgetID(this);
-                        r = 0;
                         createID = 0;
 
                         // Any missing or non-numeric field throws, and the catch below reports the
@@ -706,7 +700,7 @@ namespace WSystemWidget {
                         y = int.Parse(parms[2]);
                         width = int.Parse(parms[3]);
                         height = int.Parse(parms[4]);
-                        StringBuilder wid = new StringBuilder(text);
+                        StringBuilder typeName = new StringBuilder(widgetType);
                         parent = string.Empty;
                         controlName = string.Empty;
                         parentWidgetID = 0;
@@ -717,7 +711,7 @@ namespace WSystemWidget {
                         // form placed at x, y; any other value is an index of an earlier widget in
                         // this file.
                         if (parentIndex == -1) {
-                            createID = BPWSysCreateWidget(wid, parentWidgetID);
+                            createID = BPWSysCreateWidget(typeName, parentWidgetID);
                             wForm = WidgetManagement.SysCreateDialog(createID);
                             m_Forms[widgNumber] = wForm;
                             m_currentForm = wForm;
@@ -727,10 +721,10 @@ namespace WSystemWidget {
                             // looked up in the names registered so far.
                             parent = m_myWidgetList[parentIndex];
                             parentWidgetID = GetParentWidgetID(parent);
-                            createID = BPWSysCreateWidget(wid, parentWidgetID);
+                            createID = BPWSysCreateWidget(typeName, parentWidgetID);
                         }
 
-                        widg = createWidget(name, parent, widgNumber, text);
+                        widg = createWidget(name, parent, widgNumber, widgetType);
 
                         Font aNewFont = WidgetManagement.GetSystemFont();
                         if (aNewFont != null) {
@@ -741,7 +735,7 @@ namespace WSystemWidget {
                             }
                         }
 
-                        if (string.Compare(text, "PULLDOWN MENU", false) == 0) {
+                        if (string.Compare(widgetType, "PULLDOWN MENU", false) == 0) {
                             ToolStripMenuItem tsMenu = widg as ToolStripMenuItem;
                             // The menu owner's height is kept and subtracted from the Y of every
                             // child widget placed after it in the control that holds the menu, so
@@ -771,7 +765,7 @@ namespace WSystemWidget {
                         }
                         widg.SysID = widgetID;
                         widg.ID = createID;
-                        r = BPWSysSetEvents(widgetID, createID);
+                        BPWSysSetEvents(widgetID, createID);
                         // This reads the name at the create count, so it assumes exactly one name
                         // was added to m_myWidgetList per definition.
                         controlName = m_myWidgetList[widgNumber];
@@ -808,7 +802,7 @@ namespace WSystemWidget {
             if (!string.IsNullOrEmpty(name) && !string.IsNullOrEmpty(att)) {
                 // The attribute's current value decides how the text is converted; attributes
                 // whose current value is null are skipped.
-                object o = RuntimeHelpers.GetObjectValue(WidgetSharedLibrary.get_Attribute(widget,name));
+                object o = WidgetSharedLibrary.get_Attribute(widget,name);
                 if (o != null) {
                     Type t = o.GetType();
                     //  Handle different object types
@@ -826,8 +820,7 @@ namespace WSystemWidget {
                         return;
                     }
                     if (t == typeof(double)) {
-                        double d = (double)(double.Parse(att));
-                        WidgetSharedLibrary.set_Attribute(widget, name, d);
+                        WidgetSharedLibrary.set_Attribute(widget, name, double.Parse(att));
                         return;
                     }
                     if (t == typeof(int)) {
@@ -840,7 +833,7 @@ namespace WSystemWidget {
                     }
                     if (t == typeof(Complex_Number)) {
                         Complex_Number r;
-                        string[] parms = att.Substring(0).Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
+                        string[] parms = att.Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
                         r.r = double.Parse(parms[0]);
                         r.i = double.Parse(parms[1]);
                         WidgetSharedLibrary.set_Attribute(widget, name, r);
@@ -875,11 +868,11 @@ namespace WSystemWidget {
                         return;
                     }
                     if (t == typeof(System.Drawing.Color)) {
-                        int index_2;
+                        int penNumber;
                         // Colors are stored as a number after ":" and turned into a color by
                         // ScreenBuilderGetColor; non-numeric text leaves the attribute unchanged.
-                        if (int.TryParse(att.Substring(att.IndexOf(":") + 1), out index_2)) {
-                            Color c = WidgetSharedLibrary.ScreenBuilderGetColor(index_2);
+                        if (int.TryParse(att.Substring(att.IndexOf(":") + 1), out penNumber)) {
+                            Color c = WidgetSharedLibrary.ScreenBuilderGetColor(penNumber);
                             WidgetSharedLibrary.set_Attribute(widget, name, c);
                         }
                         return;
@@ -979,8 +972,7 @@ namespace WSystemWidget {
             int i = 0;
             string buffer = attributeLine.Substring(index + 1);
             {
-                string[] tmparr = buffer.Substring(0).Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
-                parm = tmparr;
+                parm = buffer.Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
                 nIndex = parm.Length;
             }
             // Every entry on a line is added, so a line holding more entries than the count makes
@@ -991,8 +983,7 @@ namespace WSystemWidget {
                     buffer = ReadAnotherLine();
                     if (buffer != null) {
                         {
-                            string[] tmparr = buffer.Substring(0).Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
-                            parm = tmparr;
+                            parm = buffer.Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
                             nIndex = parm.Length;
                         }                
                     }
@@ -1026,8 +1017,7 @@ namespace WSystemWidget {
             int i = 0;
             string buffer = attributeLine.Substring(index + 1);
             {
-                string[] tmparr = buffer.Substring(0).Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
-                parm = tmparr;
+                parm = buffer.Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
                 nIndex = parm.Length;
             }
             while (i < nRecords) {
@@ -1035,8 +1025,7 @@ namespace WSystemWidget {
                     buffer = ReadAnotherLine();
                     if (buffer != null) {
                         {
-                            string[] tmparr = buffer.Substring(0).Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
-                            parm = tmparr;
+                            parm = buffer.Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
                             nIndex = parm.Length;
                         }
                     }
@@ -1066,15 +1055,10 @@ namespace WSystemWidget {
             Font newFont;
             int index;
             FontStyle newFontStyle;
-            string line;
             string fontName;
-            bool nonAAFlag;
-            int weight;
 
             int nChars = 0;
             size_in_pixels = 0;
-            weight = 400;
-            nonAAFlag = false;
             bBold = false;
             bItalic = false;
             bUnderLine = false;
@@ -1098,9 +1082,7 @@ namespace WSystemWidget {
                 size_in_pixels = int.Parse(fontName.Substring(starting_index, index - starting_index));
                 fontName = fontName.Substring(index + 1);              // Bold|Italic|UnderLine|Kana
 
-                // The UNDERLINE flag is stored in nonAAFlag, and below it sets the Underline
-                // style.
-                nonAAFlag = fontName.Contains("UNDERLINE");
+                bUnderLine = fontName.Contains("UNDERLINE");
                 bBold = fontName.Contains("BOLD");
                 bItalic = fontName.Contains("ITALIC");
                 if (fontName.Contains("KATAKANA")) kana = true;
@@ -1111,7 +1093,7 @@ namespace WSystemWidget {
             if (bBold) {
                 newFontStyle = newFontStyle | FontStyle.Bold;
             }
-            if (nonAAFlag) {
+            if (bUnderLine) {
                 newFontStyle = newFontStyle | FontStyle.Underline;
             }
             if (bItalic) {

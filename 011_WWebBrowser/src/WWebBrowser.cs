@@ -119,13 +119,10 @@ namespace WWebBrowser {
     // appearance
     public string FONTS {
       get {
-        string styleBuff = WidgetManagement.WidgetGetFontSpec(m_hFont);
-        return styleBuff;
+        return WidgetManagement.WidgetGetFontSpec(m_hFont);
       }
       set {
-        Font newFont;
-        newFont = WidgetControl.WidgetManagement.WidgetCreateFont(value, ref m_hFont);
-        this.Font = newFont;
+        this.Font = WidgetControl.WidgetManagement.WidgetCreateFont(value, ref m_hFont);
       }
     }
     public string FontSize {
@@ -151,13 +148,8 @@ namespace WWebBrowser {
     private PropertyDescriptorCollection FilterProperties(PropertyDescriptorCollection pdc) {
       // Collect the names of the visible properties
       var visibleNames = new List<string>();
-      var index = 0;
-      // The checked add throws on overflow rather than wrapping, although the array length keeps
-      // the index far below that limit.
-      while (index < VisibleProperties.Length) {
-        var name = VisibleProperties[index];
+      foreach (var name in VisibleProperties) {
         visibleNames.Add(name);
-        index = checked(index + 1);
       }
       // Create a new collection object PropertyDescriptorCollection
       var filtered = new PropertyDescriptorCollection(new PropertyDescriptor[0]);
@@ -310,20 +302,20 @@ namespace WWebBrowser {
     /// </summary>
     public int InsideHeight {
       get {
-        var x = this.ClientSize.Height;
+        var height = this.ClientSize.Height;
         if (WidgetSharedLibrary.IsLevel0Widget(this)) {
-          x = ImmediateParentForm.ClientSize.Height;
+          height = ImmediateParentForm.ClientSize.Height;
         }
-        return x;
+        return height;
       }
     }
     public int InsideWidth {
       get {
-        var x = this.ClientSize.Width;
+        var width = this.ClientSize.Width;
         if (WidgetSharedLibrary.IsLevel0Widget(this)) {
-          x = ImmediateParentForm.ClientSize.Width;
+          width = ImmediateParentForm.ClientSize.Width;
         }
-        return x;
+        return width;
       }
     }
     
@@ -410,8 +402,7 @@ namespace WWebBrowser {
     /// </summary>
     public new Size Size {
       get {
-        var size = new Size(Width, Height);
-        return size;
+        return new Size(Width, Height);
       }
       set {
         Width = value.Width;
@@ -495,9 +486,9 @@ namespace WWebBrowser {
         }
       }
       set {
-        var ol = new List<string>();
-        ol.Add(value);
-        SystemMenu = ol.ToArray();
+        var entries = new List<string>();
+        entries.Add(value);
+        SystemMenu = entries.ToArray();
       }
     }
     
