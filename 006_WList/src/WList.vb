@@ -145,8 +145,7 @@ Public Class WList
 
 	Public Property FONTS() As String
 		Get
-			Dim ret As String = WidgetManagement.WidgetGetFontSpec(m_hFont)
-			Return ret
+			Return WidgetManagement.WidgetGetFontSpec(m_hFont)
 		End Get
 		Set(ByVal Value As String)
 			Me.Font = WidgetManagement.WidgetCreateFont(Value, m_hFont)
@@ -400,8 +399,7 @@ Public Class WList
 
 	Public Overloads Property Size() As System.Drawing.Size
 		Get
-			Dim sz As Size = New Size(Me.Width, Me.Height)
-			Return sz
+			Return New Size(Me.Width, Me.Height)
 		End Get
 		Set(ByVal Value As System.Drawing.Size)
 			' Width and Height go through the dialog sizing helpers rather than the control's own
