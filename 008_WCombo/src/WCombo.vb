@@ -158,12 +158,10 @@ Public Class WCombo
     ' Fonts
     Public Property FONTS() As String
         Get
-            Dim s As String = WidgetManagement.WidgetGetFontSpec(m_hFont)
-            Return s
+            Return WidgetManagement.WidgetGetFontSpec(m_hFont)
         End Get
         Set(ByVal value As String)
-            Dim fn As Font = WidgetManagement.WidgetCreateFont(value, m_hFont)
-            Font = fn
+            Font = WidgetManagement.WidgetCreateFont(value, m_hFont)
         End Set
     End Property
 
