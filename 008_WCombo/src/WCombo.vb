@@ -185,7 +185,7 @@ Public Class WCombo
             propsList.Add(prop)
         Next prop
 
-        ' create a new PropertyDescriptorCollection that contains only those properties from _propsList
+        ' create a new PropertyDescriptorCollection that contains only those properties from propsList
         Dim newProps As PropertyDescriptorCollection = New PropertyDescriptorCollection(New PropertyDescriptor(-1) {})
         Dim pd As PropertyDescriptor
 
@@ -672,8 +672,8 @@ Public Class WCombo
         Get
             Dim l As List(Of String) = New List(Of String)
             ' Every item must be a String, or the loop throws InvalidCastException.
-            For Each i As String In MyBase.Items
-                l.Add(i)
+            For Each item As String In MyBase.Items
+                l.Add(item)
             Next
             Return l.ToArray()
         End Get
@@ -798,18 +798,18 @@ Public Class WCombo
 
         If e.Index < 0 Then Exit Sub
 
-        Dim col, penBrush As SolidBrush
+        Dim backBrush, penBrush As SolidBrush
         ' A selected item, whatever other flags it has, draws in the system selection colours;
         ' any other item draws with ListBackground and ListPen.
         If (e.State And DrawItemState.Selected) = DrawItemState.Selected Then
-            col = New SolidBrush(e.BackColor)
+            backBrush = New SolidBrush(e.BackColor)
             penBrush = New SolidBrush(e.ForeColor)
         Else
-            col = New SolidBrush(ListBackground)
+            backBrush = New SolidBrush(ListBackground)
             penBrush = New SolidBrush(ListPen)
         End If
 
-        e.Graphics.FillRectangle(col, e.Bounds)
+        e.Graphics.FillRectangle(backBrush, e.Bounds)
         ' The fill covers the focus rectangle drawn above, so it is drawn again over the item.
         e.DrawFocusRectangle()
 
@@ -818,7 +818,7 @@ Public Class WCombo
         ' height 20, font height 15, Top 40 gives (20-15)\2+40 = 42.
         e.Graphics.DrawString(DirectCast(sender, ComboBox).Items(e.Index).ToString(), DirectCast(sender, ComboBox).Font, penBrush, 5.0F, CSng((e.Bounds.Height - DirectCast(sender, ComboBox).Font.Height) \ 2 + e.Bounds.Top))
         ' New brushes are made for each item drawn, so each must be disposed here.
-        col.Dispose()
+        backBrush.Dispose()
         penBrush.Dispose()
     End Sub
 
