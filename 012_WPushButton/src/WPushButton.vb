@@ -745,11 +745,11 @@ Public Class [WPushButton]
                 ' The count is stored before the label array is resized, so the early Return for
                 ' an equal length still keeps the new count.
                 m_States = value
-                Dim temp() As String = DirectCast(Array.CreateInstance(GetType(String), value), String())
+                Dim newLabels() As String = DirectCast(Array.CreateInstance(GetType(String), value), String())
                 ' With no labels yet, every slot gets a 1-based default. States = 3 gives "Label
                 ' 1", "Label 2" and "Label 3".
                 If m_Labels Is Nothing Then
-                    m_Labels = temp
+                    m_Labels = newLabels
                     For i As Integer = 0 To value - 1
                         m_Labels(i) = "Label " + (i + 1).ToString()
                     Next i
@@ -759,19 +759,19 @@ Public Class [WPushButton]
                     If m_Labels.Length < value Then
                         For i As Integer = 0 To value - 1
                             If i < m_Labels.Length Then
-                                temp(i) = m_Labels(i)
+                                newLabels(i) = m_Labels(i)
                             Else
-                                temp(i) = "Label " + (i + 1).ToString()
+                                newLabels(i) = "Label " + (i + 1).ToString()
                             End If
                         Next i
                     ElseIf m_Labels.Length > value Then
-                        For i As Integer = 0 To temp.Length - 1
-                            temp(i) = m_Labels(i)
+                        For i As Integer = 0 To newLabels.Length - 1
+                            newLabels(i) = m_Labels(i)
                         Next i
                     Else
                         Return
                     End If
-                    m_Labels = temp
+                    m_Labels = newLabels
                     ' A State past the new last state moves to that last state.
                     If m_State >= value Then State = value - 1
                 End If
@@ -830,7 +830,7 @@ Public Class [WPushButton]
     Protected Overrides Sub OnPaint(ByVal pevent As PaintEventArgs)
         ' Give the button a transparent background effect
         If Parent IsNot Nothing Then
-            Dim vCount As GraphicsContainer = pevent.Graphics.BeginContainer()
+            Dim savedState As GraphicsContainer = pevent.Graphics.BeginContainer()
             ' With the control at Left 40 and Top 10, parent point (40,10) lands on this control's
             ' (0,0).
             pevent.Graphics.TranslateTransform(-Me.Left, -Me.Top)
@@ -839,7 +839,7 @@ Public Class [WPushButton]
             Dim ev As New PaintEventArgs(pevent.Graphics, rc)
             Me.InvokePaintBackground(Me.Parent, ev)
             Me.InvokePaint(Me.Parent, ev)
-            pevent.Graphics.EndContainer(vCount)
+            pevent.Graphics.EndContainer(savedState)
         Else
             MyBase.OnPaintBackground(pevent)
         End If
