@@ -14,7 +14,7 @@ Imports WidgetControl
 
 <ToolboxBitmap(GetType(Button))> _
 <Designer(GetType(WidgetControl.CustomControlDesigner))> _
-Public Class [WPushButton]
+Public Class WPushButton
     Inherits System.Windows.Forms.Button
     Implements ICustomTypeDescriptor, WidgetControl.IWidget, WidgetControl.IGenericAttributes, WidgetControl.IDialogAttributes
 
@@ -745,7 +745,7 @@ Public Class [WPushButton]
                 ' The count is stored before the label array is resized, so the early Return for
                 ' an equal length still keeps the new count.
                 m_States = value
-                Dim newLabels() As String = DirectCast(Array.CreateInstance(GetType(String), value), String())
+                Dim newLabels(value - 1) As String
                 ' With no labels yet, every slot gets a 1-based default. States = 3 gives "Label
                 ' 1", "Label 2" and "Label 3".
                 If m_Labels Is Nothing Then
