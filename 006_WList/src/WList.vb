@@ -332,7 +332,7 @@ Public Class WList
 		End Get
 	End Property
 
-	Public Property RestoreScreen() As [Boolean] Implements IGenericAttributes.RestoreScreen
+	Public Property RestoreScreen() As Boolean Implements IGenericAttributes.RestoreScreen
 		Get
 			Return False
 		End Get
