@@ -74,10 +74,7 @@ Public Class WidgetLoader
                 ' throws. Only the exact CustomMenuStrip type is expanded here, so a derived
                 ' type counts as an ordinary component.
                 For Each wid As WidgetControl.IWidget In CType(comp, CustomMenuStrip).Items
-                    Dim nWid As WidgetControl.IWidget = TryCast(wid, WidgetControl.IWidget)
-                    If nWid IsNot Nothing Then
-                        widgetIDs.Add(nWid)
-                    End If
+                    widgetIDs.Add(wid)
                 Next
             Else
                 Dim nWid As WidgetControl.IWidget = TryCast(comp, WidgetControl.IWidget)
@@ -144,10 +141,7 @@ Public Class WidgetLoader
         For Each comp As Component In designerHost.Container.Components
             If comp.GetType() Is GetType(CustomMenuStrip) Then
                 For Each wid As WidgetControl.IWidget In CType(comp, CustomMenuStrip).Items
-                    Dim nWid As WidgetControl.IWidget = TryCast(wid, WidgetControl.IWidget)
-                    If nWid IsNot Nothing Then
-                        widgetIDs.Add(nWid)
-                    End If
+                    widgetIDs.Add(wid)
                 Next
             Else
                 Dim nWid As WidgetControl.IWidget = TryCast(comp, WidgetControl.IWidget)
@@ -356,7 +350,7 @@ Public Class WidgetLoader
                         End If
                     End If
 
-                    document.AppendLine(GenerateWidgetLine(PX, DirectCast(WidgetSharedLibrary.Attribute(widget, "NAME"), String), CInt(parentIndex.ToString(CultureInfo.InvariantCulture)), pt.X, pt.Y, DirectCast(WidgetSharedLibrary.Attribute(widget, "Width"), Integer), DirectCast(WidgetSharedLibrary.Attribute(widget, "Height"), Integer), visible))
+                    document.AppendLine(GenerateWidgetLine(PX, DirectCast(WidgetSharedLibrary.Attribute(widget, "NAME"), String), parentIndex, pt.X, pt.Y, DirectCast(WidgetSharedLibrary.Attribute(widget, "Width"), Integer), DirectCast(WidgetSharedLibrary.Attribute(widget, "Height"), Integer), visible))
 
                     Dim listAttr As New List(Of String)
                     For Each t As String In widget.PropertyNames
@@ -422,8 +416,7 @@ Public Class WidgetLoader
                         builder.Append(prop.Name.Length.ToString() + ":" + prop.Name.ToUpperInvariant() + " ")
                     End If
                     If type.BaseType Is GetType(System.Enum) Then
-                        Dim value0 As Integer = Convert.ToInt32(v1)
-                        builder.AppendLine(value0.ToString())
+                        builder.AppendLine(Convert.ToInt32(v1).ToString())
                     ElseIf type Is GetType(Boolean) Then
                         If CBool(v1) Then
                             builder.AppendLine("1")
@@ -825,8 +818,7 @@ Public Class WidgetLoader
                             posY -= SystemInformation.CaptionHeight + SystemInformation.Border3DSize.Height * 2 + 1
                             parentForm.Location = New Point(posX, posY)
                             parentForm.Size = New Size(width, height)
-                            Dim title0 As String = CStr(WidgetControl.WidgetSharedLibrary.Attribute(ctrl, "Title"))
-                            parentForm.Title = title0
+                            parentForm.Title = CStr(WidgetControl.WidgetSharedLibrary.Attribute(ctrl, "Title"))
                             parentForm.Refresh()
                             Dim attribute As System.Drawing.ToolboxBitmapAttribute = TryCast(TypeDescriptor.GetAttributes(ctrl.GetType)(GetType(System.Drawing.ToolboxBitmapAttribute)), System.Drawing.ToolboxBitmapAttribute)
 
@@ -900,8 +892,8 @@ Public Class WidgetLoader
                     ' Every widget with a Font attribute gets the system font first. A saved
                     ' font line is applied afterwards through "FONTS" when the attribute lines
                     ' are read.
-                    If sysfont IsNot Nothing AndAlso DirectCast(obj, IBPlusBase).HasAttribute("Font") Then
-                        DirectCast(obj, IBPlusBase).Attribute("Font") = sysfont
+                    If sysfont IsNot Nothing AndAlso obj.HasAttribute("Font") Then
+                        obj.Attribute("Font") = sysfont
                     End If
 
                     Dim designer As IDesigner = host.GetDesigner(DirectCast(obj, Component))
@@ -1328,8 +1320,7 @@ Public Class WidgetLoader
         End Try
 
         ' The height is applied in pixels.
-        Dim f As New Font(ff, fontHeight, fs, GraphicsUnit.Pixel, bt)
-        Return f
+        Return New Font(ff, fontHeight, fs, GraphicsUnit.Pixel, bt)
     End Function
 
     Private Function WriteFontDefinition(ByVal font As Drawing.Font) As String
