@@ -242,17 +242,17 @@ Public Class WidgetLoader
 
             If value.GetType Is GetType(CustomMenuStrip) Then
                 For Each widget As WidgetControl.IWidget In CType(value, CustomMenuStrip).Items
-                    Dim px As String = String.Empty
+                    Dim widgetName As String = String.Empty
                     ' The type name comes from a Shared WidgetName property, invoked with no
                     ' target. A type without it is written with an empty type name.
-                    Dim getPx As MethodInfo = widget.GetType.GetMethod("get_WidgetName")
-                    If getPx IsNot Nothing Then
-                        px = CStr(getPx.Invoke(Nothing, Nothing))
+                    Dim getWidgetName As MethodInfo = widget.GetType.GetMethod("get_WidgetName")
+                    If getWidgetName IsNot Nothing Then
+                        widgetName = CStr(getWidgetName.Invoke(Nothing, Nothing))
                     End If
                     Dim szName As String = DirectCast(WidgetControl.WidgetSharedLibrary.Attribute(widget, "NAME"), String)
                     ' Menu strip items have no position of their own. They are written with
                     ' the strip's widget as parent, zero position and size, and visible.
-                    document.AppendLine(GenerateWidgetLine(px, szName, widgetIDs.IndexOf(TryCast(CType(value, CustomMenuStrip).Parent, WidgetControl.IWidget)), 0, 0, 0, 0, True))
+                    document.AppendLine(GenerateWidgetLine(widgetName, szName, widgetIDs.IndexOf(TryCast(CType(value, CustomMenuStrip).Parent, WidgetControl.IWidget)), 0, 0, 0, 0, True))
                     Dim PropertyNames As New List(Of String)
                     For Each t As String In widget.PropertyNames
                         PropertyNames.Add(t.ToLower)
@@ -281,10 +281,10 @@ Public Class WidgetLoader
 
                 If widget IsNot Nothing Then
 
-                    Dim PX As String = String.Empty
-                    Dim getPx As MethodInfo = widget.GetType.GetMethod("get_WidgetName")
-                    If getPx IsNot Nothing Then
-                        PX = CStr(getPx.Invoke(Nothing, Nothing))
+                    Dim widgetName As String = String.Empty
+                    Dim getWidgetName As MethodInfo = widget.GetType.GetMethod("get_WidgetName")
+                    If getWidgetName IsNot Nothing Then
+                        widgetName = CStr(getWidgetName.Invoke(Nothing, Nothing))
                     End If
 
 
@@ -350,7 +350,7 @@ Public Class WidgetLoader
                         End If
                     End If
 
-                    document.AppendLine(GenerateWidgetLine(PX, DirectCast(WidgetSharedLibrary.Attribute(widget, "NAME"), String), parentIndex, pt.X, pt.Y, DirectCast(WidgetSharedLibrary.Attribute(widget, "Width"), Integer), DirectCast(WidgetSharedLibrary.Attribute(widget, "Height"), Integer), visible))
+                    document.AppendLine(GenerateWidgetLine(widgetName, DirectCast(WidgetSharedLibrary.Attribute(widget, "NAME"), String), parentIndex, pt.X, pt.Y, DirectCast(WidgetSharedLibrary.Attribute(widget, "Width"), Integer), DirectCast(WidgetSharedLibrary.Attribute(widget, "Height"), Integer), visible))
 
                     Dim listAttr As New List(Of String)
                     For Each t As String In widget.PropertyNames
@@ -379,29 +379,29 @@ Public Class WidgetLoader
 
             Dim builder As New StringBuilder
 
-            If Not defaultValueTypes.ContainsKey(value.GetType().FullName) Then
+            If Not defaultInstances.ContainsKey(value.GetType().FullName) Then
                 ' One default instance is cached per full type name. The type needs a public
                 ' parameterless constructor, and the instance is set up with Initialize before
                 ' its values are compared.
-                defaultValueTypes.Add(value.GetType().FullName, value.GetType().Assembly.CreateInstance(value.GetType().FullName))
-                DirectCast(defaultValueTypes.Item(value.GetType().FullName), WidgetControl.IWidget).Initialize()
+                defaultInstances.Add(value.GetType().FullName, value.GetType().Assembly.CreateInstance(value.GetType().FullName))
+                DirectCast(defaultInstances.Item(value.GetType().FullName), WidgetControl.IWidget).Initialize()
             Else
                 Dim ctrl As Control = TryCast(value, Control)
                 If ctrl IsNot Nothing Then
                     ' Later calls copy the control's size onto the cached default before
                     ' comparing. The first call for a type compares without this copy.
-                    defaultValueTypes.Item(value.GetType().FullName).Size = ctrl.Size
+                    defaultInstances.Item(value.GetType().FullName).Size = ctrl.Size
                 End If
             End If
 
             If prop.CanWrite AndAlso prop.GetIndexParameters().Length = 0 Then
-                Dim v1 As Object = prop.GetValue(value, Nothing)
+                Dim current As Object = prop.GetValue(value, Nothing)
                 ' Only values that differ from a freshly initialised instance of the same type
                 ' are written. A Nothing on either side also writes nothing, so on load the
                 ' property keeps its default.
-                Dim v2 As Object = prop.GetValue(defaultValueTypes.Item(value.GetType().FullName), Nothing)
-                If v1 IsNot Nothing AndAlso v2 IsNot Nothing AndAlso Not v1.Equals(v2) Then
-                    Dim type As Type = v1.GetType()
+                Dim defaultValue As Object = prop.GetValue(defaultInstances.Item(value.GetType().FullName), Nothing)
+                If current IsNot Nothing AndAlso defaultValue IsNot Nothing AndAlso Not current.Equals(defaultValue) Then
+                    Dim type As Type = current.GetType()
                     If type Is GetType(NumberOrString) OrElse type Is GetType(NumberOrString()) Then
                         ' NumberOrString names get an "S" prefix, and the length counts it.
                         ' For example, "Value" is written as "6:SVALUE ".
@@ -416,23 +416,23 @@ Public Class WidgetLoader
                         builder.Append(prop.Name.Length.ToString() + ":" + prop.Name.ToUpperInvariant() + " ")
                     End If
                     If type.BaseType Is GetType(System.Enum) Then
-                        builder.AppendLine(Convert.ToInt32(v1).ToString())
+                        builder.AppendLine(Convert.ToInt32(current).ToString())
                     ElseIf type Is GetType(Boolean) Then
-                        If CBool(v1) Then
+                        If CBool(current) Then
                             builder.AppendLine("1")
                         Else
                             builder.AppendLine("0")
                         End If
                     ElseIf type Is GetType(String) OrElse type Is GetType(NumberOrString) Then
-                        builder.AppendLine(v1.ToString().Length.ToString() + ":" + v1.ToString())
+                        builder.AppendLine(current.ToString().Length.ToString() + ":" + current.ToString())
                     ElseIf type Is GetType(Double) OrElse type Is GetType(Integer) OrElse type Is GetType(Long) OrElse type Is GetType(Single) OrElse type Is GetType(Number) OrElse type Is GetType(Int16) Then
-                        builder.AppendLine(v1.ToString())
+                        builder.AppendLine(current.ToString())
 
                     ElseIf type Is GetType(Complex_Number) Then
                         ' Written as "r i", the two numbers the reader splits on the space.
-                        builder.AppendLine(v1.ToString())
+                        builder.AppendLine(current.ToString())
                     ElseIf type Is GetType(Integer()) Then
-                        Dim iarray As Integer() = DirectCast(v1, Integer())
+                        Dim iarray As Integer() = DirectCast(current, Integer())
                         If iarray.Length = 0 Then
                             ' An empty array clears the builder, so not even the property name
                             ' is written and the load leaves the default in place.
@@ -448,7 +448,7 @@ Public Class WidgetLoader
                         End If
 
                     ElseIf type Is GetType(String()) Then
-                        Dim sarray As String() = DirectCast(v1, String())
+                        Dim sarray As String() = DirectCast(current, String())
                         If sarray.Length = 0 Then
                             builder.Length = 0
                         Else
@@ -463,7 +463,7 @@ Public Class WidgetLoader
                         End If
 
                     ElseIf type Is GetType(Double()) Then
-                        Dim darray As Double() = DirectCast(v1, Double())
+                        Dim darray As Double() = DirectCast(current, Double())
                         If darray.Length = 0 Then
                             builder.Length = 0
                         Else
@@ -478,7 +478,7 @@ Public Class WidgetLoader
                         End If
 
                     ElseIf type Is GetType(Single()) Then
-                        Dim farray As Single() = DirectCast(v1, Single())
+                        Dim farray As Single() = DirectCast(current, Single())
                         If farray.Length = 0 Then
                             builder.Length = 0
                         Else
@@ -489,7 +489,7 @@ Public Class WidgetLoader
                             builder.AppendLine()
                         End If
                     ElseIf type Is GetType(NumberOrString()) Then
-                        Dim farray As NumberOrString() = DirectCast(v1, NumberOrString())
+                        Dim farray As NumberOrString() = DirectCast(current, NumberOrString())
                         If farray.Length = 0 Then
                             builder.Length = 0
                         Else
@@ -500,7 +500,7 @@ Public Class WidgetLoader
                             builder.AppendLine()
                         End If
                     ElseIf type Is GetType(Drawing.Font) Then
-                        Dim fontval As Drawing.Font = TryCast(v1, Drawing.Font)
+                        Dim fontval As Drawing.Font = TryCast(current, Drawing.Font)
                         If Not fontval Is Nothing Then
                             Dim sDef As String = WriteFontDefinition(fontval)
                             ' Font values get an extra leading space, which the reader's Trim
@@ -511,7 +511,7 @@ Public Class WidgetLoader
 
                     ElseIf type Is GetType(StringOrStringArray) Then
 
-                        Dim soa As StringOrStringArray = DirectCast(v1, StringOrStringArray)
+                        Dim soa As StringOrStringArray = DirectCast(current, StringOrStringArray)
                         If soa.t Is GetType(String) Then
                             builder.AppendLine(soa.s.Length.ToString + ":" + soa.s.ToString)
                         ElseIf soa.t Is GetType(String()) Then
@@ -529,7 +529,7 @@ Public Class WidgetLoader
 
                     ElseIf type Is GetType(IntegerOrIntegerArray) Then
 
-                        Dim soa As IntegerOrIntegerArray = DirectCast(v1, IntegerOrIntegerArray)
+                        Dim soa As IntegerOrIntegerArray = DirectCast(current, IntegerOrIntegerArray)
                         If soa.t Is GetType(Integer) Then
                             builder.AppendLine(soa.n.ToString.Length.ToString + ":" + soa.n.ToString)
                         ElseIf soa.t Is GetType(Integer()) Then
@@ -547,7 +547,7 @@ Public Class WidgetLoader
 
                         End If
                     ElseIf type Is GetType(Color) Then
-                        Dim c As Color = DirectCast(v1, Color)
+                        Dim c As Color = DirectCast(current, Color)
                         ' Colours are saved as a pen number from ScreenBuilderGetPen and
                         ' turned back with ScreenBuilderGetColor on load.
                         Dim n As Integer = WidgetSharedLibrary.ScreenBuilderGetPen(c)
@@ -720,7 +720,7 @@ Public Class WidgetLoader
 
             If Int32.TryParse(definition.Substring(index, comma - index), length) Then
                 index = comma + 1
-                Dim name As String = definition.Substring(index, length)
+                Dim typeName As String = definition.Substring(index, length)
                 Dim instanceName As String = String.Empty
                 index += length
                 comma = definition.IndexOf(":"c, index)
@@ -732,15 +732,15 @@ Public Class WidgetLoader
                     ' use a case-insensitive comparer. An unknown type returns Nothing, and
                     ' ReadFile then skips that widget's attribute lines up to the next WIDGET
                     ' line.
-                    If m_types.ContainsKey(name) Then
-                        If name.Equals("PULLDOWN MENU") Then
+                    If m_types.ContainsKey(typeName) Then
+                        If typeName.Equals("PULLDOWN MENU") Then
                             ' A pulldown menu is made directly rather than through
                             ' host.CreateComponent. Since it is not a Control, it is named in
                             ' the Select below.
                             obj = New WPullDownMenu.WPullDownMenu()
                             comp = DirectCast(obj, IComponent)
                         Else
-                            comp = host.CreateComponent(m_types(name))
+                            comp = host.CreateComponent(m_types(typeName))
                             obj = DirectCast(comp, WidgetControl.IWidget)
                             ctrl = TryCast(comp, Control)
                         End If
@@ -753,7 +753,7 @@ Public Class WidgetLoader
                     instanceName = definition.Substring(index, length)
 
                     If ctrl Is Nothing Then
-                        Select Case name
+                        Select Case typeName
                             Case "PULLDOWN MENU"
                                 Dim wpd As WPullDownMenu.WPullDownMenu = DirectCast(obj, WPullDownMenu.WPullDownMenu)
                                 wpd.Name = instanceName
@@ -844,7 +844,7 @@ Public Class WidgetLoader
                             ctrl.Dock = DockStyle.Fill
                         End If
                     Else
-                        If name = "PULLDOWN MENU" Then
+                        If typeName = "PULLDOWN MENU" Then
                             Dim csm As CustomMenuStrip = Nothing
                             Dim pdb As WPullDownMenu.WPullDownMenu = TryCast(obj, WPullDownMenu.WPullDownMenu)
 
@@ -908,7 +908,7 @@ Public Class WidgetLoader
                         End If
                     End If
 
-                    If name = "PULLDOWN MENU" Then
+                    If typeName = "PULLDOWN MENU" Then
                         Dim ti As ToolStripMenuItem = TryCast(obj, ToolStripMenuItem)
                         ' The item's Owner is the menu strip it was just added to. Its height
                         ' is kept in m_pdmAdjust and subtracted from the Y of every later child
@@ -953,29 +953,29 @@ Public Class WidgetLoader
         Dim comma As Integer, colon As Integer
         Dim index As Integer = 0
         Dim value As String, attr As String
-        Dim PropertyName As String
+        Dim valueText As String
 
         comma = definition.IndexOf(":"c)
         colon = 0
         value = Nothing
         attr = Nothing
-        PropertyName = Nothing
+        valueText = Nothing
 
         ' A line has the form "len:NAME value". For example, "4:FONT 12:8 BY 12,BOLD" gives
-        ' attr "FONT" and PropertyName "12:8 BY 12,BOLD".
+        ' attr "FONT" and valueText "12:8 BY 12,BOLD".
         If Int32.TryParse(definition.Substring(index, comma - index), colon) Then
             index = comma + 1
             attr = definition.Substring(index, colon).Replace(" ", "")
             index += colon
-            PropertyName = definition.Substring(index).Trim()
+            valueText = definition.Substring(index).Trim()
             ' value is set only when the rest has no colon. That is the case for enums,
             ' booleans and plain numbers, which are written bare.
-            If Not PropertyName.Contains(":") Then
-                value = PropertyName
+            If Not valueText.Contains(":") Then
+                value = valueText
             End If
         End If
 
-        If Not String.IsNullOrEmpty(attr) AndAlso Not String.IsNullOrEmpty(PropertyName) Then
+        If Not String.IsNullOrEmpty(attr) AndAlso Not String.IsNullOrEmpty(valueText) Then
 
             Dim pinfo As Object = WidgetSharedLibrary.Attribute(widget, attr)
             ' The conversion follows the type of the property's current value, or its declared
@@ -992,7 +992,7 @@ Public Class WidgetLoader
                 ElseIf propType Is GetType(Boolean) Then
                     Dim bval As Boolean = False
                     ' Only "1" gives True. Any other text gives False.
-                    If PropertyName = "1" Then
+                    If valueText = "1" Then
                         bval = True
                     End If
                     WidgetSharedLibrary.Attribute(widget, attr) = bval
@@ -1011,7 +1011,7 @@ Public Class WidgetLoader
                     WidgetSharedLibrary.Attribute(widget, attr) = Int16.Parse(value)
 
                 ElseIf propType Is GetType(Complex_Number) Then
-                    Dim s() As String = (PropertyName.Substring(0)).Split(New Char() {" "c}, System.StringSplitOptions.RemoveEmptyEntries)
+                    Dim s() As String = (valueText.Substring(0)).Split(New Char() {" "c}, System.StringSplitOptions.RemoveEmptyEntries)
                     Dim oneComplex As Complex_Number
                     oneComplex.r = Double.Parse(s(0))
                     oneComplex.i = Double.Parse(s(1))
@@ -1021,35 +1021,35 @@ Public Class WidgetLoader
                     ' The text after the first colon is kept, so colons inside the string
                     ' survive. The length prefix is not checked. Trim has already removed
                     ' leading and trailing spaces from the value.
-                    WidgetSharedLibrary.Attribute(widget, attr) = PropertyName.Substring(PropertyName.IndexOf(":") + 1)
+                    WidgetSharedLibrary.Attribute(widget, attr) = valueText.Substring(valueText.IndexOf(":") + 1)
 
                 ElseIf propType Is GetType(Integer()) Then
-                    Dim integerArray As Integer() = ParseIntegerArray(PropertyName)
+                    Dim integerArray As Integer() = ParseIntegerArray(valueText)
                     WidgetSharedLibrary.Attribute(widget, attr) = integerArray
 
                 ElseIf propType Is GetType(String()) Then
-                    Dim stringArray As String() = ParseStringArray(PropertyName)
+                    Dim stringArray As String() = ParseStringArray(valueText)
                     ' An empty result leaves the existing array in place.
                     If stringArray.Length > 0 Then
                         WidgetSharedLibrary.Attribute(widget, attr) = stringArray
                     End If
 
                 ElseIf propType Is GetType(Double()) Then
-                    Dim doubleArray As Double() = ParseDoubleArray(PropertyName)
+                    Dim doubleArray As Double() = ParseDoubleArray(valueText)
                     WidgetSharedLibrary.Attribute(widget, attr) = doubleArray
                 ElseIf propType Is GetType(Single()) Then
-                    Dim singleArray As Single() = ParseSingleArray(PropertyName)
+                    Dim singleArray As Single() = ParseSingleArray(valueText)
                     WidgetSharedLibrary.Attribute(widget, attr) = singleArray
                 ElseIf propType Is GetType(Font) Then
                     ' Fonts are passed on as their "W BY H[,FLAGS]" text through the FONTS
                     ' attribute, not as a Font object.
-                    WidgetSharedLibrary.Attribute(widget, "FONTS") = PropertyName.Substring(PropertyName.IndexOf(":") + 1)
+                    WidgetSharedLibrary.Attribute(widget, "FONTS") = valueText.Substring(valueText.IndexOf(":") + 1)
                 ElseIf propType Is GetType(Color) Then
-                    Dim pencolor As Color = WidgetSharedLibrary.ScreenBuilderGetColor(CInt(PropertyName.Substring(PropertyName.IndexOf(":") + 1)))
+                    Dim pencolor As Color = WidgetSharedLibrary.ScreenBuilderGetColor(CInt(valueText.Substring(valueText.IndexOf(":") + 1)))
                     WidgetSharedLibrary.Attribute(widget, attr) = pencolor
 
                 ElseIf propType Is GetType(NumberOrString()) Then
-                    Dim sArray() As String = ParseStringArray(PropertyName)
+                    Dim sArray() As String = ParseStringArray(valueText)
                     Dim l As New List(Of NumberOrString)
                     For Each s As String In sArray
                         l.Add(New NumberOrString(s))
@@ -1057,14 +1057,14 @@ Public Class WidgetLoader
                     WidgetSharedLibrary.Attribute(widget, attr) = l.ToArray()
 
                 ElseIf propType Is GetType(StringOrStringArray) Then
-                    WidgetSharedLibrary.Attribute(widget, attr) = New StringOrStringArray(PropertyName.Substring(PropertyName.IndexOf(":") + 1))
+                    WidgetSharedLibrary.Attribute(widget, attr) = New StringOrStringArray(valueText.Substring(valueText.IndexOf(":") + 1))
 
                 ElseIf propType Is GetType(NumberOrString) Then
-                    WidgetSharedLibrary.Attribute(widget, attr) = New NumberOrString(PropertyName.Substring(PropertyName.IndexOf(":") + 1))
+                    WidgetSharedLibrary.Attribute(widget, attr) = New NumberOrString(valueText.Substring(valueText.IndexOf(":") + 1))
                 ElseIf propType Is GetType(IntegerOrIntegerArray) Then
 
                 ElseIf propType Is GetType(Number) Then
-                    WidgetSharedLibrary.Attribute(widget, attr) = New Number(PropertyName.Substring(PropertyName.IndexOf(":") + 1))
+                    WidgetSharedLibrary.Attribute(widget, attr) = New Number(valueText.Substring(valueText.IndexOf(":") + 1))
 
                 End If
 
@@ -1122,25 +1122,25 @@ Public Class WidgetLoader
 
     Public Function ControlPointToClient(ByVal ctrl As Control) As Point
         Dim form As Form = surface.DesignForm
-        Dim widePoint As Point
+        Dim formOrigin As Point
         Dim p1 As New Point(0, 0)
 
-        widePoint = form.PointToScreen(p1)
+        formOrigin = form.PointToScreen(p1)
         Dim controlPoint As Point = ctrl.PointToScreen(New Point(0, 0))
         ' The result is the control's client origin relative to the design form's client
         ' origin. For example, a form client at screen point (100, 50) and a control at (130,
         ' 90) give (30, 40).
-        p1 = New Point(controlPoint.X - widePoint.X, controlPoint.Y - widePoint.Y)
+        p1 = New Point(controlPoint.X - formOrigin.X, controlPoint.Y - formOrigin.Y)
         Return p1
     End Function
 
     Public Function ClientPointToControl(ByVal clientPoint As Point, ByVal ctrl As Control) As Point
         If surface.DesignForm IsNot Nothing Then
             Dim form As Form = surface.DesignForm
-            Dim widePoint As Point
+            Dim formOrigin As Point
             Dim p1 As New Point(0, 0)
-            widePoint = form.PointToScreen(p1)
-            Dim controlPoint As New Point(clientPoint.X + widePoint.X, clientPoint.Y + widePoint.Y)
+            formOrigin = form.PointToScreen(p1)
+            Dim controlPoint As New Point(clientPoint.X + formOrigin.X, clientPoint.Y + formOrigin.Y)
             ' This is the reverse of ControlPointToClient, into ctrl's client coordinates.
             ' Without a design form the point comes back unchanged.
             Return ctrl.PointToClient(controlPoint)
@@ -1302,11 +1302,11 @@ Public Class WidgetLoader
         If bItalic Then
             fs = fs Or FontStyle.Italic
         End If
-        Dim bt As Byte = 0
+        Dim charSet As Byte = 0
         If bKatakana Then
             ' Character set 128 stands for KATAKANA and matches the GdiCharSet test in
             ' WriteFontDefinition.
-            bt = 128
+            charSet = 128
         End If
 
         Dim ff As FontFamily
@@ -1320,7 +1320,7 @@ Public Class WidgetLoader
         End Try
 
         ' The height is applied in pixels.
-        Return New Font(ff, fontHeight, fs, GraphicsUnit.Pixel, bt)
+        Return New Font(ff, fontHeight, fs, GraphicsUnit.Pixel, charSet)
     End Function
 
     Private Function WriteFontDefinition(ByVal font As Drawing.Font) As String
@@ -1363,7 +1363,7 @@ Public Class WidgetLoader
     Private widgetIDs As New List(Of WidgetControl.IWidget)
     Private surface As HostSurface
     Private fileName As String
-    Private defaultValueTypes As New Dictionary(Of String, Object)
+    Private defaultInstances As New Dictionary(Of String, Object)
     ''' <summary>
     ''' Entries are lower-case because names are compared after ToLower.
     ''' </summary>
