@@ -444,11 +444,11 @@ Public Class MainForm
                             ' Sub-items are destroyed from last to first. Removing an item then
                             ' never shifts the index of one still to be visited.
                             For indx = menu.DropDownItems.Count - 1 To 0 Step -1
-                                m_designerForm.Surface.DesignerHost.DestroyComponent(CType(menu.DropDownItems.Item(indx), IComponent))
+                                m_designerForm.Surface.DesignerHost.DestroyComponent(menu.DropDownItems.Item(indx))
                             Next
                             menu.DropDownItems.Clear()
                             ' The menu's Owner is destroyed, not the selected menu object itself.
-                            m_designerForm.Surface.DesignerHost.DestroyComponent(CType(menu.Owner, IComponent))
+                            m_designerForm.Surface.DesignerHost.DestroyComponent(menu.Owner)
                             ' Exit Sub inside the Try still runs the Finally, so
                             ' UserIntendedDeletion is cleared on this path too.
                             Exit Sub
