@@ -399,7 +399,7 @@ Public Class MainForm
         ' Does nothing while no design surface exists.
         If Not m_designerForm Is Nothing AndAlso Not m_designerForm.Surface Is Nothing Then
 
-            Dim ComName As System.ComponentModel.Design.IMenuCommandService = m_designerForm.Surface.GetService(GetType(IMenuCommandService))
+            Dim menuCommands As System.ComponentModel.Design.IMenuCommandService = m_designerForm.Surface.GetService(GetType(IMenuCommandService))
 
             ' The flag is set for every command, not only Delete. The Finally clears it on every
             ' path, including when a command throws.
@@ -411,24 +411,24 @@ Public Class MainForm
                 Select Case text
 
                     Case "Cut"
-                        ComName.GlobalInvoke(StandardCommands.Cut)
+                        menuCommands.GlobalInvoke(StandardCommands.Cut)
                         Exit Select
 
                     Case "Copy"
-                        ComName.GlobalInvoke(StandardCommands.Copy)
+                        menuCommands.GlobalInvoke(StandardCommands.Copy)
                         Exit Select
 
                     Case "Paste"
-                        ComName.GlobalInvoke(StandardCommands.Paste)
+                        menuCommands.GlobalInvoke(StandardCommands.Paste)
 
                         Exit Select
 
                     Case "Undo"
-                        ComName.GlobalInvoke(StandardCommands.Undo)
+                        menuCommands.GlobalInvoke(StandardCommands.Undo)
                         Exit Select
 
                     Case "Redo"
-                        ComName.GlobalInvoke(StandardCommands.Redo)
+                        menuCommands.GlobalInvoke(StandardCommands.Redo)
                         Exit Select
 
                     Case "Delete"
@@ -454,128 +454,128 @@ Public Class MainForm
                             Exit Sub
                         End If
 
-                        ComName.GlobalInvoke(StandardCommands.Delete)
+                        menuCommands.GlobalInvoke(StandardCommands.Delete)
                         Exit Select
 
                     ' Both spellings are accepted; the Select All menu handler passes "SelectAll".
                     Case "Select All", "SelectAll"
 
-                        ComName.GlobalInvoke(StandardCommands.SelectAll)
+                        menuCommands.GlobalInvoke(StandardCommands.SelectAll)
                         Exit Select
 
                     Case "Lefts"
 
-                        ComName.GlobalInvoke(StandardCommands.AlignLeft)
+                        menuCommands.GlobalInvoke(StandardCommands.AlignLeft)
                         Exit Select
 
                     Case "Centers"
 
-                        ComName.GlobalInvoke(StandardCommands.AlignHorizontalCenters)
+                        menuCommands.GlobalInvoke(StandardCommands.AlignHorizontalCenters)
                         Exit Select
 
                     Case "Rights"
 
-                        ComName.GlobalInvoke(StandardCommands.AlignRight)
+                        menuCommands.GlobalInvoke(StandardCommands.AlignRight)
                         Exit Select
 
                     Case "Tops"
 
-                        ComName.GlobalInvoke(StandardCommands.AlignTop)
+                        menuCommands.GlobalInvoke(StandardCommands.AlignTop)
                         Exit Select
 
                     Case "Middles"
 
-                        ComName.GlobalInvoke(StandardCommands.AlignVerticalCenters)
+                        menuCommands.GlobalInvoke(StandardCommands.AlignVerticalCenters)
                         Exit Select
 
                     Case "Bottoms"
 
-                        ComName.GlobalInvoke(StandardCommands.AlignBottom)
+                        menuCommands.GlobalInvoke(StandardCommands.AlignBottom)
                         Exit Select
 
                     Case "HorzEqual"
 
-                        ComName.GlobalInvoke(StandardCommands.HorizSpaceMakeEqual)
+                        menuCommands.GlobalInvoke(StandardCommands.HorizSpaceMakeEqual)
                         Exit Select
 
                     Case "HorzIncrease"
 
-                        ComName.GlobalInvoke(StandardCommands.HorizSpaceIncrease)
+                        menuCommands.GlobalInvoke(StandardCommands.HorizSpaceIncrease)
                         Exit Select
 
                     Case "HorzDecrease"
 
-                        ComName.GlobalInvoke(StandardCommands.HorizSpaceDecrease)
+                        menuCommands.GlobalInvoke(StandardCommands.HorizSpaceDecrease)
                         Exit Select
 
                     Case "VertEqual"
 
-                        ComName.GlobalInvoke(StandardCommands.VertSpaceMakeEqual)
+                        menuCommands.GlobalInvoke(StandardCommands.VertSpaceMakeEqual)
                         Exit Select
 
                     Case "VertIncrease"
 
-                        ComName.GlobalInvoke(StandardCommands.VertSpaceIncrease)
+                        menuCommands.GlobalInvoke(StandardCommands.VertSpaceIncrease)
                         Exit Select
 
                     Case "VertDecrease"
 
-                        ComName.GlobalInvoke(StandardCommands.VertSpaceDecrease)
+                        menuCommands.GlobalInvoke(StandardCommands.VertSpaceDecrease)
                         Exit Select
 
                     Case "BringToFront"
 
-                        ComName.GlobalInvoke(StandardCommands.BringToFront)
+                        menuCommands.GlobalInvoke(StandardCommands.BringToFront)
                         Exit Select
 
                     Case "SendToBack"
 
-                        ComName.GlobalInvoke(StandardCommands.SendToBack)
+                        menuCommands.GlobalInvoke(StandardCommands.SendToBack)
                         Exit Select
 
                     Case "BringForward"
 
-                        ComName.GlobalInvoke(StandardCommands.BringForward)
+                        menuCommands.GlobalInvoke(StandardCommands.BringForward)
                         Exit Select
 
                     Case "SendBackward"
 
-                        ComName.GlobalInvoke(StandardCommands.SendBackward)
+                        menuCommands.GlobalInvoke(StandardCommands.SendBackward)
                         Exit Select
 
                     Case "SizeWidth"
 
-                        ComName.GlobalInvoke(StandardCommands.SizeToControlWidth)
+                        menuCommands.GlobalInvoke(StandardCommands.SizeToControlWidth)
                         Exit Select
 
                     Case "SizeHeight"
 
-                        ComName.GlobalInvoke(StandardCommands.SizeToControlHeight)
+                        menuCommands.GlobalInvoke(StandardCommands.SizeToControlHeight)
                         Exit Select
 
                     Case "SameSize"
 
-                        ComName.GlobalInvoke(StandardCommands.SizeToControl)
+                        menuCommands.GlobalInvoke(StandardCommands.SizeToControl)
                         Exit Select
 
                     Case "SizeGrid"
 
-                        ComName.GlobalInvoke(StandardCommands.SizeToGrid)
+                        menuCommands.GlobalInvoke(StandardCommands.SizeToGrid)
                         Exit Select
 
                     Case "ShowGrid"
 
-                        ComName.GlobalInvoke(StandardCommands.ShowGrid)
+                        menuCommands.GlobalInvoke(StandardCommands.ShowGrid)
                         Exit Select
 
                     Case "CenterHorz"
 
-                        ComName.GlobalInvoke(StandardCommands.CenterHorizontally)
+                        menuCommands.GlobalInvoke(StandardCommands.CenterHorizontally)
                         Exit Select
 
                     Case "CenterVert"
 
-                        ComName.GlobalInvoke(StandardCommands.CenterVertically)
+                        menuCommands.GlobalInvoke(StandardCommands.CenterVertically)
                         Exit Select
                 End Select
 
@@ -611,10 +611,10 @@ Public Class MainForm
         ElseIf Not PropertyGrid1.SelectedObject Is Nothing Then
             ' TryCast gives Nothing for an object that is not an IWidget, which clears the combo
             ' selection.
-            Dim prop = TryCast(PropertyGrid1.SelectedObject, WidgetControl.IWidget)
-            SetSelectedObjectInWidgetCombo(prop)
+            Dim widget = TryCast(PropertyGrid1.SelectedObject, WidgetControl.IWidget)
+            SetSelectedObjectInWidgetCombo(widget)
             ' Level 0 widgets get no cut, copy or paste. Other widgets get all three.
-            If WidgetControl.WidgetSharedLibrary.IsLevel0Widget(prop) Then
+            If WidgetControl.WidgetSharedLibrary.IsLevel0Widget(widget) Then
                 DisableCutCopyPaste(true)
             Else
                 EnableCutCopyPaste
@@ -627,14 +627,14 @@ Public Class MainForm
 
     End Sub
 
-    Private Sub SetSelectedObjectInWidgetCombo( widgt As WidgetControl.IWidget)
-        If widgt IsNot Nothing Then
+    Private Sub SetSelectedObjectInWidgetCombo( widget As WidgetControl.IWidget)
+        If widget IsNot Nothing Then
             ' Every item is a WidgetComboItem, because PopulateWidgetDropdown is the only place
             ' items are added.
             For Each item As WidgetComboItem In m_currentWidgetCombo.Items
                 ' This matches by reference. If the widget is not in the list, the combo keeps its
                 ' previous selection.
-                If item.widget Is widgt Then
+                If item.widget Is widget Then
                     ' Found the provided widget so select it in the combo box
                     m_currentWidgetCombo.SelectedItem = item
                     Return
