@@ -153,10 +153,10 @@ Public Class HostSurface
             If m_SelectionService.GetSelectedComponents().Count > 1 Then
                 PropGrid.SelectedObject = Nothing
             Else
-                Dim ctrl As Component
+                Dim gridObject As Component
                 Dim comp = TryCast(m_SelectionService.PrimarySelection, _
                   Control)
-                ctrl = comp
+                gridObject = comp
                 ' A control that Redo has already disposed may still be the primary selection.
                 If Not comp Is Nothing AndAlso Not comp.IsDisposed Then
                     ' Reading Handle creates the window handle if it does not exist yet.
@@ -172,14 +172,14 @@ Public Class HostSurface
                     ' the wrapper itself. An empty wrapper leaves the grid unchanged.
                     If comp.GetType Is GetType(WidgetControl.ContainedForm) Then 'database or tab
 
-                        Dim m_isp = m_internalSelectionChange
+                        Dim wasInternal = m_internalSelectionChange
                         m_internalSelectionChange = True
                         Try
                             If comp.Controls.Count > 0 Then
                                 PropGrid.SelectedObject = comp.Controls(0)
                             End If
                         Finally
-                            m_internalSelectionChange = m_isp
+                            m_internalSelectionChange = wasInternal
                         End Try
 
                     ElseIf comp Is m_DesignForm Then
@@ -190,12 +190,12 @@ Public Class HostSurface
                         ' skipped during a toolbox drag, for menu strips and for internal changes.
                         If Not m_internalSelectionChange AndAlso m_toolboxDragDropType = "None" AndAlso (Not TypeOf comp Is MenuStrip) AndAlso
                                  comp.Parent IsNot Nothing AndAlso comp.Parent.GetType Is GetType(WidgetControl.ContainedForm) Then
-                            Dim m_isp = m_internalSelectionChange
+                            Dim wasInternal = m_internalSelectionChange
                             m_internalSelectionChange = True
                             Try
                                 m_SelectionService.SetSelectedComponents(New Object() {comp.Parent})
                             Finally
-                                m_internalSelectionChange = m_isp
+                                m_internalSelectionChange = wasInternal
                             End Try
                         End If
 
@@ -225,25 +225,25 @@ Public Class HostSurface
                                 Exit Sub
                             End If
 
-                            Dim m_isp As Boolean
+                            Dim wasInternal As Boolean
                             Try
-                                m_isp = m_internalSelectionChange
+                                wasInternal = m_internalSelectionChange
                                 m_internalSelectionChange = True
                                 m_SelectionService.SetSelectedComponents(New Object() {it})
-                                ctrl = it
+                                gridObject = it
                             Finally
-                                m_internalSelectionChange = m_isp
+                                m_internalSelectionChange = wasInternal
                             End Try
 
                         End If
-                        ' ctrl is the chosen menu item if one was picked above, otherwise the
+                        ' gridObject is the chosen menu item if one was picked above, otherwise the
                         ' clicked control.
-                        Dim ms = m_internalSelectionChange
+                        Dim gridWasInternal = m_internalSelectionChange
                         m_internalSelectionChange = True
                         Try
-                            PropGrid.SelectedObject = ctrl
+                            PropGrid.SelectedObject = gridObject
                         Finally
-                            m_internalSelectionChange = ms
+                            m_internalSelectionChange = gridWasInternal
                         End Try
                     End If
 
@@ -251,10 +251,10 @@ Public Class HostSurface
                 Else
                     ' A non-Control primary selection reaches the grid only when it is a
                     ' ToolStripMenuItem. Other components leave the grid unchanged.
-                    Dim mbutt = TryCast(m_SelectionService.PrimarySelection, 
+                    Dim menuItem = TryCast(m_SelectionService.PrimarySelection, 
                                         ToolStripMenuItem)
-                    If Not mbutt Is Nothing Then
-                        PropGrid.SelectedObject = mbutt
+                    If Not menuItem Is Nothing Then
+                        PropGrid.SelectedObject = menuItem
                     End If
                 End If
             End If
@@ -286,8 +286,8 @@ Public Class HostSurface
         cont = TryCast(e.Component, ToolStripMenuItem)
 
         If Not cont Is Nothing Then
-            Dim m_name = cont.Name
-            If Not String.IsNullOrEmpty(m_name) Then
+            Dim itemName = cont.Name
+            If Not String.IsNullOrEmpty(itemName) Then
                 ' Only named items are tagged. An item with no owner, or owned by a plain
                 ' MenuStrip (exact type, not a subclass), becomes a pull-down menu. Every other
                 ' item becomes a menu button.
@@ -414,28 +414,28 @@ Public Class HostSurface
                 ' window so it can be moved as a child window.
                 If cont.Parent Is m_DesignForm Then
                     'Move the component to child form to make them moveable
-                    Dim designForm = TryCast(DesignerHost.CreateComponent(GetType(ContainedForm)), ContainedForm)
+                    Dim window = TryCast(DesignerHost.CreateComponent(GetType(ContainedForm)), ContainedForm)
 
-                    If Not designForm Is Nothing Then
-                        designForm.Parent = m_DesignForm
+                    If Not window Is Nothing Then
+                        window.Parent = m_DesignForm
 
-                        designForm.Location = New System.Drawing.Point(cont.Location)
+                        window.Location = New System.Drawing.Point(cont.Location)
                         ' The wrapper is the widget size plus borders and caption. For example, a
                         ' 100x50 widget with border width 1, frame border height 4 and caption 23
                         ' gives a 102x81 wrapper.
-                        designForm.Size = New Size(cont.Width + SystemInformation.BorderSize.Width * 2, cont.Height + SystemInformation.FrameBorderSize.Height * 2 + SystemInformation.CaptionHeight)
-                        Dim userAttribute As Drawing.ToolboxBitmapAttribute = TryCast(System.ComponentModel.TypeDescriptor.GetAttributes(cont.GetType).Item(GetType(System.Drawing.ToolboxBitmapAttribute)), System.Drawing.ToolboxBitmapAttribute)
+                        window.Size = New Size(cont.Width + SystemInformation.BorderSize.Width * 2, cont.Height + SystemInformation.FrameBorderSize.Height * 2 + SystemInformation.CaptionHeight)
+                        Dim bitmapAttribute As Drawing.ToolboxBitmapAttribute = TryCast(System.ComponentModel.TypeDescriptor.GetAttributes(cont.GetType).Item(GetType(System.Drawing.ToolboxBitmapAttribute)), System.Drawing.ToolboxBitmapAttribute)
 
-                        If Not userAttribute Is Nothing Then
+                        If Not bitmapAttribute Is Nothing Then
                             ' The toolbox bitmap becomes the wrapper icon. Any failure is ignored
                             ' and the wrapper keeps its default icon.
-                            Dim bm As Bitmap = TryCast(userAttribute.GetImage(cont.GetType, False), Bitmap)
+                            Dim bm As Bitmap = TryCast(bitmapAttribute.GetImage(cont.GetType, False), Bitmap)
                             Try
                                 If Not bm Is Nothing Then
 
                                     Try
                                         Dim ico As Icon = Icon.FromHandle(bm.GetHicon)
-                                        designForm.Icon = ico
+                                        window.Icon = ico
                                     Catch ex As Exception
                                     End Try
                                 End If
@@ -447,10 +447,10 @@ Public Class HostSurface
                         ' Reparenting happens only after the wrapper is placed and sized. Fill
                         ' docking then makes the widget track the wrapper client area, and the
                         ' wrapper becomes the selection.
-                        cont.Parent = designForm
+                        cont.Parent = window
                         cont.Dock = DockStyle.Fill
                         ' The new window is titled with its widget's name.
-                        designForm.Title = cont.Site.Name
+                        window.Title = cont.Site.Name
 
                         CurrentlySelectedObject = cont.Parent
                     End If
@@ -508,15 +508,15 @@ Public Class HostSurface
 
             If Not PropGrid.SelectedObject Is Nothing Then
 
-                Dim m_cont = TryCast(PropGrid.SelectedObject, Control)
+                Dim selectedControl = TryCast(PropGrid.SelectedObject, Control)
 
                 ' If the changed control is the one in the grid, or that control's parent, the
                 ' grid and control are redrawn and the changed control is selected again.
-                If Not m_cont Is Nothing AndAlso Not m_cont.Parent Is Nothing Then
+                If Not selectedControl Is Nothing AndAlso Not selectedControl.Parent Is Nothing Then
                     If cont Is PropGrid.SelectedObject OrElse PropGrid.SelectedObject.parent Is cont Then
 
                         PropGrid.Refresh()
-                        m_cont.Refresh()
+                        selectedControl.Refresh()
 
                         m_SelectionService.SetSelectedComponents(New Object() {cont})
                     End If
@@ -531,10 +531,10 @@ Public Class HostSurface
                 Exit Sub
             End If
         Else
-            Dim mbutt As ToolStripMenuItem
-            mbutt = TryCast(m_SelectionService.PrimarySelection, ToolStripMenuItem)
+            Dim menuItem As ToolStripMenuItem
+            menuItem = TryCast(m_SelectionService.PrimarySelection, ToolStripMenuItem)
 
-            If Not mbutt Is Nothing Then
+            If Not menuItem Is Nothing Then
                 PropGrid.Refresh()
             End If
             MainForm.ProjectModified = True
@@ -557,13 +557,13 @@ Public Class HostSurface
             MainForm.PopulateWidgetDropdown()
 
             If Not PropGrid.SelectedObject Is Nothing Then
-                Dim tsm = TryCast(PropGrid.SelectedObject, IWidget)
-                If (tsm IsNot Nothing) Then
+                Dim widget = TryCast(PropGrid.SelectedObject, IWidget)
+                If (widget IsNot Nothing) Then
 
-                    For Each cd As MainForm.WidgetComboItem In MainForm.m_currentWidgetCombo.Items
+                    For Each item As MainForm.WidgetComboItem In MainForm.m_currentWidgetCombo.Items
 
-                        If cd.widget Is tsm Then
-                            MainForm.m_currentWidgetCombo.SelectedItem = cd
+                        If item.widget Is widget Then
+                            MainForm.m_currentWidgetCombo.SelectedItem = item
                             Exit Sub
                         End If
 
