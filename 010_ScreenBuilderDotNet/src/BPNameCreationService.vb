@@ -15,7 +15,7 @@ Public Class BPNameCreationService
 
         Dim minimum As Integer = System.Int32.MaxValue
         Dim maximum As Integer = System.Int32.MinValue
-        Dim lowerCreated As Integer = 0
+        Dim matchCount As Integer = 0
         Dim comp As System.ComponentModel.Component
         Dim typeName As String = ""
 
@@ -34,7 +34,7 @@ Public Class BPNameCreationService
                     ' The prefix match ignores case, and only names whose remainder parses as
                     ' an integer are counted.
                     If (compName.StartsWith(typeName, StringComparison.OrdinalIgnoreCase) AndAlso Int32.TryParse(compName.Substring(typeName.Length), number)) Then
-                        lowerCreated = lowerCreated + 1
+                        matchCount = matchCount + 1
                         If (number < minimum) Then
                             minimum = number
                         End If
@@ -48,7 +48,7 @@ Public Class BPNameCreationService
 
 
         ' With no matching names, or no type or container, numbering starts at 1.
-        If (lowerCreated = 0) Then
+        If (matchCount = 0) Then
             Return typeName + "1"
         End If
 

@@ -295,9 +295,9 @@ SkipNoPush:
             End If
             tb.DisplayName = item.Name
 
-            Dim bbmpAttrib As ToolboxBitmapAttribute = TryCast(System.ComponentModel.TypeDescriptor.GetAttributes(item.Type)(GetType(ToolboxBitmapAttribute)), ToolboxBitmapAttribute)
-            If bbmpAttrib Is Nothing = False Then
-                tb.Bitmap = CType(bbmpAttrib.GetImage(item.Type), Bitmap)
+            Dim bitmapAttribute As ToolboxBitmapAttribute = TryCast(System.ComponentModel.TypeDescriptor.GetAttributes(item.Type)(GetType(ToolboxBitmapAttribute)), ToolboxBitmapAttribute)
+            If bitmapAttribute Is Nothing = False Then
+                tb.Bitmap = CType(bitmapAttribute.GetImage(item.Type), Bitmap)
             End If
             ' A type with no toolbox bitmap (Mono finds none) gets a blank one.
             If tb.Bitmap Is Nothing Then tb.Bitmap = New Bitmap(16, 16)
