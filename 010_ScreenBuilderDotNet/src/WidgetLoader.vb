@@ -711,23 +711,23 @@ Public Class WidgetLoader
         Dim attr() As String
         ' Seven is the length of "WIDGET ", so parsing starts at the type length.
         Dim index As Integer = 7
-        Dim comma As Integer = definition.IndexOf(":"c)
+        Dim colonAt As Integer = definition.IndexOf(":"c)
         Dim length As Integer = 0
         Dim obj As WidgetControl.IWidget = Nothing
         Dim comp As IComponent = Nothing
         Dim ctrl As Control = Nothing
         Try
 
-            If Int32.TryParse(definition.Substring(index, comma - index), length) Then
-                index = comma + 1
+            If Int32.TryParse(definition.Substring(index, colonAt - index), length) Then
+                index = colonAt + 1
                 Dim typeName As String = definition.Substring(index, length)
                 Dim instanceName As String = String.Empty
                 index += length
-                comma = definition.IndexOf(":"c, index)
+                colonAt = definition.IndexOf(":"c, index)
                 ' The text between the type and the next colon, such as " 4", parses with its
                 ' leading space. For the example line, this gives type "BUTTON", name "OK_1"
                 ' and the fields {-1, 10, 20, 80, 24, 1}.
-                If Int32.TryParse(definition.Substring(index, comma - index), length) Then
+                If Int32.TryParse(definition.Substring(index, colonAt - index), length) Then
                     ' The saved type name is upper-cased, so m_types must hold that form or
                     ' use a case-insensitive comparer. An unknown type returns Nothing, and
                     ' ReadFile then skips that widget's attribute lines up to the next WIDGET
@@ -749,7 +749,7 @@ Public Class WidgetLoader
                         Return Nothing
                     End If
 
-                    index = comma + 1
+                    index = colonAt + 1
                     instanceName = definition.Substring(index, length)
 
                     If ctrl Is Nothing Then
@@ -950,23 +950,23 @@ Public Class WidgetLoader
 
     Private Sub ProcessAttributes(ByVal widget As WidgetControl.IWidget, ByVal definition As String)
 
-        Dim comma As Integer, colon As Integer
+        Dim colonAt As Integer, nameLength As Integer
         Dim index As Integer = 0
         Dim value As String, attr As String
         Dim valueText As String
 
-        comma = definition.IndexOf(":"c)
-        colon = 0
+        colonAt = definition.IndexOf(":"c)
+        nameLength = 0
         value = Nothing
         attr = Nothing
         valueText = Nothing
 
         ' A line has the form "len:NAME value". For example, "4:FONT 12:8 BY 12,BOLD" gives
         ' attr "FONT" and valueText "12:8 BY 12,BOLD".
-        If Int32.TryParse(definition.Substring(index, comma - index), colon) Then
-            index = comma + 1
-            attr = definition.Substring(index, colon).Replace(" ", "")
-            index += colon
+        If Int32.TryParse(definition.Substring(index, colonAt - index), nameLength) Then
+            index = colonAt + 1
+            attr = definition.Substring(index, nameLength).Replace(" ", "")
+            index += nameLength
             valueText = definition.Substring(index).Trim()
             ' value is set only when the rest has no colon. That is the case for enums,
             ' booleans and plain numbers, which are written bare.
@@ -1078,16 +1078,16 @@ Public Class WidgetLoader
     Private Function ParseStringArray(ByVal attributeLine As String) As String()
         Dim valuesArrayCount As Integer
         Dim list As New List(Of String)
-        Dim comma As Integer, colon As Integer
+        Dim separatorAt As Integer, elementLength As Integer
         Dim index As Integer = 0
-        comma = attributeLine.IndexOf(" "c)
-        colon = 0
+        separatorAt = attributeLine.IndexOf(" "c)
+        elementLength = 0
         ' For example, "2 3:abc 2:de" gives {"abc", "de"}. Each element is cut by its length
         ' prefix, so elements may contain spaces.
-        valuesArrayCount = Int32.Parse(attributeLine.Substring(index, (comma - index)))
+        valuesArrayCount = Int32.Parse(attributeLine.Substring(index, (separatorAt - index)))
         Dim stringLength As Integer = 0
         Dim i As Integer = 0
-        Dim tline As String = attributeLine.Substring(comma + 1)
+        Dim tline As String = attributeLine.Substring(separatorAt + 1)
         While (i < valuesArrayCount)
             If i > 0 Then
                 ' If the line runs out before count elements are read, the next line from the
@@ -1099,17 +1099,17 @@ Public Class WidgetLoader
             End If
             index = 0
             While i < valuesArrayCount
-                comma = tline.IndexOf(":"c)
-                If comma < 0 Then
+                separatorAt = tline.IndexOf(":"c)
+                If separatorAt < 0 Then
                     Exit While
                 End If
-                colon = Int32.Parse(tline.Substring(0, comma))
-                index = comma + 1
-                Dim s As String = tline.Substring(index, colon)
+                elementLength = Int32.Parse(tline.Substring(0, separatorAt))
+                index = separatorAt + 1
+                Dim s As String = tline.Substring(index, elementLength)
                 list.Add(s)
                 ' The step skips the element text and its trailing space: for "3:abc 2:de",
                 ' index moves from 2 to 6, leaving "2:de".
-                index += colon + 1
+                index += elementLength + 1
                 i += 1
                 If index >= tline.Length Then
                     Exit While
@@ -1153,19 +1153,19 @@ Public Class WidgetLoader
     Private Function ParseIntegerArray(ByVal attributeLine As String) As Integer()
         Dim valuesArrayCount As Integer
         Dim list As New List(Of Integer)
-        Dim comma As Integer, colon As Integer
+        Dim separatorAt As Integer, elementLength As Integer
         Dim index As Integer = 0
-        comma = attributeLine.IndexOf(" "c)
-        colon = 0
-        valuesArrayCount = Int32.Parse(attributeLine.Substring(index, (comma - index)))
-        Dim stringLength As Integer = 0
+        separatorAt = attributeLine.IndexOf(" "c)
+        elementLength = 0
+        valuesArrayCount = Int32.Parse(attributeLine.Substring(index, (separatorAt - index)))
+        Dim wordCount As Integer = 0
         Dim i As Integer = 0
-        Dim tline As String = attributeLine.Substring(comma + 1)
+        Dim tline As String = attributeLine.Substring(separatorAt + 1)
         Dim sValues As String = tline.Substring(0)
         ' Numeric elements are split on spaces. The length before each colon is parsed but
         ' only the text after it is used: "2 1:5 2:12" gives {5, 12}.
         Dim words() As String = sValues.Split(New Char() {" "c}, System.StringSplitOptions.RemoveEmptyEntries)
-        stringLength = words.Length
+        wordCount = words.Length
 
         While (i < valuesArrayCount)
             If i > 0 Then
@@ -1174,13 +1174,13 @@ Public Class WidgetLoader
                 If tline IsNot Nothing Then
                     sValues = tline.Substring(0)
                     words = sValues.Split(New Char() {" "c}, System.StringSplitOptions.RemoveEmptyEntries)
-                    stringLength = words.Length
+                    wordCount = words.Length
                 End If
             End If
-            For s As Integer = 0 To stringLength - 1
-                comma = words(s).IndexOf(":"c)
-                colon = Int32.Parse(words(s).Substring(0, comma))
-                Dim value As Int32 = Int32.Parse(words(s).Substring(comma + 1))
+            For s As Integer = 0 To wordCount - 1
+                separatorAt = words(s).IndexOf(":"c)
+                elementLength = Int32.Parse(words(s).Substring(0, separatorAt))
+                Dim value As Int32 = Int32.Parse(words(s).Substring(separatorAt + 1))
                 list.Add(value)
                 i += 1
             Next
@@ -1191,17 +1191,17 @@ Public Class WidgetLoader
     Private Function ParseDoubleArray(ByVal attributeLine As String) As Double()
         Dim valuesArrayCount As Integer
         Dim list As New List(Of Double)
-        Dim comma As Integer, colon As Integer
+        Dim separatorAt As Integer, elementLength As Integer
         Dim index As Integer = 0
-        comma = attributeLine.IndexOf(" "c)
-        colon = 0
-        valuesArrayCount = Int32.Parse(attributeLine.Substring(index, (comma - index)))
-        Dim stringLength As Integer = 0
+        separatorAt = attributeLine.IndexOf(" "c)
+        elementLength = 0
+        valuesArrayCount = Int32.Parse(attributeLine.Substring(index, (separatorAt - index)))
+        Dim wordCount As Integer = 0
         Dim i As Integer = 0
-        Dim tline As String = attributeLine.Substring(comma + 1)
+        Dim tline As String = attributeLine.Substring(separatorAt + 1)
         Dim sValues As String = tline.Substring(0)
         Dim words() As String = sValues.Split(New Char() {" "c}, System.StringSplitOptions.RemoveEmptyEntries)
-        stringLength = words.Length
+        wordCount = words.Length
 
         While (i < valuesArrayCount)
             If i > 0 Then
@@ -1209,13 +1209,13 @@ Public Class WidgetLoader
                 If tline IsNot Nothing Then
                     sValues = tline.Substring(0)
                     words = sValues.Split(New Char() {" "c}, System.StringSplitOptions.RemoveEmptyEntries)
-                    stringLength = words.Length
+                    wordCount = words.Length
                 End If
             End If
-            For s As Integer = 0 To stringLength - 1
-                comma = words(s).IndexOf(":"c)
-                colon = Int32.Parse(words(s).Substring(0, comma))
-                Dim value As Double = Double.Parse(words(s).Substring(comma + 1))
+            For s As Integer = 0 To wordCount - 1
+                separatorAt = words(s).IndexOf(":"c)
+                elementLength = Int32.Parse(words(s).Substring(0, separatorAt))
+                Dim value As Double = Double.Parse(words(s).Substring(separatorAt + 1))
                 list.Add(value)
                 i += 1
             Next
@@ -1226,17 +1226,17 @@ Public Class WidgetLoader
     Private Function ParseSingleArray(ByVal attributeLine As String) As Single()
         Dim valuesArrayCount As Integer
         Dim list As New List(Of Single)
-        Dim comma As Integer, colon As Integer
+        Dim separatorAt As Integer, elementLength As Integer
         Dim index As Integer = 0
-        comma = attributeLine.IndexOf(" "c)
-        colon = 0
-        valuesArrayCount = Int32.Parse(attributeLine.Substring(index, (comma - index)))
-        Dim stringLength As Integer = 0
+        separatorAt = attributeLine.IndexOf(" "c)
+        elementLength = 0
+        valuesArrayCount = Int32.Parse(attributeLine.Substring(index, (separatorAt - index)))
+        Dim wordCount As Integer = 0
         Dim i As Integer = 0
-        Dim tline As String = attributeLine.Substring(comma + 1)
+        Dim tline As String = attributeLine.Substring(separatorAt + 1)
         Dim sValues As String = tline.Substring(0)
         Dim words() As String = sValues.Split(New Char() {" "c}, System.StringSplitOptions.RemoveEmptyEntries)
-        stringLength = words.Length
+        wordCount = words.Length
 
         While (i < valuesArrayCount)
             If i > 0 Then
@@ -1244,13 +1244,13 @@ Public Class WidgetLoader
                 If tline IsNot Nothing Then
                     sValues = tline.Substring(0)
                     words = sValues.Split(New Char() {" "c}, System.StringSplitOptions.RemoveEmptyEntries)
-                    stringLength = words.Length
+                    wordCount = words.Length
                 End If
             End If
-            For s As Integer = 0 To stringLength - 1
-                comma = words(s).IndexOf(":"c)
-                colon = Int32.Parse(words(s).Substring(0, comma))
-                Dim value As Single = Single.Parse(words(s).Substring(comma + 1))
+            For s As Integer = 0 To wordCount - 1
+                separatorAt = words(s).IndexOf(":"c)
+                elementLength = Int32.Parse(words(s).Substring(0, separatorAt))
+                Dim value As Single = Single.Parse(words(s).Substring(separatorAt + 1))
                 list.Add(value)
                 i += 1
             Next
@@ -1270,21 +1270,21 @@ Public Class WidgetLoader
         Dim sFontDef As String = String.Empty
         Dim index As Integer = 0
 
-        Dim comma As Integer = attributeLine.IndexOf(":"c)
+        Dim separatorAt As Integer = attributeLine.IndexOf(":"c)
         ' The format is "len:W BY H[,FLAGS]". For example, "12:8 BY 12,BOLD" gives height 12
         ' and bold. The flags are found with Contains, so their order and the lack of
         ' separators do not matter.
-        length = Int32.Parse(attributeLine.Substring(0, comma))
-        sFontDef = attributeLine.Substring(comma + 1)
-        comma = sFontDef.IndexOf(" BY ")
-        fontWidth = Int32.Parse(sFontDef.Substring(0, comma))
-        index = comma + 4
-        comma = sFontDef.IndexOf(",")
-        If comma < 0 Then
+        length = Int32.Parse(attributeLine.Substring(0, separatorAt))
+        sFontDef = attributeLine.Substring(separatorAt + 1)
+        separatorAt = sFontDef.IndexOf(" BY ")
+        fontWidth = Int32.Parse(sFontDef.Substring(0, separatorAt))
+        index = separatorAt + 4
+        separatorAt = sFontDef.IndexOf(",")
+        If separatorAt < 0 Then
             fontHeight = Int32.Parse(sFontDef.Substring(index))
         Else
-            fontHeight = Integer.Parse(sFontDef.Substring(index, comma - index))
-            sFontDef = sFontDef.Substring(comma + 1)
+            fontHeight = Integer.Parse(sFontDef.Substring(index, separatorAt - index))
+            sFontDef = sFontDef.Substring(separatorAt + 1)
             bUnderline = sFontDef.Contains("UNDERLINE")
             bBold = sFontDef.Contains("BOLD")
             bItalic = sFontDef.Contains("ITALIC")
