@@ -74,10 +74,7 @@ Public Class WidgetLoader
                 ' throws. Only the exact CustomMenuStrip type is expanded here, so a derived
                 ' type counts as an ordinary component.
                 For Each wid As WidgetControl.IWidget In CType(comp, CustomMenuStrip).Items
-                    Dim nWid As WidgetControl.IWidget = TryCast(wid, WidgetControl.IWidget)
-                    If nWid IsNot Nothing Then
-                        widgetIDs.Add(nWid)
-                    End If
+                    widgetIDs.Add(wid)
                 Next
             Else
                 Dim nWid As WidgetControl.IWidget = TryCast(comp, WidgetControl.IWidget)
@@ -144,10 +141,7 @@ Public Class WidgetLoader
         For Each comp As Component In designerHost.Container.Components
             If comp.GetType() Is GetType(CustomMenuStrip) Then
                 For Each wid As WidgetControl.IWidget In CType(comp, CustomMenuStrip).Items
-                    Dim nWid As WidgetControl.IWidget = TryCast(wid, WidgetControl.IWidget)
-                    If nWid IsNot Nothing Then
-                        widgetIDs.Add(nWid)
-                    End If
+                    widgetIDs.Add(wid)
                 Next
             Else
                 Dim nWid As WidgetControl.IWidget = TryCast(comp, WidgetControl.IWidget)
@@ -248,17 +242,17 @@ Public Class WidgetLoader
 
             If value.GetType Is GetType(CustomMenuStrip) Then
                 For Each widget As WidgetControl.IWidget In CType(value, CustomMenuStrip).Items
-                    Dim px As String = String.Empty
+                    Dim widgetName As String = String.Empty
                     ' The type name comes from a Shared WidgetName property, invoked with no
                     ' target. A type without it is written with an empty type name.
-                    Dim getPx As MethodInfo = widget.GetType.GetMethod("get_WidgetName")
-                    If getPx IsNot Nothing Then
-                        px = CStr(getPx.Invoke(Nothing, Nothing))
+                    Dim getWidgetName As MethodInfo = widget.GetType.GetMethod("get_WidgetName")
+                    If getWidgetName IsNot Nothing Then
+                        widgetName = CStr(getWidgetName.Invoke(Nothing, Nothing))
                     End If
                     Dim szName As String = DirectCast(WidgetControl.WidgetSharedLibrary.Attribute(widget, "NAME"), String)
                     ' Menu strip items have no position of their own. They are written with
                     ' the strip's widget as parent, zero position and size, and visible.
-                    document.AppendLine(GenerateWidgetLine(px, szName, widgetIDs.IndexOf(TryCast(CType(value, CustomMenuStrip).Parent, WidgetControl.IWidget)), 0, 0, 0, 0, True))
+                    document.AppendLine(GenerateWidgetLine(widgetName, szName, widgetIDs.IndexOf(TryCast(CType(value, CustomMenuStrip).Parent, WidgetControl.IWidget)), 0, 0, 0, 0, True))
                     Dim PropertyNames As New List(Of String)
                     For Each t As String In widget.PropertyNames
                         PropertyNames.Add(t.ToLower)
@@ -287,10 +281,10 @@ Public Class WidgetLoader
 
                 If widget IsNot Nothing Then
 
-                    Dim PX As String = String.Empty
-                    Dim getPx As MethodInfo = widget.GetType.GetMethod("get_WidgetName")
-                    If getPx IsNot Nothing Then
-                        PX = CStr(getPx.Invoke(Nothing, Nothing))
+                    Dim widgetName As String = String.Empty
+                    Dim getWidgetName As MethodInfo = widget.GetType.GetMethod("get_WidgetName")
+                    If getWidgetName IsNot Nothing Then
+                        widgetName = CStr(getWidgetName.Invoke(Nothing, Nothing))
                     End If
 
 
@@ -356,7 +350,7 @@ Public Class WidgetLoader
                         End If
                     End If
 
-                    document.AppendLine(GenerateWidgetLine(PX, DirectCast(WidgetSharedLibrary.Attribute(widget, "NAME"), String), CInt(parentIndex.ToString(CultureInfo.InvariantCulture)), pt.X, pt.Y, DirectCast(WidgetSharedLibrary.Attribute(widget, "Width"), Integer), DirectCast(WidgetSharedLibrary.Attribute(widget, "Height"), Integer), visible))
+                    document.AppendLine(GenerateWidgetLine(widgetName, DirectCast(WidgetSharedLibrary.Attribute(widget, "NAME"), String), parentIndex, pt.X, pt.Y, DirectCast(WidgetSharedLibrary.Attribute(widget, "Width"), Integer), DirectCast(WidgetSharedLibrary.Attribute(widget, "Height"), Integer), visible))
 
                     Dim listAttr As New List(Of String)
                     For Each t As String In widget.PropertyNames
@@ -385,29 +379,29 @@ Public Class WidgetLoader
 
             Dim builder As New StringBuilder
 
-            If Not defaultValueTypes.ContainsKey(value.GetType().FullName) Then
+            If Not defaultInstances.ContainsKey(value.GetType().FullName) Then
                 ' One default instance is cached per full type name. The type needs a public
                 ' parameterless constructor, and the instance is set up with Initialize before
                 ' its values are compared.
-                defaultValueTypes.Add(value.GetType().FullName, value.GetType().Assembly.CreateInstance(value.GetType().FullName))
-                DirectCast(defaultValueTypes.Item(value.GetType().FullName), WidgetControl.IWidget).Initialize()
+                defaultInstances.Add(value.GetType().FullName, value.GetType().Assembly.CreateInstance(value.GetType().FullName))
+                DirectCast(defaultInstances.Item(value.GetType().FullName), WidgetControl.IWidget).Initialize()
             Else
                 Dim ctrl As Control = TryCast(value, Control)
                 If ctrl IsNot Nothing Then
                     ' Later calls copy the control's size onto the cached default before
                     ' comparing. The first call for a type compares without this copy.
-                    defaultValueTypes.Item(value.GetType().FullName).Size = ctrl.Size
+                    defaultInstances.Item(value.GetType().FullName).Size = ctrl.Size
                 End If
             End If
 
             If prop.CanWrite AndAlso prop.GetIndexParameters().Length = 0 Then
-                Dim v1 As Object = prop.GetValue(value, Nothing)
+                Dim current As Object = prop.GetValue(value, Nothing)
                 ' Only values that differ from a freshly initialised instance of the same type
                 ' are written. A Nothing on either side also writes nothing, so on load the
                 ' property keeps its default.
-                Dim v2 As Object = prop.GetValue(defaultValueTypes.Item(value.GetType().FullName), Nothing)
-                If v1 IsNot Nothing AndAlso v2 IsNot Nothing AndAlso Not v1.Equals(v2) Then
-                    Dim type As Type = v1.GetType()
+                Dim defaultValue As Object = prop.GetValue(defaultInstances.Item(value.GetType().FullName), Nothing)
+                If current IsNot Nothing AndAlso defaultValue IsNot Nothing AndAlso Not current.Equals(defaultValue) Then
+                    Dim type As Type = current.GetType()
                     If type Is GetType(NumberOrString) OrElse type Is GetType(NumberOrString()) Then
                         ' NumberOrString names get an "S" prefix, and the length counts it.
                         ' For example, "Value" is written as "6:SVALUE ".
@@ -422,24 +416,23 @@ Public Class WidgetLoader
                         builder.Append(prop.Name.Length.ToString() + ":" + prop.Name.ToUpperInvariant() + " ")
                     End If
                     If type.BaseType Is GetType(System.Enum) Then
-                        Dim value0 As Integer = Convert.ToInt32(v1)
-                        builder.AppendLine(value0.ToString())
+                        builder.AppendLine(Convert.ToInt32(current).ToString())
                     ElseIf type Is GetType(Boolean) Then
-                        If CBool(v1) Then
+                        If CBool(current) Then
                             builder.AppendLine("1")
                         Else
                             builder.AppendLine("0")
                         End If
                     ElseIf type Is GetType(String) OrElse type Is GetType(NumberOrString) Then
-                        builder.AppendLine(v1.ToString().Length.ToString() + ":" + v1.ToString())
+                        builder.AppendLine(current.ToString().Length.ToString() + ":" + current.ToString())
                     ElseIf type Is GetType(Double) OrElse type Is GetType(Integer) OrElse type Is GetType(Long) OrElse type Is GetType(Single) OrElse type Is GetType(Number) OrElse type Is GetType(Int16) Then
-                        builder.AppendLine(v1.ToString())
+                        builder.AppendLine(current.ToString())
 
                     ElseIf type Is GetType(Complex_Number) Then
                         ' Written as "r i", the two numbers the reader splits on the space.
-                        builder.AppendLine(v1.ToString())
+                        builder.AppendLine(current.ToString())
                     ElseIf type Is GetType(Integer()) Then
-                        Dim iarray As Integer() = DirectCast(v1, Integer())
+                        Dim iarray As Integer() = DirectCast(current, Integer())
                         If iarray.Length = 0 Then
                             ' An empty array clears the builder, so not even the property name
                             ' is written and the load leaves the default in place.
@@ -455,7 +448,7 @@ Public Class WidgetLoader
                         End If
 
                     ElseIf type Is GetType(String()) Then
-                        Dim sarray As String() = DirectCast(v1, String())
+                        Dim sarray As String() = DirectCast(current, String())
                         If sarray.Length = 0 Then
                             builder.Length = 0
                         Else
@@ -470,7 +463,7 @@ Public Class WidgetLoader
                         End If
 
                     ElseIf type Is GetType(Double()) Then
-                        Dim darray As Double() = DirectCast(v1, Double())
+                        Dim darray As Double() = DirectCast(current, Double())
                         If darray.Length = 0 Then
                             builder.Length = 0
                         Else
@@ -485,7 +478,7 @@ Public Class WidgetLoader
                         End If
 
                     ElseIf type Is GetType(Single()) Then
-                        Dim farray As Single() = DirectCast(v1, Single())
+                        Dim farray As Single() = DirectCast(current, Single())
                         If farray.Length = 0 Then
                             builder.Length = 0
                         Else
@@ -496,7 +489,7 @@ Public Class WidgetLoader
                             builder.AppendLine()
                         End If
                     ElseIf type Is GetType(NumberOrString()) Then
-                        Dim farray As NumberOrString() = DirectCast(v1, NumberOrString())
+                        Dim farray As NumberOrString() = DirectCast(current, NumberOrString())
                         If farray.Length = 0 Then
                             builder.Length = 0
                         Else
@@ -507,7 +500,7 @@ Public Class WidgetLoader
                             builder.AppendLine()
                         End If
                     ElseIf type Is GetType(Drawing.Font) Then
-                        Dim fontval As Drawing.Font = TryCast(v1, Drawing.Font)
+                        Dim fontval As Drawing.Font = TryCast(current, Drawing.Font)
                         If Not fontval Is Nothing Then
                             Dim sDef As String = WriteFontDefinition(fontval)
                             ' Font values get an extra leading space, which the reader's Trim
@@ -518,7 +511,7 @@ Public Class WidgetLoader
 
                     ElseIf type Is GetType(StringOrStringArray) Then
 
-                        Dim soa As StringOrStringArray = DirectCast(v1, StringOrStringArray)
+                        Dim soa As StringOrStringArray = DirectCast(current, StringOrStringArray)
                         If soa.t Is GetType(String) Then
                             builder.AppendLine(soa.s.Length.ToString + ":" + soa.s.ToString)
                         ElseIf soa.t Is GetType(String()) Then
@@ -536,7 +529,7 @@ Public Class WidgetLoader
 
                     ElseIf type Is GetType(IntegerOrIntegerArray) Then
 
-                        Dim soa As IntegerOrIntegerArray = DirectCast(v1, IntegerOrIntegerArray)
+                        Dim soa As IntegerOrIntegerArray = DirectCast(current, IntegerOrIntegerArray)
                         If soa.t Is GetType(Integer) Then
                             builder.AppendLine(soa.n.ToString.Length.ToString + ":" + soa.n.ToString)
                         ElseIf soa.t Is GetType(Integer()) Then
@@ -554,7 +547,7 @@ Public Class WidgetLoader
 
                         End If
                     ElseIf type Is GetType(Color) Then
-                        Dim c As Color = DirectCast(v1, Color)
+                        Dim c As Color = DirectCast(current, Color)
                         ' Colours are saved as a pen number from ScreenBuilderGetPen and
                         ' turned back with ScreenBuilderGetColor on load.
                         Dim n As Integer = WidgetSharedLibrary.ScreenBuilderGetPen(c)
@@ -718,36 +711,36 @@ Public Class WidgetLoader
         Dim attr() As String
         ' Seven is the length of "WIDGET ", so parsing starts at the type length.
         Dim index As Integer = 7
-        Dim comma As Integer = definition.IndexOf(":"c)
+        Dim colonAt As Integer = definition.IndexOf(":"c)
         Dim length As Integer = 0
         Dim obj As WidgetControl.IWidget = Nothing
         Dim comp As IComponent = Nothing
         Dim ctrl As Control = Nothing
         Try
 
-            If Int32.TryParse(definition.Substring(index, comma - index), length) Then
-                index = comma + 1
-                Dim name As String = definition.Substring(index, length)
+            If Int32.TryParse(definition.Substring(index, colonAt - index), length) Then
+                index = colonAt + 1
+                Dim typeName As String = definition.Substring(index, length)
                 Dim instanceName As String = String.Empty
                 index += length
-                comma = definition.IndexOf(":"c, index)
+                colonAt = definition.IndexOf(":"c, index)
                 ' The text between the type and the next colon, such as " 4", parses with its
                 ' leading space. For the example line, this gives type "BUTTON", name "OK_1"
                 ' and the fields {-1, 10, 20, 80, 24, 1}.
-                If Int32.TryParse(definition.Substring(index, comma - index), length) Then
+                If Int32.TryParse(definition.Substring(index, colonAt - index), length) Then
                     ' The saved type name is upper-cased, so m_types must hold that form or
                     ' use a case-insensitive comparer. An unknown type returns Nothing, and
                     ' ReadFile then skips that widget's attribute lines up to the next WIDGET
                     ' line.
-                    If m_types.ContainsKey(name) Then
-                        If name.Equals("PULLDOWN MENU") Then
+                    If m_types.ContainsKey(typeName) Then
+                        If typeName.Equals("PULLDOWN MENU") Then
                             ' A pulldown menu is made directly rather than through
                             ' host.CreateComponent. Since it is not a Control, it is named in
                             ' the Select below.
                             obj = New WPullDownMenu.WPullDownMenu()
                             comp = DirectCast(obj, IComponent)
                         Else
-                            comp = host.CreateComponent(m_types(name))
+                            comp = host.CreateComponent(m_types(typeName))
                             obj = DirectCast(comp, WidgetControl.IWidget)
                             ctrl = TryCast(comp, Control)
                         End If
@@ -756,11 +749,11 @@ Public Class WidgetLoader
                         Return Nothing
                     End If
 
-                    index = comma + 1
+                    index = colonAt + 1
                     instanceName = definition.Substring(index, length)
 
                     If ctrl Is Nothing Then
-                        Select Case name
+                        Select Case typeName
                             Case "PULLDOWN MENU"
                                 Dim wpd As WPullDownMenu.WPullDownMenu = DirectCast(obj, WPullDownMenu.WPullDownMenu)
                                 wpd.Name = instanceName
@@ -825,8 +818,7 @@ Public Class WidgetLoader
                             posY -= SystemInformation.CaptionHeight + SystemInformation.Border3DSize.Height * 2 + 1
                             parentForm.Location = New Point(posX, posY)
                             parentForm.Size = New Size(width, height)
-                            Dim title0 As String = CStr(WidgetControl.WidgetSharedLibrary.Attribute(ctrl, "Title"))
-                            parentForm.Title = title0
+                            parentForm.Title = CStr(WidgetControl.WidgetSharedLibrary.Attribute(ctrl, "Title"))
                             parentForm.Refresh()
                             Dim attribute As System.Drawing.ToolboxBitmapAttribute = TryCast(TypeDescriptor.GetAttributes(ctrl.GetType)(GetType(System.Drawing.ToolboxBitmapAttribute)), System.Drawing.ToolboxBitmapAttribute)
 
@@ -852,7 +844,7 @@ Public Class WidgetLoader
                             ctrl.Dock = DockStyle.Fill
                         End If
                     Else
-                        If name = "PULLDOWN MENU" Then
+                        If typeName = "PULLDOWN MENU" Then
                             Dim csm As CustomMenuStrip = Nothing
                             Dim pdb As WPullDownMenu.WPullDownMenu = TryCast(obj, WPullDownMenu.WPullDownMenu)
 
@@ -900,8 +892,8 @@ Public Class WidgetLoader
                     ' Every widget with a Font attribute gets the system font first. A saved
                     ' font line is applied afterwards through "FONTS" when the attribute lines
                     ' are read.
-                    If sysfont IsNot Nothing AndAlso DirectCast(obj, IBPlusBase).HasAttribute("Font") Then
-                        DirectCast(obj, IBPlusBase).Attribute("Font") = sysfont
+                    If sysfont IsNot Nothing AndAlso obj.HasAttribute("Font") Then
+                        obj.Attribute("Font") = sysfont
                     End If
 
                     Dim designer As IDesigner = host.GetDesigner(DirectCast(obj, Component))
@@ -916,7 +908,7 @@ Public Class WidgetLoader
                         End If
                     End If
 
-                    If name = "PULLDOWN MENU" Then
+                    If typeName = "PULLDOWN MENU" Then
                         Dim ti As ToolStripMenuItem = TryCast(obj, ToolStripMenuItem)
                         ' The item's Owner is the menu strip it was just added to. Its height
                         ' is kept in m_pdmAdjust and subtracted from the Y of every later child
@@ -958,32 +950,32 @@ Public Class WidgetLoader
 
     Private Sub ProcessAttributes(ByVal widget As WidgetControl.IWidget, ByVal definition As String)
 
-        Dim comma As Integer, colon As Integer
+        Dim colonAt As Integer, nameLength As Integer
         Dim index As Integer = 0
         Dim value As String, attr As String
-        Dim PropertyName As String
+        Dim valueText As String
 
-        comma = definition.IndexOf(":"c)
-        colon = 0
+        colonAt = definition.IndexOf(":"c)
+        nameLength = 0
         value = Nothing
         attr = Nothing
-        PropertyName = Nothing
+        valueText = Nothing
 
         ' A line has the form "len:NAME value". For example, "4:FONT 12:8 BY 12,BOLD" gives
-        ' attr "FONT" and PropertyName "12:8 BY 12,BOLD".
-        If Int32.TryParse(definition.Substring(index, comma - index), colon) Then
-            index = comma + 1
-            attr = definition.Substring(index, colon).Replace(" ", "")
-            index += colon
-            PropertyName = definition.Substring(index).Trim()
+        ' attr "FONT" and valueText "12:8 BY 12,BOLD".
+        If Int32.TryParse(definition.Substring(index, colonAt - index), nameLength) Then
+            index = colonAt + 1
+            attr = definition.Substring(index, nameLength).Replace(" ", "")
+            index += nameLength
+            valueText = definition.Substring(index).Trim()
             ' value is set only when the rest has no colon. That is the case for enums,
             ' booleans and plain numbers, which are written bare.
-            If Not PropertyName.Contains(":") Then
-                value = PropertyName
+            If Not valueText.Contains(":") Then
+                value = valueText
             End If
         End If
 
-        If Not String.IsNullOrEmpty(attr) AndAlso Not String.IsNullOrEmpty(PropertyName) Then
+        If Not String.IsNullOrEmpty(attr) AndAlso Not String.IsNullOrEmpty(valueText) Then
 
             Dim pinfo As Object = WidgetSharedLibrary.Attribute(widget, attr)
             ' The conversion follows the type of the property's current value, or its declared
@@ -1000,7 +992,7 @@ Public Class WidgetLoader
                 ElseIf propType Is GetType(Boolean) Then
                     Dim bval As Boolean = False
                     ' Only "1" gives True. Any other text gives False.
-                    If PropertyName = "1" Then
+                    If valueText = "1" Then
                         bval = True
                     End If
                     WidgetSharedLibrary.Attribute(widget, attr) = bval
@@ -1019,7 +1011,7 @@ Public Class WidgetLoader
                     WidgetSharedLibrary.Attribute(widget, attr) = Int16.Parse(value)
 
                 ElseIf propType Is GetType(Complex_Number) Then
-                    Dim s() As String = (PropertyName.Substring(0)).Split(New Char() {" "c}, System.StringSplitOptions.RemoveEmptyEntries)
+                    Dim s() As String = (valueText.Substring(0)).Split(New Char() {" "c}, System.StringSplitOptions.RemoveEmptyEntries)
                     Dim oneComplex As Complex_Number
                     oneComplex.r = Double.Parse(s(0))
                     oneComplex.i = Double.Parse(s(1))
@@ -1029,35 +1021,35 @@ Public Class WidgetLoader
                     ' The text after the first colon is kept, so colons inside the string
                     ' survive. The length prefix is not checked. Trim has already removed
                     ' leading and trailing spaces from the value.
-                    WidgetSharedLibrary.Attribute(widget, attr) = PropertyName.Substring(PropertyName.IndexOf(":") + 1)
+                    WidgetSharedLibrary.Attribute(widget, attr) = valueText.Substring(valueText.IndexOf(":") + 1)
 
                 ElseIf propType Is GetType(Integer()) Then
-                    Dim integerArray As Integer() = ParseIntegerArray(PropertyName)
+                    Dim integerArray As Integer() = ParseIntegerArray(valueText)
                     WidgetSharedLibrary.Attribute(widget, attr) = integerArray
 
                 ElseIf propType Is GetType(String()) Then
-                    Dim stringArray As String() = ParseStringArray(PropertyName)
+                    Dim stringArray As String() = ParseStringArray(valueText)
                     ' An empty result leaves the existing array in place.
                     If stringArray.Length > 0 Then
                         WidgetSharedLibrary.Attribute(widget, attr) = stringArray
                     End If
 
                 ElseIf propType Is GetType(Double()) Then
-                    Dim doubleArray As Double() = ParseDoubleArray(PropertyName)
+                    Dim doubleArray As Double() = ParseDoubleArray(valueText)
                     WidgetSharedLibrary.Attribute(widget, attr) = doubleArray
                 ElseIf propType Is GetType(Single()) Then
-                    Dim singleArray As Single() = ParseSingleArray(PropertyName)
+                    Dim singleArray As Single() = ParseSingleArray(valueText)
                     WidgetSharedLibrary.Attribute(widget, attr) = singleArray
                 ElseIf propType Is GetType(Font) Then
                     ' Fonts are passed on as their "W BY H[,FLAGS]" text through the FONTS
                     ' attribute, not as a Font object.
-                    WidgetSharedLibrary.Attribute(widget, "FONTS") = PropertyName.Substring(PropertyName.IndexOf(":") + 1)
+                    WidgetSharedLibrary.Attribute(widget, "FONTS") = valueText.Substring(valueText.IndexOf(":") + 1)
                 ElseIf propType Is GetType(Color) Then
-                    Dim pencolor As Color = WidgetSharedLibrary.ScreenBuilderGetColor(CInt(PropertyName.Substring(PropertyName.IndexOf(":") + 1)))
+                    Dim pencolor As Color = WidgetSharedLibrary.ScreenBuilderGetColor(CInt(valueText.Substring(valueText.IndexOf(":") + 1)))
                     WidgetSharedLibrary.Attribute(widget, attr) = pencolor
 
                 ElseIf propType Is GetType(NumberOrString()) Then
-                    Dim sArray() As String = ParseStringArray(PropertyName)
+                    Dim sArray() As String = ParseStringArray(valueText)
                     Dim l As New List(Of NumberOrString)
                     For Each s As String In sArray
                         l.Add(New NumberOrString(s))
@@ -1065,14 +1057,14 @@ Public Class WidgetLoader
                     WidgetSharedLibrary.Attribute(widget, attr) = l.ToArray()
 
                 ElseIf propType Is GetType(StringOrStringArray) Then
-                    WidgetSharedLibrary.Attribute(widget, attr) = New StringOrStringArray(PropertyName.Substring(PropertyName.IndexOf(":") + 1))
+                    WidgetSharedLibrary.Attribute(widget, attr) = New StringOrStringArray(valueText.Substring(valueText.IndexOf(":") + 1))
 
                 ElseIf propType Is GetType(NumberOrString) Then
-                    WidgetSharedLibrary.Attribute(widget, attr) = New NumberOrString(PropertyName.Substring(PropertyName.IndexOf(":") + 1))
+                    WidgetSharedLibrary.Attribute(widget, attr) = New NumberOrString(valueText.Substring(valueText.IndexOf(":") + 1))
                 ElseIf propType Is GetType(IntegerOrIntegerArray) Then
 
                 ElseIf propType Is GetType(Number) Then
-                    WidgetSharedLibrary.Attribute(widget, attr) = New Number(PropertyName.Substring(PropertyName.IndexOf(":") + 1))
+                    WidgetSharedLibrary.Attribute(widget, attr) = New Number(valueText.Substring(valueText.IndexOf(":") + 1))
 
                 End If
 
@@ -1086,16 +1078,16 @@ Public Class WidgetLoader
     Private Function ParseStringArray(ByVal attributeLine As String) As String()
         Dim valuesArrayCount As Integer
         Dim list As New List(Of String)
-        Dim comma As Integer, colon As Integer
+        Dim separatorAt As Integer, elementLength As Integer
         Dim index As Integer = 0
-        comma = attributeLine.IndexOf(" "c)
-        colon = 0
+        separatorAt = attributeLine.IndexOf(" "c)
+        elementLength = 0
         ' For example, "2 3:abc 2:de" gives {"abc", "de"}. Each element is cut by its length
         ' prefix, so elements may contain spaces.
-        valuesArrayCount = Int32.Parse(attributeLine.Substring(index, (comma - index)))
+        valuesArrayCount = Int32.Parse(attributeLine.Substring(index, (separatorAt - index)))
         Dim stringLength As Integer = 0
         Dim i As Integer = 0
-        Dim tline As String = attributeLine.Substring(comma + 1)
+        Dim tline As String = attributeLine.Substring(separatorAt + 1)
         While (i < valuesArrayCount)
             If i > 0 Then
                 ' If the line runs out before count elements are read, the next line from the
@@ -1107,17 +1099,17 @@ Public Class WidgetLoader
             End If
             index = 0
             While i < valuesArrayCount
-                comma = tline.IndexOf(":"c)
-                If comma < 0 Then
+                separatorAt = tline.IndexOf(":"c)
+                If separatorAt < 0 Then
                     Exit While
                 End If
-                colon = Int32.Parse(tline.Substring(0, comma))
-                index = comma + 1
-                Dim s As String = tline.Substring(index, colon)
+                elementLength = Int32.Parse(tline.Substring(0, separatorAt))
+                index = separatorAt + 1
+                Dim s As String = tline.Substring(index, elementLength)
                 list.Add(s)
                 ' The step skips the element text and its trailing space: for "3:abc 2:de",
                 ' index moves from 2 to 6, leaving "2:de".
-                index += colon + 1
+                index += elementLength + 1
                 i += 1
                 If index >= tline.Length Then
                     Exit While
@@ -1130,25 +1122,25 @@ Public Class WidgetLoader
 
     Public Function ControlPointToClient(ByVal ctrl As Control) As Point
         Dim form As Form = surface.DesignForm
-        Dim widePoint As Point
+        Dim formOrigin As Point
         Dim p1 As New Point(0, 0)
 
-        widePoint = form.PointToScreen(p1)
+        formOrigin = form.PointToScreen(p1)
         Dim controlPoint As Point = ctrl.PointToScreen(New Point(0, 0))
         ' The result is the control's client origin relative to the design form's client
         ' origin. For example, a form client at screen point (100, 50) and a control at (130,
         ' 90) give (30, 40).
-        p1 = New Point(controlPoint.X - widePoint.X, controlPoint.Y - widePoint.Y)
+        p1 = New Point(controlPoint.X - formOrigin.X, controlPoint.Y - formOrigin.Y)
         Return p1
     End Function
 
     Public Function ClientPointToControl(ByVal clientPoint As Point, ByVal ctrl As Control) As Point
         If surface.DesignForm IsNot Nothing Then
             Dim form As Form = surface.DesignForm
-            Dim widePoint As Point
+            Dim formOrigin As Point
             Dim p1 As New Point(0, 0)
-            widePoint = form.PointToScreen(p1)
-            Dim controlPoint As New Point(clientPoint.X + widePoint.X, clientPoint.Y + widePoint.Y)
+            formOrigin = form.PointToScreen(p1)
+            Dim controlPoint As New Point(clientPoint.X + formOrigin.X, clientPoint.Y + formOrigin.Y)
             ' This is the reverse of ControlPointToClient, into ctrl's client coordinates.
             ' Without a design form the point comes back unchanged.
             Return ctrl.PointToClient(controlPoint)
@@ -1161,19 +1153,19 @@ Public Class WidgetLoader
     Private Function ParseIntegerArray(ByVal attributeLine As String) As Integer()
         Dim valuesArrayCount As Integer
         Dim list As New List(Of Integer)
-        Dim comma As Integer, colon As Integer
+        Dim separatorAt As Integer, elementLength As Integer
         Dim index As Integer = 0
-        comma = attributeLine.IndexOf(" "c)
-        colon = 0
-        valuesArrayCount = Int32.Parse(attributeLine.Substring(index, (comma - index)))
-        Dim stringLength As Integer = 0
+        separatorAt = attributeLine.IndexOf(" "c)
+        elementLength = 0
+        valuesArrayCount = Int32.Parse(attributeLine.Substring(index, (separatorAt - index)))
+        Dim wordCount As Integer = 0
         Dim i As Integer = 0
-        Dim tline As String = attributeLine.Substring(comma + 1)
+        Dim tline As String = attributeLine.Substring(separatorAt + 1)
         Dim sValues As String = tline.Substring(0)
         ' Numeric elements are split on spaces. The length before each colon is parsed but
         ' only the text after it is used: "2 1:5 2:12" gives {5, 12}.
         Dim words() As String = sValues.Split(New Char() {" "c}, System.StringSplitOptions.RemoveEmptyEntries)
-        stringLength = words.Length
+        wordCount = words.Length
 
         While (i < valuesArrayCount)
             If i > 0 Then
@@ -1182,13 +1174,13 @@ Public Class WidgetLoader
                 If tline IsNot Nothing Then
                     sValues = tline.Substring(0)
                     words = sValues.Split(New Char() {" "c}, System.StringSplitOptions.RemoveEmptyEntries)
-                    stringLength = words.Length
+                    wordCount = words.Length
                 End If
             End If
-            For s As Integer = 0 To stringLength - 1
-                comma = words(s).IndexOf(":"c)
-                colon = Int32.Parse(words(s).Substring(0, comma))
-                Dim value As Int32 = Int32.Parse(words(s).Substring(comma + 1))
+            For s As Integer = 0 To wordCount - 1
+                separatorAt = words(s).IndexOf(":"c)
+                elementLength = Int32.Parse(words(s).Substring(0, separatorAt))
+                Dim value As Int32 = Int32.Parse(words(s).Substring(separatorAt + 1))
                 list.Add(value)
                 i += 1
             Next
@@ -1199,17 +1191,17 @@ Public Class WidgetLoader
     Private Function ParseDoubleArray(ByVal attributeLine As String) As Double()
         Dim valuesArrayCount As Integer
         Dim list As New List(Of Double)
-        Dim comma As Integer, colon As Integer
+        Dim separatorAt As Integer, elementLength As Integer
         Dim index As Integer = 0
-        comma = attributeLine.IndexOf(" "c)
-        colon = 0
-        valuesArrayCount = Int32.Parse(attributeLine.Substring(index, (comma - index)))
-        Dim stringLength As Integer = 0
+        separatorAt = attributeLine.IndexOf(" "c)
+        elementLength = 0
+        valuesArrayCount = Int32.Parse(attributeLine.Substring(index, (separatorAt - index)))
+        Dim wordCount As Integer = 0
         Dim i As Integer = 0
-        Dim tline As String = attributeLine.Substring(comma + 1)
+        Dim tline As String = attributeLine.Substring(separatorAt + 1)
         Dim sValues As String = tline.Substring(0)
         Dim words() As String = sValues.Split(New Char() {" "c}, System.StringSplitOptions.RemoveEmptyEntries)
-        stringLength = words.Length
+        wordCount = words.Length
 
         While (i < valuesArrayCount)
             If i > 0 Then
@@ -1217,13 +1209,13 @@ Public Class WidgetLoader
                 If tline IsNot Nothing Then
                     sValues = tline.Substring(0)
                     words = sValues.Split(New Char() {" "c}, System.StringSplitOptions.RemoveEmptyEntries)
-                    stringLength = words.Length
+                    wordCount = words.Length
                 End If
             End If
-            For s As Integer = 0 To stringLength - 1
-                comma = words(s).IndexOf(":"c)
-                colon = Int32.Parse(words(s).Substring(0, comma))
-                Dim value As Double = Double.Parse(words(s).Substring(comma + 1))
+            For s As Integer = 0 To wordCount - 1
+                separatorAt = words(s).IndexOf(":"c)
+                elementLength = Int32.Parse(words(s).Substring(0, separatorAt))
+                Dim value As Double = Double.Parse(words(s).Substring(separatorAt + 1))
                 list.Add(value)
                 i += 1
             Next
@@ -1234,17 +1226,17 @@ Public Class WidgetLoader
     Private Function ParseSingleArray(ByVal attributeLine As String) As Single()
         Dim valuesArrayCount As Integer
         Dim list As New List(Of Single)
-        Dim comma As Integer, colon As Integer
+        Dim separatorAt As Integer, elementLength As Integer
         Dim index As Integer = 0
-        comma = attributeLine.IndexOf(" "c)
-        colon = 0
-        valuesArrayCount = Int32.Parse(attributeLine.Substring(index, (comma - index)))
-        Dim stringLength As Integer = 0
+        separatorAt = attributeLine.IndexOf(" "c)
+        elementLength = 0
+        valuesArrayCount = Int32.Parse(attributeLine.Substring(index, (separatorAt - index)))
+        Dim wordCount As Integer = 0
         Dim i As Integer = 0
-        Dim tline As String = attributeLine.Substring(comma + 1)
+        Dim tline As String = attributeLine.Substring(separatorAt + 1)
         Dim sValues As String = tline.Substring(0)
         Dim words() As String = sValues.Split(New Char() {" "c}, System.StringSplitOptions.RemoveEmptyEntries)
-        stringLength = words.Length
+        wordCount = words.Length
 
         While (i < valuesArrayCount)
             If i > 0 Then
@@ -1252,13 +1244,13 @@ Public Class WidgetLoader
                 If tline IsNot Nothing Then
                     sValues = tline.Substring(0)
                     words = sValues.Split(New Char() {" "c}, System.StringSplitOptions.RemoveEmptyEntries)
-                    stringLength = words.Length
+                    wordCount = words.Length
                 End If
             End If
-            For s As Integer = 0 To stringLength - 1
-                comma = words(s).IndexOf(":"c)
-                colon = Int32.Parse(words(s).Substring(0, comma))
-                Dim value As Single = Single.Parse(words(s).Substring(comma + 1))
+            For s As Integer = 0 To wordCount - 1
+                separatorAt = words(s).IndexOf(":"c)
+                elementLength = Int32.Parse(words(s).Substring(0, separatorAt))
+                Dim value As Single = Single.Parse(words(s).Substring(separatorAt + 1))
                 list.Add(value)
                 i += 1
             Next
@@ -1278,21 +1270,21 @@ Public Class WidgetLoader
         Dim sFontDef As String = String.Empty
         Dim index As Integer = 0
 
-        Dim comma As Integer = attributeLine.IndexOf(":"c)
+        Dim separatorAt As Integer = attributeLine.IndexOf(":"c)
         ' The format is "len:W BY H[,FLAGS]". For example, "12:8 BY 12,BOLD" gives height 12
         ' and bold. The flags are found with Contains, so their order and the lack of
         ' separators do not matter.
-        length = Int32.Parse(attributeLine.Substring(0, comma))
-        sFontDef = attributeLine.Substring(comma + 1)
-        comma = sFontDef.IndexOf(" BY ")
-        fontWidth = Int32.Parse(sFontDef.Substring(0, comma))
-        index = comma + 4
-        comma = sFontDef.IndexOf(",")
-        If comma < 0 Then
+        length = Int32.Parse(attributeLine.Substring(0, separatorAt))
+        sFontDef = attributeLine.Substring(separatorAt + 1)
+        separatorAt = sFontDef.IndexOf(" BY ")
+        fontWidth = Int32.Parse(sFontDef.Substring(0, separatorAt))
+        index = separatorAt + 4
+        separatorAt = sFontDef.IndexOf(",")
+        If separatorAt < 0 Then
             fontHeight = Int32.Parse(sFontDef.Substring(index))
         Else
-            fontHeight = Integer.Parse(sFontDef.Substring(index, comma - index))
-            sFontDef = sFontDef.Substring(comma + 1)
+            fontHeight = Integer.Parse(sFontDef.Substring(index, separatorAt - index))
+            sFontDef = sFontDef.Substring(separatorAt + 1)
             bUnderline = sFontDef.Contains("UNDERLINE")
             bBold = sFontDef.Contains("BOLD")
             bItalic = sFontDef.Contains("ITALIC")
@@ -1310,11 +1302,11 @@ Public Class WidgetLoader
         If bItalic Then
             fs = fs Or FontStyle.Italic
         End If
-        Dim bt As Byte = 0
+        Dim charSet As Byte = 0
         If bKatakana Then
             ' Character set 128 stands for KATAKANA and matches the GdiCharSet test in
             ' WriteFontDefinition.
-            bt = 128
+            charSet = 128
         End If
 
         Dim ff As FontFamily
@@ -1328,8 +1320,7 @@ Public Class WidgetLoader
         End Try
 
         ' The height is applied in pixels.
-        Dim f As New Font(ff, fontHeight, fs, GraphicsUnit.Pixel, bt)
-        Return f
+        Return New Font(ff, fontHeight, fs, GraphicsUnit.Pixel, charSet)
     End Function
 
     Private Function WriteFontDefinition(ByVal font As Drawing.Font) As String
@@ -1372,7 +1363,7 @@ Public Class WidgetLoader
     Private widgetIDs As New List(Of WidgetControl.IWidget)
     Private surface As HostSurface
     Private fileName As String
-    Private defaultValueTypes As New Dictionary(Of String, Object)
+    Private defaultInstances As New Dictionary(Of String, Object)
     ''' <summary>
     ''' Entries are lower-case because names are compared after ToLower.
     ''' </summary>
