@@ -106,7 +106,7 @@ Public Class WDateTimePicker
     ''' </summary>
     Public Function AddToParent(ByVal parent As Object) As Errors Implements IWidget.AddToParent
         ''This is handled by the panel that hosts this
-        Return Errors.THEN_CW_STATUS_NOT_SUPPORTED
+        Return Errors.ERR_BPLUS_NOTIMPLEMENTED
     End Function
     ''' <summary>
     ''' Returns the Widget name

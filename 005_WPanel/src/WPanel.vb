@@ -57,8 +57,8 @@ Public Class WPanel
         End Get
     End Property
     Public Function AddToParent(ByVal parent As Object) As WidgetControl.Errors Implements WidgetControl.IWidget.AddToParent
-        ' Always returns BPW_INVALID_ADDTOPARENT and attaches nothing.
-        Return Errors.BPW_INVALID_ADDTOPARENT
+        ' Always returns ERR_BPLUS_NOTIMPLEMENTED and attaches nothing: the caller adds the panel.
+        Return Errors.ERR_BPLUS_NOTIMPLEMENTED
     End Function
     Shared ReadOnly Property WidgetName() As String
         Get

@@ -104,8 +104,8 @@ Public Class WLinkLabel
     End Property
 
     Public Function AddToParent(ByVal parent As Object) As Errors Implements IWidget.AddToParent
-        ' This widget cannot contain other widgets. Every call reports an invalid parent.
-        Return Errors.E__INVALID_PARENT
+        ' Attaching is left to the caller, which adds the control to the parent itself.
+        Return Errors.ERR_BPLUS_NOTIMPLEMENTED
     End Function
 
     Public Shared ReadOnly Property WidgetName() As String
