@@ -445,7 +445,7 @@ Public Class WPanel
         End Set
     End Property
 
-    Private m_backgroundImage As String = ""
+    Private m_BackgroundBitmap As String = ""
     <System.ComponentModel.Editor(GetType(System.Windows.Forms.Design.FileNameEditor), GetType(System.Drawing.Design.UITypeEditor))> _
     Public Property BackgroundBitmap() As String
         ' Name of the file that defines the panel background
@@ -457,19 +457,19 @@ Public Class WPanel
         ' create an image from the file
         ' associate image with BackgroundImage property        -- this property does actual drawing on the screen
         Get
-            Return m_backgroundImage
+            Return m_BackgroundBitmap
         End Get
         Set(ByVal value As String)
             ' Nothing or an empty name clears the image. A missing file reports BPW_FILE_NOT_FOUND
             ' and keeps both the previous name and the previous image.
             If value Is Nothing Or value = "" Then
-                m_backgroundImage = ""
+                m_BackgroundBitmap = ""
                 ' The replaced image is disposed, which also releases its file.
                 If Me.BackgroundImage IsNot Nothing Then Me.BackgroundImage.Dispose()
                 Me.BackgroundImage = Nothing
             ElseIf My.Computer.FileSystem.FileExists(value) Then
-                m_backgroundImage = value
-                Dim anImage As Image = Image.FromFile(m_backgroundImage)
+                m_BackgroundBitmap = value
+                Dim anImage As Image = Image.FromFile(m_BackgroundBitmap)
                 If Me.BackgroundImage IsNot Nothing Then Me.BackgroundImage.Dispose()
                 Me.BackgroundImage = anImage
                 ' Refresh forces an immediate repaint with the new image.
