@@ -213,8 +213,8 @@ Public Class WPanel
             ' hides the form and hands focus to the host window. ApplicationFocus is set to the
             ' opposite of the value. The panel must be on a form, since FindForm's result is used
             ' directly.
-            Dim conform As ContainedForm = TryCast(ImmediateParentForm, ContainedForm)
-            If conform IsNot Nothing Then conform.ApplicationFocus = (Not value)
+            Dim cf As ContainedForm = TryCast(ImmediateParentForm, ContainedForm)
+            If cf IsNot Nothing Then cf.ApplicationFocus = (Not value)
             If value = False Then
                 ImmediateParentForm.Show()
                 MyBase.Focus()
@@ -410,9 +410,9 @@ Public Class WPanel
             End If
         End Get
         Set(ByVal Value As String)
-            Dim aryLocalArray As New List(Of String)
-            aryLocalArray.Add(Value)
-            SystemMenu = aryLocalArray.ToArray()
+            Dim menu As New List(Of String)
+            menu.Add(Value)
+            SystemMenu = menu.ToArray()
         End Set
     End Property
 

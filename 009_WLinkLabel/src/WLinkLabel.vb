@@ -256,10 +256,10 @@ Public Class WLinkLabel
             ' The setter's sense is inverted. True hands focus back to the host window and
             ' hides the parent form. False shows the form and focuses this control.
             ' ApplicationFocus is kept as the opposite of Value.
-            Dim ParentForm As ContainedForm = TryCast(ImmediateParentForm, ContainedForm)
+            Dim cf As ContainedForm = TryCast(ImmediateParentForm, ContainedForm)
 
-            If Not ParentForm Is Nothing Then
-                ParentForm.ApplicationFocus = Not Value
+            If Not cf Is Nothing Then
+                cf.ApplicationFocus = Not Value
             End If
 
             ' Show and Hide assume the control is on a form. If FindForm returns Nothing, both
