@@ -701,7 +701,7 @@ Public Class WLinkLabel
         End Set
     End Property
 
-    Private Sub WLabel_MouseClick(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Me.MouseClick
+    Private Sub WLinkLabel_MouseClick(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Me.MouseClick
         ' Context help on right click depends on the global ShowContextHelpOnRightClick
         ' switch. Focus still moves afterwards.
         If e.Button = Windows.Forms.MouseButtons.Right AndAlso _
@@ -746,7 +746,7 @@ Public Class WLinkLabel
         MyBase.OnKeyDown(e)
     End Sub
 
-    Private Sub WLabel_Paint(ByVal sender As Object, ByVal e As PaintEventArgs) Handles Me.Paint
+    Private Sub WLinkLabel_Paint(ByVal sender As Object, ByVal e As PaintEventArgs) Handles Me.Paint
         ' Draw border
         If m_border Then
             ' The rectangle is one pixel smaller in each direction so the right and bottom
