@@ -557,26 +557,26 @@ Public Class WLinkLabel
             Return justify
         End Get
         Set(ByVal Value As String)
-            Dim VALign As String = "CENTER"
-            Dim HZAlign As String = "MIDDLE"
+            Dim horizontalAlign As String = "CENTER"
+            Dim verticalAlign As String = "MIDDLE"
 
             ' Tokens are matched exactly, with no trimming or case folding, so "TOP, LEFT" or
             ' "top,left" leaves the missing part at its default. A token that matches nothing
             ' is ignored, and a later token of the same group overrides an earlier one.
-            ' HZAlign collects the row word and VALign the column word. For example,
+            ' verticalAlign collects the row word and horizontalAlign the column word. For example,
             ' "LEFT,TOP" gives TopLeft, "RIGHT" gives MiddleRight, and an empty string gives
             ' MiddleCenter. A Nothing value throws on Split.
             Dim values() As String = Value.Split(New Char() {","c})
             For Each val As String In values
                 Select Case val
                     Case "BOTTOM", "MIDDLE", "TOP"
-                        HZAlign = val
+                        verticalAlign = val
                     Case "LEFT", "CENTER", "RIGHT"
-                        VALign = val
+                        horizontalAlign = val
                 End Select
             Next
 
-            Select Case HZAlign + "," + VALign
+            Select Case verticalAlign + "," + horizontalAlign
                 Case "BOTTOM,CENTER" : TextAlign = System.Drawing.ContentAlignment.BottomCenter
                 Case "BOTTOM,LEFT" : TextAlign = System.Drawing.ContentAlignment.BottomLeft
                 Case "BOTTOM,RIGHT" : TextAlign = System.Drawing.ContentAlignment.BottomRight
