@@ -147,22 +147,21 @@ Public Class WLinkLabel
 #Region "ICustomTypeDescriptor Implementation"
 
     Private Function FilterProperties(ByVal pdc As PropertyDescriptorCollection) As PropertyDescriptorCollection
-        Dim FilterArray As New List(Of String)
+        Dim visibleNames As New List(Of String)
         For Each propname As String In VisibleProperties
-            FilterArray.Add(propname)
+            visibleNames.Add(propname)
         Next
 
-        ' Create a new collection object PropertyDescriptorColleciton
         Dim pdcnew As New PropertyDescriptorCollection(New PropertyDescriptor() {})
 
         ' Iterate through the PropertyDescriptorCollection passed in and 
-        ' add the PropertyDescriptor elements to the FilterClass collection 
-        ' if the property appears in the Filter array.
+        ' add the PropertyDescriptor elements to the new collection
+        ' if the property appears in visibleNames.
         For Each propdesc As PropertyDescriptor In pdc
             ' Name is listed in VisibleProperties but carries Browsable(False), so it is
             ' dropped here. PropertyNames still reports it. The result keeps the order of the
             ' incoming collection, not the order of the list.
-            If FilterArray.Contains(propdesc.Name) AndAlso propdesc.IsBrowsable Then
+            If visibleNames.Contains(propdesc.Name) AndAlso propdesc.IsBrowsable Then
                 ' The same descriptor is never added twice, even if the incoming collection
                 ' repeats it.
                 If Not pdcnew.Contains(propdesc) Then
