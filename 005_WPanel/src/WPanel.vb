@@ -333,8 +333,7 @@ Public Class WPanel
         Get
             ' Built from the shadowed Width and Height, so Size reads and writes go through the
             ' dialog size rules. Width is set before Height.
-            Dim panelSize As New System.Drawing.Size(Me.Width, Me.Height)
-            Return panelSize
+            Return New System.Drawing.Size(Me.Width, Me.Height)
         End Get
         Set(ByVal value As System.Drawing.Size)
             Me.Width = value.Width
@@ -603,8 +602,7 @@ Public Class WPanel
         Get
             ' AutoScrollPosition reads zero or negative once scrolled, so the origin is zero or
             ' negative. For example, X -250 with 5-pixel units gives -50.
-            Dim iXOrigin As Integer = AutoScrollPosition.X / ScrollWidthUnits
-            Return iXOrigin
+            Return AutoScrollPosition.X / ScrollWidthUnits
         End Get
         Set(ByVal value As Integer)
             ' Only 0 through -32768 are accepted. The WinForms AutoScrollPosition setter takes
@@ -621,8 +619,7 @@ Public Class WPanel
 
     Public Property ScrollYOrigin() As Integer
         Get
-            Dim iYOrigin As Integer = AutoScrollPosition.Y / ScrollHeightUnits
-            Return iYOrigin
+            Return AutoScrollPosition.Y / ScrollHeightUnits
         End Get
         Set(ByVal value As Integer)
             If value > 0 Or value < -32768 Then

@@ -120,8 +120,7 @@ Public Class WLinkLabel
             Return WidgetManagement.WidgetGetFontSpec(m_hFont)
         End Get
         Set(ByVal Value As String)
-            Dim mfont As Font = WidgetManagement.WidgetCreateFont(Value, m_hFont)
-            Font = mfont
+            Font = WidgetManagement.WidgetCreateFont(Value, m_hFont)
         End Set
     End Property
 
@@ -621,11 +620,10 @@ Public Class WLinkLabel
 
     Public Property RVALUE() As Double
         Get
-            Dim temp As String = Value
             Dim result As Double = 0
             ' Parsing uses the current culture. Text that does not parse reads as 0, which
             ' cannot be told apart from a real zero.
-            Double.TryParse(temp, result)
+            Double.TryParse(Value, result)
             Return result
         End Get
         Set(ByVal Value As Double)
@@ -639,15 +637,12 @@ Public Class WLinkLabel
 
     Public Property IVALUE() As Integer
         Get
-            Dim temp As String = Value
-            Dim result As Int32 = 0
             Dim doubleresult As Double = 0
-            Double.TryParse(temp, doubleresult)
+            Double.TryParse(Value, doubleresult)
             ' CInt rounds half to even, so "2.5" reads as 2 and "3.5" as 4. A text value
             ' outside the Int32 range throws OverflowException instead of clipping. Text that
             ' does not parse reads as 0.
-            result = CInt(doubleresult)
-            Return result
+            Return CInt(doubleresult)
         End Get
         Set(ByVal Value As Integer)
             Me.Value = Value.ToString
