@@ -57,8 +57,8 @@ Public Class WPanel
         End Get
     End Property
     Public Function AddToParent(ByVal parent As Object) As WidgetControl.Errors Implements WidgetControl.IWidget.AddToParent
-        ' Always returns BPW_INVALID_ADDTOPARENT and attaches nothing.
-        Return Errors.BPW_INVALID_ADDTOPARENT
+        ' Always returns ERR_BPLUS_NOTIMPLEMENTED and attaches nothing: the caller adds the panel.
+        Return Errors.ERR_BPLUS_NOTIMPLEMENTED
     End Function
     Shared ReadOnly Property WidgetName() As String
         Get
@@ -213,8 +213,8 @@ Public Class WPanel
             ' hides the form and hands focus to the host window. ApplicationFocus is set to the
             ' opposite of the value. The panel must be on a form, since FindForm's result is used
             ' directly.
-            Dim conform As ContainedForm = TryCast(ImmediateParentForm, ContainedForm)
-            If conform IsNot Nothing Then conform.ApplicationFocus = (Not value)
+            Dim cf As ContainedForm = TryCast(ImmediateParentForm, ContainedForm)
+            If cf IsNot Nothing Then cf.ApplicationFocus = (Not value)
             If value = False Then
                 ImmediateParentForm.Show()
                 MyBase.Focus()
@@ -333,8 +333,7 @@ Public Class WPanel
         Get
             ' Built from the shadowed Width and Height, so Size reads and writes go through the
             ' dialog size rules. Width is set before Height.
-            Dim panelSize As New System.Drawing.Size(Me.Width, Me.Height)
-            Return panelSize
+            Return New System.Drawing.Size(Me.Width, Me.Height)
         End Get
         Set(ByVal value As System.Drawing.Size)
             Me.Width = value.Width
@@ -410,9 +409,9 @@ Public Class WPanel
             End If
         End Get
         Set(ByVal Value As String)
-            Dim aryLocalArray As New List(Of String)
-            aryLocalArray.Add(Value)
-            SystemMenu = aryLocalArray.ToArray()
+            Dim menu As New List(Of String)
+            menu.Add(Value)
+            SystemMenu = menu.ToArray()
         End Set
     End Property
 
@@ -445,7 +444,7 @@ Public Class WPanel
         End Set
     End Property
 
-    Private m_backgroundImage As String = ""
+    Private m_BackgroundBitmap As String = ""
     <System.ComponentModel.Editor(GetType(System.Windows.Forms.Design.FileNameEditor), GetType(System.Drawing.Design.UITypeEditor))> _
     Public Property BackgroundBitmap() As String
         ' Name of the file that defines the panel background
@@ -457,19 +456,19 @@ Public Class WPanel
         ' create an image from the file
         ' associate image with BackgroundImage property        -- this property does actual drawing on the screen
         Get
-            Return m_backgroundImage
+            Return m_BackgroundBitmap
         End Get
         Set(ByVal value As String)
             ' Nothing or an empty name clears the image. A missing file reports BPW_FILE_NOT_FOUND
             ' and keeps both the previous name and the previous image.
             If value Is Nothing Or value = "" Then
-                m_backgroundImage = ""
+                m_BackgroundBitmap = ""
                 ' The replaced image is disposed, which also releases its file.
                 If Me.BackgroundImage IsNot Nothing Then Me.BackgroundImage.Dispose()
                 Me.BackgroundImage = Nothing
             ElseIf My.Computer.FileSystem.FileExists(value) Then
-                m_backgroundImage = value
-                Dim anImage As Image = Image.FromFile(m_backgroundImage)
+                m_BackgroundBitmap = value
+                Dim anImage As Image = Image.FromFile(m_BackgroundBitmap)
                 If Me.BackgroundImage IsNot Nothing Then Me.BackgroundImage.Dispose()
                 Me.BackgroundImage = anImage
                 ' Refresh forces an immediate repaint with the new image.
@@ -603,8 +602,7 @@ Public Class WPanel
         Get
             ' AutoScrollPosition reads zero or negative once scrolled, so the origin is zero or
             ' negative. For example, X -250 with 5-pixel units gives -50.
-            Dim iXOrigin As Integer = AutoScrollPosition.X / ScrollWidthUnits
-            Return iXOrigin
+            Return AutoScrollPosition.X / ScrollWidthUnits
         End Get
         Set(ByVal value As Integer)
             ' Only 0 through -32768 are accepted. The WinForms AutoScrollPosition setter takes
@@ -621,8 +619,7 @@ Public Class WPanel
 
     Public Property ScrollYOrigin() As Integer
         Get
-            Dim iYOrigin As Integer = AutoScrollPosition.Y / ScrollHeightUnits
-            Return iYOrigin
+            Return AutoScrollPosition.Y / ScrollHeightUnits
         End Get
         Set(ByVal value As Integer)
             If value > 0 Or value < -32768 Then

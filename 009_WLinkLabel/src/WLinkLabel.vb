@@ -104,8 +104,8 @@ Public Class WLinkLabel
     End Property
 
     Public Function AddToParent(ByVal parent As Object) As Errors Implements IWidget.AddToParent
-        ' This widget cannot contain other widgets. Every call reports an invalid parent.
-        Return Errors.E__INVALID_PARENT
+        ' Attaching is left to the caller, which adds the control to the parent itself.
+        Return Errors.ERR_BPLUS_NOTIMPLEMENTED
     End Function
 
     Public Shared ReadOnly Property WidgetName() As String
@@ -120,8 +120,7 @@ Public Class WLinkLabel
             Return WidgetManagement.WidgetGetFontSpec(m_hFont)
         End Get
         Set(ByVal Value As String)
-            Dim mfont As Font = WidgetManagement.WidgetCreateFont(Value, m_hFont)
-            Font = mfont
+            Font = WidgetManagement.WidgetCreateFont(Value, m_hFont)
         End Set
     End Property
 
@@ -147,22 +146,21 @@ Public Class WLinkLabel
 #Region "ICustomTypeDescriptor Implementation"
 
     Private Function FilterProperties(ByVal pdc As PropertyDescriptorCollection) As PropertyDescriptorCollection
-        Dim FilterArray As New List(Of String)
+        Dim visibleNames As New List(Of String)
         For Each propname As String In VisibleProperties
-            FilterArray.Add(propname)
+            visibleNames.Add(propname)
         Next
 
-        ' Create a new collection object PropertyDescriptorColleciton
         Dim pdcnew As New PropertyDescriptorCollection(New PropertyDescriptor() {})
 
         ' Iterate through the PropertyDescriptorCollection passed in and 
-        ' add the PropertyDescriptor elements to the FilterClass collection 
-        ' if the property appears in the Filter array.
+        ' add the PropertyDescriptor elements to the new collection
+        ' if the property appears in visibleNames.
         For Each propdesc As PropertyDescriptor In pdc
             ' Name is listed in VisibleProperties but carries Browsable(False), so it is
             ' dropped here. PropertyNames still reports it. The result keeps the order of the
             ' incoming collection, not the order of the list.
-            If FilterArray.Contains(propdesc.Name) AndAlso propdesc.IsBrowsable Then
+            If visibleNames.Contains(propdesc.Name) AndAlso propdesc.IsBrowsable Then
                 ' The same descriptor is never added twice, even if the incoming collection
                 ' repeats it.
                 If Not pdcnew.Contains(propdesc) Then
@@ -256,10 +254,10 @@ Public Class WLinkLabel
             ' The setter's sense is inverted. True hands focus back to the host window and
             ' hides the parent form. False shows the form and focuses this control.
             ' ApplicationFocus is kept as the opposite of Value.
-            Dim ParentForm As ContainedForm = TryCast(ImmediateParentForm, ContainedForm)
+            Dim cf As ContainedForm = TryCast(ImmediateParentForm, ContainedForm)
 
-            If Not ParentForm Is Nothing Then
-                ParentForm.ApplicationFocus = Not Value
+            If Not cf Is Nothing Then
+                cf.ApplicationFocus = Not Value
             End If
 
             ' Show and Hide assume the control is on a form. If FindForm returns Nothing, both
@@ -557,26 +555,26 @@ Public Class WLinkLabel
             Return justify
         End Get
         Set(ByVal Value As String)
-            Dim VALign As String = "CENTER"
-            Dim HZAlign As String = "MIDDLE"
+            Dim horizontalAlign As String = "CENTER"
+            Dim verticalAlign As String = "MIDDLE"
 
             ' Tokens are matched exactly, with no trimming or case folding, so "TOP, LEFT" or
             ' "top,left" leaves the missing part at its default. A token that matches nothing
             ' is ignored, and a later token of the same group overrides an earlier one.
-            ' HZAlign collects the row word and VALign the column word. For example,
+            ' verticalAlign collects the row word and horizontalAlign the column word. For example,
             ' "LEFT,TOP" gives TopLeft, "RIGHT" gives MiddleRight, and an empty string gives
             ' MiddleCenter. A Nothing value throws on Split.
             Dim values() As String = Value.Split(New Char() {","c})
             For Each val As String In values
                 Select Case val
                     Case "BOTTOM", "MIDDLE", "TOP"
-                        HZAlign = val
+                        verticalAlign = val
                     Case "LEFT", "CENTER", "RIGHT"
-                        VALign = val
+                        horizontalAlign = val
                 End Select
             Next
 
-            Select Case HZAlign + "," + VALign
+            Select Case verticalAlign + "," + horizontalAlign
                 Case "BOTTOM,CENTER" : TextAlign = System.Drawing.ContentAlignment.BottomCenter
                 Case "BOTTOM,LEFT" : TextAlign = System.Drawing.ContentAlignment.BottomLeft
                 Case "BOTTOM,RIGHT" : TextAlign = System.Drawing.ContentAlignment.BottomRight
@@ -622,11 +620,10 @@ Public Class WLinkLabel
 
     Public Property RVALUE() As Double
         Get
-            Dim temp As String = Value
             Dim result As Double = 0
             ' Parsing uses the current culture. Text that does not parse reads as 0, which
             ' cannot be told apart from a real zero.
-            Double.TryParse(temp, result)
+            Double.TryParse(Value, result)
             Return result
         End Get
         Set(ByVal Value As Double)
@@ -640,15 +637,12 @@ Public Class WLinkLabel
 
     Public Property IVALUE() As Integer
         Get
-            Dim temp As String = Value
-            Dim result As Int32 = 0
             Dim doubleresult As Double = 0
-            Double.TryParse(temp, doubleresult)
+            Double.TryParse(Value, doubleresult)
             ' CInt rounds half to even, so "2.5" reads as 2 and "3.5" as 4. A text value
             ' outside the Int32 range throws OverflowException instead of clipping. Text that
             ' does not parse reads as 0.
-            result = CInt(doubleresult)
-            Return result
+            Return CInt(doubleresult)
         End Get
         Set(ByVal Value As Integer)
             Me.Value = Value.ToString
@@ -701,7 +695,7 @@ Public Class WLinkLabel
         End Set
     End Property
 
-    Private Sub WLabel_MouseClick(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Me.MouseClick
+    Private Sub WLinkLabel_MouseClick(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Me.MouseClick
         ' Context help on right click depends on the global ShowContextHelpOnRightClick
         ' switch. Focus still moves afterwards.
         If e.Button = Windows.Forms.MouseButtons.Right AndAlso _
@@ -746,7 +740,7 @@ Public Class WLinkLabel
         MyBase.OnKeyDown(e)
     End Sub
 
-    Private Sub WLabel_Paint(ByVal sender As Object, ByVal e As PaintEventArgs) Handles Me.Paint
+    Private Sub WLinkLabel_Paint(ByVal sender As Object, ByVal e As PaintEventArgs) Handles Me.Paint
         ' Draw border
         If m_border Then
             ' The rectangle is one pixel smaller in each direction so the right and bottom
