@@ -1345,7 +1345,6 @@ Partial Public Class WXYGraph
         End Set
     End Property
 
-    ' Note8701
     <Category("Data")> _
     Public Property TickOrigin() As Double
         Get
@@ -1404,7 +1403,6 @@ Partial Public Class WXYGraph
     End Property
 
     '
-    ' Note8802
     ' When an x coordinate is added to the graph, we need to check
     ' if the x axis is autoscaled.
     Public Property XData() As Single()
@@ -1482,7 +1480,6 @@ Partial Public Class WXYGraph
     End Property
 
     '
-    ' Note8802
     ' When a y coordinate is added to the graph, we need to check
     ' if the y axis is autoscaled.
     Public Property YData() As Single()
@@ -1505,7 +1502,6 @@ Partial Public Class WXYGraph
                 'Figure out the range of values
                 If Not m_YAxis.AutoScaleInitialized Then
                     m_YAxis.AutoScaleInitialized = True
-                    'Note9977
                     m_YAxis.Origin = Value(0)
                     m_YAxis.Range = m_YAxis.TickSpacing
                 End If
@@ -1552,7 +1548,6 @@ Partial Public Class WXYGraph
 #End Region
 
     '
-    ' Note8901
     ' Invalidates the data area of the image, which is
     ' useful when moving the graph origin.
     Friend Sub InvalidateGrid()
@@ -1598,7 +1593,6 @@ Partial Public Class WXYGraph
     ''' </summary>
     Private Sub UpdatePerpAxisTickHeight()
         '
-        ' Note6052
         ' If we're not drawing ticks on the axis, don't reserve any space in the image
         ' for them.  If we are going to draw ticks, then reserve a chunk of space.
         If m_XAxis.ShowTicks Then
@@ -1738,7 +1732,6 @@ Partial Public Class WXYGraph
                         ' is logarithmic. Only X is read from the result.
                         tempPoint = GraphPointToScreenPoint(New PointF(CType(xMajor, Single), 1))
                         horzMajor.Add(tempPoint.X)
-                        'Note8401/Note7966
                         horzText.Add(m_XAxis.GetTickLabel(xMajor, m_XAxis.ChosenFormat))
                     Next
 
@@ -1750,7 +1743,6 @@ Partial Public Class WXYGraph
                     For Each yMajor As Double In m_YAxis.GetMajorTicks
                         tempPoint = GraphPointToScreenPoint(New PointF(1, CType(yMajor, Single)))
                         vertMajor.Add(tempPoint.Y)
-                        'Note8401/Note7966
                         vertText.Add(m_YAxis.GetTickLabel(yMajor, m_YAxis.ChosenFormat))
                     Next
                     For Each yMinor As Double In m_YAxis.GetMinorTicks
@@ -1786,7 +1778,6 @@ Partial Public Class WXYGraph
                     For Each yMajor As Double In m_YAxis.GetMajorTicks()
                         tempPoint = GraphPointToScreenPoint(New PointF(1, CType(yMajor, Single)))
                         horzMajor.Add(tempPoint.X)
-                        'Note7966
                         horzText.Add(m_YAxis.GetTickLabel(yMajor, m_YAxis.ChosenFormat))
                     Next
 
@@ -1798,7 +1789,6 @@ Partial Public Class WXYGraph
                     For Each xMajor As Double In m_XAxis.GetMajorTicks
                         tempPoint = GraphPointToScreenPoint(New PointF(CType(xMajor, Single), 1))
                         vertMajor.Add(tempPoint.Y)
-                        'Note8401/Note7966
                         vertText.Add(m_XAxis.GetTickLabel(xMajor, m_XAxis.ChosenFormat))
                     Next
 
@@ -2107,7 +2097,6 @@ Partial Public Class WXYGraph
     End Sub
 
     '
-    ' Note6611
     ' Method to draw a single trace.  This decouples DrawGrid from the Trace class
     Private Sub DrawTrace(ByVal g As Graphics, ByVal t As XYGraphTrace)
 
@@ -2162,7 +2151,6 @@ Partial Public Class WXYGraph
     ''' </summary>
     Private Sub DrawTraceLabels(ByVal g As Graphics)
         ' Draw trace labels
-        ' Note5790
         If (m_traceLines > 0) Then
             Dim beginLine As Integer = 0
             Dim beginPos As Integer = 0
@@ -3184,7 +3172,6 @@ Partial Public Class WXYGraph
                 ' (-2)^2 is 4, so each end is padded by four tick spacings. Example: origin 0,
                 ' range 10, spacing 1 give a span of -4 to 14.
                 framg = tickInc * (-2) ^ 2
-                'Note8502
                 rightCoord = leftCoord + Range + framg
                 leftCoord = leftCoord - framg
             End If
@@ -3262,7 +3249,6 @@ Partial Public Class WXYGraph
 
 
             If numFormat < XYGraphNumberFormat.Minutes Then
-                ' Note9177
                 If (Not Logarithmic) Then
                     Dim roundFinishedContainer As Double
 
@@ -3293,7 +3279,6 @@ Partial Public Class WXYGraph
                 End If
                 sigFigs = exponent - resolutionExp + 1 + 0
                 ret += sigFigs
-                ' Note8602
                 ' Based on the resolution and number format, add the number of
                 ' optional characters to the  string length
                 Select Case numFormat
@@ -3302,7 +3287,6 @@ Partial Public Class WXYGraph
                     Case XYGraphNumberFormat.Fixed
                         If (resolutionExp < 0) Then ret += 1
                         If exponent < -1 Then
-                            ' Note9735
                             ret -= (exponent + 1)
                         ElseIf (resolutionExp > 0) Then
                             ret += resolutionExp
@@ -3443,7 +3427,6 @@ Partial Public Class WXYGraph
                 If (AutoTick) Then
                     CalculateAutoTick()
                 End If
-                ' Note8503
                 UpdateDecimalPlaces()
                 UpdateChosenFormat()
                 UpdateTicks()
@@ -3593,7 +3576,7 @@ Partial Public Class WXYGraph
                     Dim ret As Double
                     Dim minorIndex As Integer
 
-                    'Note8312: Revert to pre-Win7 code to make sure that the spacing between axis
+                    ' Stepping from the origin's offset makes sure that the spacing between axis
                     ' and points is correct.
                     For datum As Double = ((-m_origin) Mod m_tickSpacing) + (m_tickOrigin Mod m_tickSpacing) To m_range Step m_tickSpacing
                         ret = datum + m_origin
@@ -3730,11 +3713,9 @@ Partial Public Class WXYGraph
             End Select
         End Function
 
-        'Note9033/Note9084
         Public Function ResExp() As Integer
             Return m_resExp
         End Function
-        'Note9033/Note9084
         Private Sub CalcResExp()
             ' Calculate optimum resolution exponent based on current graph state.
             Const MAX_RESOLUTION_EXPONENT_32BIT As Integer = 1000
@@ -3883,7 +3864,6 @@ Partial Public Class WXYGraph
                 theBcd.data(index) = System.Convert.ToChar(tempInt - baseNum)
                 index += 1
             Next
-            ' Note7762
             ' Round the number based on the significant digits in the output.
             ' Set the theBcd's significant figures 
             exp = (theBcd.exp - sigExp + 1)    ' 0.DDDDDDDDD x 10 ^ sigExp
@@ -3961,7 +3941,6 @@ Partial Public Class WXYGraph
         Private m_yData() As Single = New Single() {}
         Private m_value As New Collections.Generic.List(Of PointF)
 
-        ' Note6017
         Friend Sub New(ByVal graph As WXYGraph)
             MyBase.New
             m_graph = graph
@@ -4105,7 +4084,6 @@ Partial Public Class WXYGraph
                 If m_graph.m_traces(0).m_xdata.Length = m_yData.Length Then
                     m_value.Clear()
                     For i As Integer = 0 To m_yData.Length - 1
-                        ' Note9177
                         m_value.Add(New PointF(m_graph.m_traces(0).m_xdata(i), m_yData(i)))
                     Next
                     If (m_graph IsNot Nothing) Then
@@ -4117,7 +4095,6 @@ Partial Public Class WXYGraph
                 m_value.Clear()
 
                 For i As Integer = 0 To m_xdata.Length - 1
-                    ' Note9177
                     m_value.Add(New PointF(m_xdata(i), m_yData(i)))
                 Next
                 If (m_graph IsNot Nothing) Then
