@@ -1560,28 +1560,28 @@ Partial Public Class WXYGraph
     Private WriteOnly Property InternalMarker1X() As Double
         Set(value As Double)
             m_Marker1X = value
-            RaiseHTBEvent(0, "MARKER1 MOVED")
+            RaiseHTBEvent(Marker1MovedEvent, "MARKER1 MOVED")
         End Set
     End Property
 
     Private WriteOnly Property InternalMarker1Y() As Double
         Set(value As Double)
             m_Marker1Y = value
-            RaiseHTBEvent(0, "MARKER1 MOVED")
+            RaiseHTBEvent(Marker1MovedEvent, "MARKER1 MOVED")
         End Set
     End Property
 
     Private WriteOnly Property InternalMarker2X() As Double
         Set(value As Double)
             m_Marker2X = value
-            RaiseHTBEvent(1, "MARKER2 MOVED")
+            RaiseHTBEvent(Marker2MovedEvent, "MARKER2 MOVED")
         End Set
     End Property
 
     Private WriteOnly Property InternalMarker2Y() As Double
         Set(value As Double)
             m_Marker2Y = value
-            RaiseHTBEvent(1, "MARKER2 MOVED")
+            RaiseHTBEvent(Marker2MovedEvent, "MARKER2 MOVED")
         End Set
     End Property
 
@@ -2787,11 +2787,11 @@ Partial Public Class WXYGraph
                 If (chosenMarker = 1) Then
                     m_Marker1X = tracePoint.X
                     m_Marker1Y = tracePoint.Y
-                    RaiseHTBEvent(0, "MARKER1 MOVED")
+                    RaiseHTBEvent(Marker1MovedEvent, "MARKER1 MOVED")
                 Else
                     m_Marker2X = tracePoint.X
                     m_Marker2Y = tracePoint.Y
-                    RaiseHTBEvent(1, "MARKER2 MOVED")
+                    RaiseHTBEvent(Marker2MovedEvent, "MARKER2 MOVED")
                 End If
                 Invalidate()
             End If
