@@ -253,10 +253,10 @@ Partial Public Class WXYGraph
 
     Overloads Property Height() As Integer Implements IDialogAttributes.Height
         Get
-            Return WidgetSharedLibrary.DialogHeight(CType(Me, IWidget))
+            Return WidgetSharedLibrary.DialogHeight(Me)
         End Get
         Set(ByVal Value As Integer)
-            WidgetSharedLibrary.DialogHeight(CType(Me, IWidget)) = Value
+            WidgetSharedLibrary.DialogHeight(Me) = Value
         End Set
     End Property
 
@@ -283,7 +283,7 @@ Partial Public Class WXYGraph
             Dim h As Integer = ClientSize.Height
 
             ' For a top-level widget the inside size is the client area of the form.
-            If WidgetSharedLibrary.IsLevel0Widget(CType(Me, IWidget)) Then
+            If WidgetSharedLibrary.IsLevel0Widget(Me) Then
                 h = ImmediateParentForm.ClientSize.Height
             End If
             Return h
@@ -294,7 +294,7 @@ Partial Public Class WXYGraph
         Get
             Dim w As Integer = ClientSize.Width
 
-            If WidgetSharedLibrary.IsLevel0Widget(CType(Me, IWidget)) Then
+            If WidgetSharedLibrary.IsLevel0Widget(Me) Then
                 w = ImmediateParentForm.ClientSize.Width
             End If
             Return w
@@ -353,17 +353,17 @@ Partial Public Class WXYGraph
         Set(ByVal Value As Boolean)
             m_Visible = Value
             If Not DesignMode Then
-                WidgetSharedLibrary.Visible(CType(Me, IWidget)) = Value
+                WidgetSharedLibrary.Visible(Me) = Value
             End If
         End Set
     End Property
 
     Overloads Property Width() As Integer Implements IDialogAttributes.Width
         Get
-            Return WidgetSharedLibrary.DialogWidth(CType(Me, IWidget))
+            Return WidgetSharedLibrary.DialogWidth(Me)
         End Get
         Set(ByVal Value As Integer)
-            WidgetSharedLibrary.DialogWidth(CType(Me, IWidget)) = Value
+            WidgetSharedLibrary.DialogWidth(Me) = Value
         End Set
     End Property
 
@@ -380,19 +380,19 @@ Partial Public Class WXYGraph
 
     Overloads Property X() As Integer Implements IDialogAttributes.X
         Get
-            Return WidgetSharedLibrary.DialogX(CType(Me, IWidget))
+            Return WidgetSharedLibrary.DialogX(Me)
         End Get
         Set(ByVal Value As Integer)
-            WidgetSharedLibrary.DialogX(CType(Me, IWidget)) = Value
+            WidgetSharedLibrary.DialogX(Me) = Value
         End Set
     End Property
 
     Overloads Property Y() As Integer Implements IDialogAttributes.Y
         Get
-            Return WidgetSharedLibrary.DialogY(CType(Me, IWidget))
+            Return WidgetSharedLibrary.DialogY(Me)
         End Get
         Set(ByVal Value As Integer)
-            WidgetSharedLibrary.DialogY(CType(Me, IWidget)) = Value
+            WidgetSharedLibrary.DialogY(Me) = Value
         End Set
     End Property
 
@@ -401,46 +401,46 @@ Partial Public Class WXYGraph
 #Region "IDialogAttributes"
     Property Maximizable() As Boolean Implements IDialogAttributes.Maximizable
         Get
-            Return WidgetSharedLibrary.Maximizable(CType(Me, IWidget))
+            Return WidgetSharedLibrary.Maximizable(Me)
         End Get
         Set(ByVal Value As Boolean)
-            WidgetSharedLibrary.Maximizable(CType(Me, IWidget)) = Value
+            WidgetSharedLibrary.Maximizable(Me) = Value
         End Set
     End Property
 
     Property Minimizable() As Boolean Implements IDialogAttributes.Minimizable
         Get
-            Return WidgetSharedLibrary.Minimizable(CType(Me, IWidget))
+            Return WidgetSharedLibrary.Minimizable(Me)
         End Get
         Set(ByVal Value As Boolean)
-            WidgetSharedLibrary.Minimizable(CType(Me, IWidget)) = Value
+            WidgetSharedLibrary.Minimizable(Me) = Value
         End Set
     End Property
 
     Property Movable() As Boolean Implements IDialogAttributes.Movable
         Get
-            Return WidgetSharedLibrary.Movable(CType(Me, IWidget))
+            Return WidgetSharedLibrary.Movable(Me)
         End Get
         Set(ByVal Value As Boolean)
-            WidgetSharedLibrary.Movable(CType(Me, IWidget)) = Value
+            WidgetSharedLibrary.Movable(Me) = Value
         End Set
     End Property
 
     Property Resizable() As Boolean Implements IDialogAttributes.Resizable
         Get
-            Return WidgetSharedLibrary.Resizable(CType(Me, IWidget))
+            Return WidgetSharedLibrary.Resizable(Me)
         End Get
         Set(ByVal Value As Boolean)
-            WidgetSharedLibrary.Resizable(CType(Me, IWidget)) = Value
+            WidgetSharedLibrary.Resizable(Me) = Value
         End Set
     End Property
 
     Property SystemMenu() As String() Implements IDialogAttributes.SystemMenu
         Get
-            Return WidgetSharedLibrary.SystemMenu(CType(Me, IWidget))
+            Return WidgetSharedLibrary.SystemMenu(Me)
         End Get
         Set(ByVal Value() As String)
-            WidgetSharedLibrary.SystemMenu(CType(Me, IWidget)) = Value
+            WidgetSharedLibrary.SystemMenu(Me) = Value
         End Set
     End Property
 
@@ -473,22 +473,22 @@ Partial Public Class WXYGraph
 
     ReadOnly Property SystemMenuCount() As Integer Implements IDialogAttributes.SystemMenuCount
         Get
-            Return WidgetSharedLibrary.SystemMenuCount(CType(Me, IWidget))
+            Return WidgetSharedLibrary.SystemMenuCount(Me)
         End Get
     End Property
 
     ReadOnly Property SystemMenuEvent() As Integer Implements IDialogAttributes.SystemMenuEvent
         Get
-            Return WidgetSharedLibrary.SystemMenuEvent(CType(Me, IWidget))
+            Return WidgetSharedLibrary.SystemMenuEvent(Me)
         End Get
     End Property
 
     Overloads Property Title() As String Implements IDialogAttributes.Title
         Get
-            Return WidgetSharedLibrary.DialogTitle(CType(Me, IWidget))
+            Return WidgetSharedLibrary.DialogTitle(Me)
         End Get
         Set(ByVal Value As String)
-            WidgetSharedLibrary.DialogTitle(CType(Me, IWidget)) = Value
+            WidgetSharedLibrary.DialogTitle(Me) = Value
         End Set
     End Property
 #End Region
@@ -645,10 +645,10 @@ Partial Public Class WXYGraph
      CategoryAttribute("WindowStyle")> _
      Overloads Property Closeable() As Boolean
         Get
-            Return WidgetSharedLibrary.Closable(CType(Me, IWidget))
+            Return WidgetSharedLibrary.Closable(Me)
         End Get
         Set(ByVal Value As Boolean)
-            WidgetSharedLibrary.Closable(CType(Me, IWidget)) = Value
+            WidgetSharedLibrary.Closable(Me) = Value
         End Set
     End Property
 
@@ -3155,7 +3155,7 @@ Partial Public Class WXYGraph
                 ' On a logarithmic axis Range counts decades, so the right end is Origin *
                 ' 10^Range. Example: origin 1 and range 3 give 1000, padded by 20% to 1200, and
                 ' the left end is padded to 0.8.
-                rightCoord = Origin * Math.Exp(CType(Range, Double) * M_LN10)
+                rightCoord = Origin * Math.Exp(Range * M_LN10)
                 If Range < 0 Then
                     rightCoord = rightCoord * 0.8
                     leftCoord = leftCoord * 1.2
@@ -3651,7 +3651,7 @@ Partial Public Class WXYGraph
             If (Me.Logarithmic) Then
                 m_ratio = (m_Size.Y - (m_tickHeight * 2)) / Math.Log10(Math.Abs(GetRange))
             Else
-                m_ratio = (m_Size.Y - (m_tickHeight * 2)) / Math.Abs(CType(m_range, Double))
+                m_ratio = (m_Size.Y - (m_tickHeight * 2)) / Math.Abs(m_range)
             End If
         End Sub
 
