@@ -2057,12 +2057,12 @@ Partial Public Class WXYGraph
         ' Draw the major grid lines
         If ShowGrid <> XYGraphShowGrid.None Then
             ' Draw normal grid lines.
-            Using theBrush As New Pen(GridPen, 1)
+            Using linePen As New Pen(GridPen, 1)
                 For Each x As Integer In horzMajor
-                    g.DrawLine(theBrush, x, m_gridRect.Top, x, m_gridRect.Bottom)
+                    g.DrawLine(linePen, x, m_gridRect.Top, x, m_gridRect.Bottom)
                 Next
                 For Each y As Integer In vertMajor
-                    g.DrawLine(theBrush, m_gridRect.Left, y, m_gridRect.Right, y)
+                    g.DrawLine(linePen, m_gridRect.Left, y, m_gridRect.Right, y)
                 Next
             End Using
         End If
@@ -2070,13 +2070,13 @@ Partial Public Class WXYGraph
         ' Draw the minor grid lines
         If ShowGrid = XYGraphShowGrid.Minor Then
             ' Draw light gray grid lines.
-            Using theBrush As New Pen(ControlPaint.Light(GridPen), 1)
-                theBrush.DashStyle = DashStyle.Dot
+            Using linePen As New Pen(ControlPaint.Light(GridPen), 1)
+                linePen.DashStyle = DashStyle.Dot
                 For Each x As Integer In horzMinor
-                    g.DrawLine(theBrush, x, m_gridRect.Top, x, m_gridRect.Bottom)
+                    g.DrawLine(linePen, x, m_gridRect.Top, x, m_gridRect.Bottom)
                 Next
                 For Each y As Integer In vertMinor
-                    g.DrawLine(theBrush, m_gridRect.Left, y, m_gridRect.Right, y)
+                    g.DrawLine(linePen, m_gridRect.Left, y, m_gridRect.Right, y)
                 Next
             End Using
         End If
@@ -2147,7 +2147,7 @@ Partial Public Class WXYGraph
 
     ''' <summary>
     ''' m_traceLines and m_traceLabels come from the layout. Labels flow left to right and wrap
-    ''' after labelWidth columns.
+    ''' after labelsPerRow columns.
     ''' </summary>
     Private Sub DrawTraceLabels(ByVal g As Graphics)
         ' Draw trace labels
@@ -2167,9 +2167,9 @@ Partial Public Class WXYGraph
                 End Using
             End If
 
-            ' This is labels per row, not a pixel width. Assigning to Integer rounds half to even:
+            ' Assigning to Integer rounds half to even:
             ' 7 labels on 2 lines gives 4, and 5 on 2 gives 2.
-            Dim labelWidth As Integer = m_traceLabels / m_traceLines
+            Dim labelsPerRow As Integer = m_traceLabels / m_traceLines
 
             Using format As New StringFormat(StringFormatFlags.NoWrap)
                 format.Alignment = StringAlignment.Center
@@ -2179,14 +2179,14 @@ Partial Public Class WXYGraph
                     If Not String.IsNullOrEmpty(T.TraceLabel) AndAlso T.TraceVisible Then
                         ' Rows are 1.5 font heights tall, the same as m_textBoxHeight.
                         thisRect = New Rectangle( _
-                                            m_traceLabelRect.Left + (beginPos * CInt(m_traceLabelRect.Width / labelWidth)), _
+                                            m_traceLabelRect.Left + (beginPos * CInt(m_traceLabelRect.Width / labelsPerRow)), _
                                             m_traceLabelRect.Top + CInt(beginLine * FontHeight * 1.5), _
-                                            CInt(m_traceLabelRect.Width / labelWidth), _
+                                            CInt(m_traceLabelRect.Width / labelsPerRow), _
                                             CInt(FontHeight * 1.5))
 
                         g.DrawString(T.TraceLabel, m_LabelFont, T.TrueTraceBrush, thisRect, format)
 
-                        If (beginPos < labelWidth - 1) Then
+                        If (beginPos < labelsPerRow - 1) Then
                             beginPos += 1
                         Else
                             beginPos = 0
@@ -2329,13 +2329,13 @@ Partial Public Class WXYGraph
                 ' Draw marker slash.
             ElseIf (position = 3) Then
                 Dim rectSlash As New Rectangle(markerRect.Right + 4, pointerRect.Top, m_fontWidth, pointerRect.Height)
-                Dim rectZ2 As New Rectangle(rectSlash.Right + 4, pointerRect.Y + 4, m_fontWidth, pointerRect.Height - 8)
+                Dim pointer2Rect As New Rectangle(rectSlash.Right + 4, pointerRect.Y + 4, m_fontWidth, pointerRect.Height - 8)
 
                 Using theBrush As New SolidBrush(m_traces(m_Marker1Trace - 1).TracePen)
                     theFormat.Alignment = StringAlignment.Center
                     theFormat.LineAlignment = StringAlignment.Center
                     DrawPointer(g, m_traces(m_Marker1Trace - 1).TrueTracePen, markerRect, True)
-                    DrawPointer(g, m_traces(m_Marker2Trace - 1).TrueTracePen, rectZ2, False)
+                    DrawPointer(g, m_traces(m_Marker2Trace - 1).TrueTracePen, pointer2Rect, False)
 
                     ' Draw delta text.
                     If (Marker = XYGraphGraphMarker.Delta) Then
