@@ -3165,15 +3165,15 @@ Partial Public Class WXYGraph
                 End If
             Else
                 'Vertical or Horizontal (Cartesian)
-                Dim framg As Double
+                Dim margin As Double
                 Dim tickInc As Double
                 tickInc = TickSpacing
                 If Range < 0 Then tickInc = -tickInc
                 ' (-2)^2 is 4, so each end is padded by four tick spacings. Example: origin 0,
                 ' range 10, spacing 1 give a span of -4 to 14.
-                framg = tickInc * (-2) ^ 2
-                rightCoord = leftCoord + Range + framg
-                leftCoord = leftCoord - framg
+                margin = tickInc * (-2) ^ 2
+                rightCoord = leftCoord + Range + margin
+                leftCoord = leftCoord - margin
             End If
 
             If NumberFormat = XYGraphNumberFormat.Auto Then
@@ -3208,7 +3208,7 @@ Partial Public Class WXYGraph
         ''' the two end labels and keeps the narrowest. On a tie the earlier format is kept. As a
         ''' side effect Digits is set to the winning width, and Digits ignores widths below 3.
         ''' </summary>
-        Public Function FindBestFitFormat(ByVal left As Double, ByVal right As Double, ByVal logGlag As Boolean, ByVal decimalPlaces As Integer) As XYGraphNumberFormat
+        Public Function FindBestFitFormat(ByVal left As Double, ByVal right As Double, ByVal logFlag As Boolean, ByVal decimalPlaces As Integer) As XYGraphNumberFormat
             ' Find maximum output string lengths for format % and 3 and then determine which format is smaller and use
             ' that format as chosen format
             Dim bestFit As Integer = 0
@@ -3250,12 +3250,12 @@ Partial Public Class WXYGraph
 
             If numFormat < XYGraphNumberFormat.Minutes Then
                 If (Not Logarithmic) Then
-                    Dim roundFinishedContainer As Double
+                    Dim roundingStep As Double
 
                     ' Exp(n * ln 10) is 10^n. Rounding to that step drops digits finer than the
                     ' resolution, for example 3.14159 to 3.14 at n = -2.
-                    roundFinishedContainer = Math.Exp(CType(resolutionExp, Double) * M_LN10)
-                    d = Math.Floor(d / roundFinishedContainer + 0.5) * roundFinishedContainer
+                    roundingStep = Math.Exp(CType(resolutionExp, Double) * M_LN10)
+                    d = Math.Floor(d / roundingStep + 0.5) * roundingStep
                 End If
                 ' Zero always counts as one character.
                 If (d = 0) Then
@@ -3362,20 +3362,20 @@ Partial Public Class WXYGraph
                 Case XYGraphNumberFormat.Engineering
                     Return ToEngineeringString(d, decimalPlaces)
                 Case XYGraphNumberFormat.Minutes
-                    Dim dspn1 As System.TimeSpan
+                    Dim span As System.TimeSpan
                     ' The value is a count of seconds. Example: 4530 seconds shown in Hours gives
                     ' "1:15:30".
-                    dspn1 = System.TimeSpan.FromSeconds(d)
-                    Return CInt(Math.Floor(dspn1.TotalMinutes)).ToString & ":" & dspn1.Seconds.ToString("00")
+                    span = System.TimeSpan.FromSeconds(d)
+                    Return CInt(Math.Floor(span.TotalMinutes)).ToString & ":" & span.Seconds.ToString("00")
                 Case XYGraphNumberFormat.Hours
-                    Dim dspn2 As System.TimeSpan
-                    dspn2 = System.TimeSpan.FromSeconds(d)
-                    Return CInt(Math.Floor(dspn2.TotalHours)).ToString & ":" & dspn2.Minutes.ToString("00") & ":" & dspn2.Seconds.ToString("00")
+                    Dim span As System.TimeSpan
+                    span = System.TimeSpan.FromSeconds(d)
+                    Return CInt(Math.Floor(span.TotalHours)).ToString & ":" & span.Minutes.ToString("00") & ":" & span.Seconds.ToString("00")
                 Case XYGraphNumberFormat.Days
-                    Dim dspn3 As System.TimeSpan
-                    dspn3 = System.TimeSpan.FromSeconds(d)
-                    Return CInt(Math.Floor(dspn3.TotalDays)).ToString & ":" & dspn3.Hours.ToString("00") & ":" & dspn3.Minutes.ToString("00") & ":" & _
-                    dspn3.Seconds.ToString("00")
+                    Dim span As System.TimeSpan
+                    span = System.TimeSpan.FromSeconds(d)
+                    Return CInt(Math.Floor(span.TotalDays)).ToString & ":" & span.Hours.ToString("00") & ":" & span.Minutes.ToString("00") & ":" & _
+                    span.Seconds.ToString("00")
                 Case XYGraphNumberFormat.Clock12
                     Dim dte As System.DateTime
                     ' A default DateTime is midnight on the first day, so only the time of day is
@@ -3604,10 +3604,10 @@ Partial Public Class WXYGraph
                 m_tickSpacing = 1
             Else
                 Dim newDifference As Double = Math.Abs(m_range) / (m_Size.Y / MAJOR_TICK_PIXEL_SPACING) 'this value right here will never change.
-                ' exponent is 10 raised to the digit count of the rounded step, minus one.
+                ' powerOfTen is 10 raised to the digit count of the rounded step, minus one.
                 ' Example: 35 gives 10, so the step becomes 3.5 before snapping.
-                Dim exponent As Double = 10 ^ (CInt(newDifference).ToString.Length - 1)
-                Dim newAutoDifference As Double = newDifference / exponent
+                Dim powerOfTen As Double = 10 ^ (CInt(newDifference).ToString.Length - 1)
+                Dim newAutoDifference As Double = newDifference / powerOfTen
                 Dim count As Double = 1
 
 
@@ -3639,7 +3639,7 @@ Partial Public Class WXYGraph
                 End If
                 'Here we change the new tickSpacing to its correct value but we altered it by the count,
                 'therefore to calculate the real tickSpacing we have to divide by the count.
-                m_tickSpacing = newAutoDifference * exponent * count
+                m_tickSpacing = newAutoDifference * powerOfTen * count
             End If
         End Sub
         ''' <summary>
@@ -3872,20 +3872,20 @@ Partial Public Class WXYGraph
             If (exp < maxSigFigs) Then
                 maxSigFigs = exp
                 If (maxSigFigs >= 0) Then
-                    Dim pos As Integer
+                    Dim digit As Integer
                     Dim index2 As Integer
                     theBcd.scratch = 0 ' 5 at position resExp + 1 unset
                     theBcd.data(maxSigFigs) = System.Convert.ToChar(System.Convert.ToInt32(theBcd.data(maxSigFigs)) + 5)
                     ' Propagate carry from positions resExp through 7.
-                    pos = Convert.ToInt32(theBcd.data(maxSigFigs))
+                    digit = Convert.ToInt32(theBcd.data(maxSigFigs))
                     index2 = maxSigFigs
-                    While (pos > 9)
-                        pos = pos - 10
-                        theBcd.data(index2) = System.Convert.ToChar(pos)
+                    While (digit > 9)
+                        digit = digit - 10
+                        theBcd.data(index2) = System.Convert.ToChar(digit)
                         index2 -= 1
-                        pos = Convert.ToInt32(theBcd.data(index2))
-                        pos = pos - 1
-                        theBcd.data(index2) = System.Convert.ToChar(pos)
+                        digit = Convert.ToInt32(theBcd.data(index2))
+                        digit = digit - 1
+                        theBcd.data(index2) = System.Convert.ToChar(digit)
                     End While
                     If (theBcd.scratch > 0) Then
                         maxSigFigs += 1
