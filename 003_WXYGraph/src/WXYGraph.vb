@@ -1439,9 +1439,9 @@ Partial Public Class WXYGraph
                 End If
                 For Each newXValue As Double In Value
                     If newXValue > (m_XAxis.Origin + m_XAxis.Range) Then
-                        m_XAxis.SetRange(newXValue - (m_XAxis.Origin + m_XAxis.Range))
+                        m_XAxis.WidenRange(newXValue - (m_XAxis.Origin + m_XAxis.Range))
                     ElseIf newXValue < m_XAxis.Origin Then
-                        m_XAxis.SetRange(m_XAxis.Origin - newXValue)
+                        m_XAxis.WidenRange(m_XAxis.Origin - newXValue)
                         m_XAxis.Origin = newXValue
                     End If
                 Next
@@ -1507,9 +1507,9 @@ Partial Public Class WXYGraph
                 End If
                 For Each newYValue As Double In Value
                     If newYValue > (m_YAxis.Origin + m_YAxis.Range) Then
-                        m_YAxis.SetRange(newYValue - (m_YAxis.Origin + m_YAxis.Range))
+                        m_YAxis.WidenRange(newYValue - (m_YAxis.Origin + m_YAxis.Range))
                     ElseIf newYValue < m_YAxis.Origin Then
-                        m_YAxis.SetRange(m_YAxis.Origin - newYValue)
+                        m_YAxis.WidenRange(m_YAxis.Origin - newYValue)
                         m_YAxis.Origin = newYValue
                     End If
                 Next
@@ -3438,7 +3438,7 @@ Partial Public Class WXYGraph
         ''' steps needed to reach 1, or "F" for spacings of 1 or more. Example: 0.05 needs two
         ''' steps, so the format is "N2".
         ''' </summary>
-        Private Function UpdateDecimalPlaces() As Integer
+        Private Sub UpdateDecimalPlaces()
             Dim value As Double = m_tickSpacing
             Dim count As Integer = 0
             While (value < 1)
@@ -3450,14 +3450,14 @@ Partial Public Class WXYGraph
             Else
                 m_decimalPlaces = "F"
             End If
-        End Function
+        End Sub
 
         ''' <summary>
         ''' On a logarithmic axis the argument is a span in data units. It is converted to decades
         ''' and can only widen the range, for example 1000 becomes 3. On a linear axis it is added
         ''' to Range.
         ''' </summary>
-        Public Overloads Function SetRange(ByVal value As Double) As Double
+        Public Overloads Sub WidenRange(ByVal value As Double)
             If (Logarithmic) Then
                 If (System.Math.Log10(value) > Range) Then
                     Range = System.Math.Log10(value)
@@ -3465,7 +3465,7 @@ Partial Public Class WXYGraph
             Else
                 Range += value
             End If
-        End Function
+        End Sub
 
         ''' <summary>
         ''' On a logarithmic axis the stored range counts decades, and this returns the span in data
