@@ -2273,8 +2273,7 @@ Partial Public Class WXYGraph
     ''' = 30, which a clip width of 21 covers.
     ''' </summary>
     Private Shared Function inflateRect(ByVal rect As Rectangle) As Rectangle
-        Dim ret As Rectangle = New Rectangle(rect.X, rect.Y, rect.Width + 1, rect.Height + 1)
-        Return ret
+        Return New Rectangle(rect.X, rect.Y, rect.Width + 1, rect.Height + 1)
     End Function
 
     ''' <summary>
@@ -2796,10 +2795,9 @@ Partial Public Class WXYGraph
                 Invalidate()
             End If
         ElseIf (m_markerRect.Contains(e.Location)) Then
-            Dim orgCoord As Point = e.Location
             ' Only the readout's button strip reacts to clicks. Its span, X + 2 to X + 2 + 6 font
             ' widths, matches pointerRect in DrawMarker.
-            If (orgCoord.X > m_markerRect.X + 2) Then
+            If (e.Location.X > m_markerRect.X + 2) Then
                 If (e.Location.X < m_markerRect.X + 2 + m_fontWidth * 6) Then
                     If e.Button = Windows.Forms.MouseButtons.Right AndAlso WidgetManagement.ShowContextHelpOnRightClick Then
                         WidgetSharedLibrary.ShowContextHelp(Me, WidgetName)
@@ -3674,41 +3672,31 @@ Partial Public Class WXYGraph
         Private Shared Function GetMajorLogTicks(ByVal style As Short) As Double()
             Select Case style
                 Case 1
-                    Dim ret As Double() = {10}
-                    Return ret
+                    Return New Double() {10}
                 Case 2
-                    Dim ret As Double() = {10}
-                    Return ret
+                    Return New Double() {10}
 
                 Case 3
-                    Dim ret As Double() = {10}
-                    Return ret
+                    Return New Double() {10}
                 Case 4
-                    Dim ret As Double() = {3, 10}
-                    Return ret
+                    Return New Double() {3, 10}
                 Case Else
-                    Dim ret As Double() = {2, 5, 10}
-                    Return ret
+                    Return New Double() {2, 5, 10}
             End Select
         End Function
 
         Private Shared Function GetMinorLogTicks(ByVal style As Short) As Double()
             Select Case style
                 Case 1
-                    Dim ret As Double() = {3}
-                    Return ret
+                    Return New Double() {3}
                 Case 2
-                    Dim ret As Double() = {2, 5}
-                    Return ret
+                    Return New Double() {2, 5}
                 Case 3
-                    Dim ret As Double() = {2, 3, 4, 5, 6, 7, 8, 9}
-                    Return ret
+                    Return New Double() {2, 3, 4, 5, 6, 7, 8, 9}
                 Case 4
-                    Dim ret As Double() = {1.5, 2, 2.5, 4, 5, 6, 7, 8, 9}
-                    Return ret
+                    Return New Double() {1.5, 2, 2.5, 4, 5, 6, 7, 8, 9}
                 Case Else
-                    Dim ret As Double() = {1.5, 3, 4, 6, 7, 8, 9}
-                    Return ret
+                    Return New Double() {1.5, 3, 4, 6, 7, 8, 9}
 
             End Select
         End Function
