@@ -3714,7 +3714,7 @@ Partial Public Class WXYGraph
             ' gives 0 (whole numbers). On a logarithmic axis the method returns early, so m_resExp
             ' keeps its previous value.
             Dim temp As Integer
-            Dim r As Short
+            Dim pass As Short
 
             ' No resolution exponent in logarithmic mode
             If Logarithmic Then Exit Sub
@@ -3726,13 +3726,13 @@ Partial Public Class WXYGraph
             If (NumberFormat <= XYGraphNumberFormat.Scientific) Then
 
                 ' Find minimum resolution exponent of origin, origin+range, tickOrigin or tickOrigin+tickSpacing
-                r = 0
+                pass = 0
 
                 Do
                     Dim diff As Double
                     Dim quot As Double
 
-                    If r > 0 Then
+                    If pass > 0 Then
                         quot = TickOrigin / TickSpacing
                         If (quot < 0) Then
                             quot = quot * -1
@@ -3744,12 +3744,12 @@ Partial Public Class WXYGraph
                         End If
                     End If
 
-                    If (r > 0) Then
+                    If (pass > 0) Then
                         diff = TickOrigin Mod TickSpacing
                     Else
                         diff = TickSpacing
                     End If
-                    If (r > 0) Then
+                    If (pass > 0) Then
                         quot = diff / TickSpacing
                         If (quot < 0) Then
                             quot = quot * -1
@@ -3795,8 +3795,8 @@ Partial Public Class WXYGraph
                         If (temp < newResExp) Then newResExp = temp
                     End If
                     ' Resolution for 64 bit digits is always smaller
-                    r += 1
-                Loop While (r <= 1)
+                    pass += 1
+                Loop While (pass <= 1)
 
             End If
 
@@ -3834,11 +3834,11 @@ Partial Public Class WXYGraph
             If n < 0.0 Then
                 n = n * -1
             End If
-            Dim t As Integer
+            Dim exponentAt As Integer
             'store string representation of n
             newBuf = n.ToString("E13").ToCharArray
-            t = 16
-            theBcd.exp = System.Convert.ToInt32(n.ToString("E13").Substring(t))
+            exponentAt = 16
+            theBcd.exp = System.Convert.ToInt32(n.ToString("E13").Substring(exponentAt))
             'now convert the string to our array
             Dim index As Integer = 0
             ' Digits are stored as the numbers 0 to 9 held in Char, not the characters "0" to "9".
@@ -3862,7 +3862,7 @@ Partial Public Class WXYGraph
                 If (maxSigFigs >= 0) Then
                     Dim digit As Integer
                     Dim index2 As Integer
-                    theBcd.scratch = 0 ' 5 at position resExp + 1 unset
+                    theBcd.carryOut = 0 ' 5 at position resExp + 1 unset
                     theBcd.data(maxSigFigs) = System.Convert.ToChar(System.Convert.ToInt32(theBcd.data(maxSigFigs)) + 5)
                     ' Propagate carry from positions resExp through 7.
                     digit = Convert.ToInt32(theBcd.data(maxSigFigs))
@@ -3875,7 +3875,7 @@ Partial Public Class WXYGraph
                         digit = digit - 1
                         theBcd.data(index2) = System.Convert.ToChar(digit)
                     End While
-                    If (theBcd.scratch > 0) Then
+                    If (theBcd.carryOut > 0) Then
                         maxSigFigs += 1
                         theBcd.exp = theBcd.exp + 1
                         index2 = maxSigFigs
@@ -3905,7 +3905,7 @@ Partial Public Class WXYGraph
             Public sign As Integer
             Public sigDigits As Char
             Public exp As Integer
-            Public scratch As UInt16
+            Public carryOut As UInt16
             Public data() As Char
             Public Sub New()
                 ReDim data(14)
