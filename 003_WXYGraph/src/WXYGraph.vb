@@ -3275,7 +3275,7 @@ Partial Public Class WXYGraph
                 If (Logarithmic = True) Then
                     resolutionExp = exponent
                 End If
-                sigFigs = exponent - resolutionExp + 1 + 0
+                sigFigs = exponent - resolutionExp + 1
                 ret += sigFigs
                 ' Based on the resolution and number format, add the number of
                 ' optional characters to the  string length
@@ -3322,7 +3322,7 @@ Partial Public Class WXYGraph
                         End If
                 End Select
             Else
-                ' Must be numFormat > XYTime then
+                ' A time format (Minutes and after): the length of its text
                 ret = FormatToString(d, numFormat, decimalPlaces).Length
             End If
             Return ret
