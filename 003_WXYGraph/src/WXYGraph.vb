@@ -253,10 +253,10 @@ Partial Public Class WXYGraph
 
     Overloads Property Height() As Integer Implements IDialogAttributes.Height
         Get
-            Return WidgetSharedLibrary.DialogHeight(CType(Me, IWidget))
+            Return WidgetSharedLibrary.DialogHeight(Me)
         End Get
         Set(ByVal Value As Integer)
-            WidgetSharedLibrary.DialogHeight(CType(Me, IWidget)) = Value
+            WidgetSharedLibrary.DialogHeight(Me) = Value
         End Set
     End Property
 
@@ -283,7 +283,7 @@ Partial Public Class WXYGraph
             Dim h As Integer = ClientSize.Height
 
             ' For a top-level widget the inside size is the client area of the form.
-            If WidgetSharedLibrary.IsLevel0Widget(CType(Me, IWidget)) Then
+            If WidgetSharedLibrary.IsLevel0Widget(Me) Then
                 h = ImmediateParentForm.ClientSize.Height
             End If
             Return h
@@ -294,7 +294,7 @@ Partial Public Class WXYGraph
         Get
             Dim w As Integer = ClientSize.Width
 
-            If WidgetSharedLibrary.IsLevel0Widget(CType(Me, IWidget)) Then
+            If WidgetSharedLibrary.IsLevel0Widget(Me) Then
                 w = ImmediateParentForm.ClientSize.Width
             End If
             Return w
@@ -353,17 +353,17 @@ Partial Public Class WXYGraph
         Set(ByVal Value As Boolean)
             m_Visible = Value
             If Not DesignMode Then
-                WidgetSharedLibrary.Visible(CType(Me, IWidget)) = Value
+                WidgetSharedLibrary.Visible(Me) = Value
             End If
         End Set
     End Property
 
     Overloads Property Width() As Integer Implements IDialogAttributes.Width
         Get
-            Return WidgetSharedLibrary.DialogWidth(CType(Me, IWidget))
+            Return WidgetSharedLibrary.DialogWidth(Me)
         End Get
         Set(ByVal Value As Integer)
-            WidgetSharedLibrary.DialogWidth(CType(Me, IWidget)) = Value
+            WidgetSharedLibrary.DialogWidth(Me) = Value
         End Set
     End Property
 
@@ -380,19 +380,19 @@ Partial Public Class WXYGraph
 
     Overloads Property X() As Integer Implements IDialogAttributes.X
         Get
-            Return WidgetSharedLibrary.DialogX(CType(Me, IWidget))
+            Return WidgetSharedLibrary.DialogX(Me)
         End Get
         Set(ByVal Value As Integer)
-            WidgetSharedLibrary.DialogX(CType(Me, IWidget)) = Value
+            WidgetSharedLibrary.DialogX(Me) = Value
         End Set
     End Property
 
     Overloads Property Y() As Integer Implements IDialogAttributes.Y
         Get
-            Return WidgetSharedLibrary.DialogY(CType(Me, IWidget))
+            Return WidgetSharedLibrary.DialogY(Me)
         End Get
         Set(ByVal Value As Integer)
-            WidgetSharedLibrary.DialogY(CType(Me, IWidget)) = Value
+            WidgetSharedLibrary.DialogY(Me) = Value
         End Set
     End Property
 
@@ -401,46 +401,46 @@ Partial Public Class WXYGraph
 #Region "IDialogAttributes"
     Property Maximizable() As Boolean Implements IDialogAttributes.Maximizable
         Get
-            Return WidgetSharedLibrary.Maximizable(CType(Me, IWidget))
+            Return WidgetSharedLibrary.Maximizable(Me)
         End Get
         Set(ByVal Value As Boolean)
-            WidgetSharedLibrary.Maximizable(CType(Me, IWidget)) = Value
+            WidgetSharedLibrary.Maximizable(Me) = Value
         End Set
     End Property
 
     Property Minimizable() As Boolean Implements IDialogAttributes.Minimizable
         Get
-            Return WidgetSharedLibrary.Minimizable(CType(Me, IWidget))
+            Return WidgetSharedLibrary.Minimizable(Me)
         End Get
         Set(ByVal Value As Boolean)
-            WidgetSharedLibrary.Minimizable(CType(Me, IWidget)) = Value
+            WidgetSharedLibrary.Minimizable(Me) = Value
         End Set
     End Property
 
     Property Movable() As Boolean Implements IDialogAttributes.Movable
         Get
-            Return WidgetSharedLibrary.Movable(CType(Me, IWidget))
+            Return WidgetSharedLibrary.Movable(Me)
         End Get
         Set(ByVal Value As Boolean)
-            WidgetSharedLibrary.Movable(CType(Me, IWidget)) = Value
+            WidgetSharedLibrary.Movable(Me) = Value
         End Set
     End Property
 
     Property Resizable() As Boolean Implements IDialogAttributes.Resizable
         Get
-            Return WidgetSharedLibrary.Resizable(CType(Me, IWidget))
+            Return WidgetSharedLibrary.Resizable(Me)
         End Get
         Set(ByVal Value As Boolean)
-            WidgetSharedLibrary.Resizable(CType(Me, IWidget)) = Value
+            WidgetSharedLibrary.Resizable(Me) = Value
         End Set
     End Property
 
     Property SystemMenu() As String() Implements IDialogAttributes.SystemMenu
         Get
-            Return WidgetSharedLibrary.SystemMenu(CType(Me, IWidget))
+            Return WidgetSharedLibrary.SystemMenu(Me)
         End Get
         Set(ByVal Value() As String)
-            WidgetSharedLibrary.SystemMenu(CType(Me, IWidget)) = Value
+            WidgetSharedLibrary.SystemMenu(Me) = Value
         End Set
     End Property
 
@@ -473,22 +473,22 @@ Partial Public Class WXYGraph
 
     ReadOnly Property SystemMenuCount() As Integer Implements IDialogAttributes.SystemMenuCount
         Get
-            Return WidgetSharedLibrary.SystemMenuCount(CType(Me, IWidget))
+            Return WidgetSharedLibrary.SystemMenuCount(Me)
         End Get
     End Property
 
     ReadOnly Property SystemMenuEvent() As Integer Implements IDialogAttributes.SystemMenuEvent
         Get
-            Return WidgetSharedLibrary.SystemMenuEvent(CType(Me, IWidget))
+            Return WidgetSharedLibrary.SystemMenuEvent(Me)
         End Get
     End Property
 
     Overloads Property Title() As String Implements IDialogAttributes.Title
         Get
-            Return WidgetSharedLibrary.DialogTitle(CType(Me, IWidget))
+            Return WidgetSharedLibrary.DialogTitle(Me)
         End Get
         Set(ByVal Value As String)
-            WidgetSharedLibrary.DialogTitle(CType(Me, IWidget)) = Value
+            WidgetSharedLibrary.DialogTitle(Me) = Value
         End Set
     End Property
 #End Region
@@ -645,10 +645,10 @@ Partial Public Class WXYGraph
      CategoryAttribute("WindowStyle")> _
      Overloads Property Closeable() As Boolean
         Get
-            Return WidgetSharedLibrary.Closable(CType(Me, IWidget))
+            Return WidgetSharedLibrary.Closable(Me)
         End Get
         Set(ByVal Value As Boolean)
-            WidgetSharedLibrary.Closable(CType(Me, IWidget)) = Value
+            WidgetSharedLibrary.Closable(Me) = Value
         End Set
     End Property
 
@@ -1345,7 +1345,6 @@ Partial Public Class WXYGraph
         End Set
     End Property
 
-    ' Note8701
     <Category("Data")> _
     Public Property TickOrigin() As Double
         Get
@@ -1404,7 +1403,6 @@ Partial Public Class WXYGraph
     End Property
 
     '
-    ' Note8802
     ' When an x coordinate is added to the graph, we need to check
     ' if the x axis is autoscaled.
     Public Property XData() As Single()
@@ -1441,9 +1439,9 @@ Partial Public Class WXYGraph
                 End If
                 For Each newXValue As Double In Value
                     If newXValue > (m_XAxis.Origin + m_XAxis.Range) Then
-                        m_XAxis.SetRange(newXValue - (m_XAxis.Origin + m_XAxis.Range))
+                        m_XAxis.WidenRange(newXValue - (m_XAxis.Origin + m_XAxis.Range))
                     ElseIf newXValue < m_XAxis.Origin Then
-                        m_XAxis.SetRange(m_XAxis.Origin - newXValue)
+                        m_XAxis.WidenRange(m_XAxis.Origin - newXValue)
                         m_XAxis.Origin = newXValue
                     End If
                 Next
@@ -1482,7 +1480,6 @@ Partial Public Class WXYGraph
     End Property
 
     '
-    ' Note8802
     ' When a y coordinate is added to the graph, we need to check
     ' if the y axis is autoscaled.
     Public Property YData() As Single()
@@ -1505,15 +1502,14 @@ Partial Public Class WXYGraph
                 'Figure out the range of values
                 If Not m_YAxis.AutoScaleInitialized Then
                     m_YAxis.AutoScaleInitialized = True
-                    'Note9977
                     m_YAxis.Origin = Value(0)
                     m_YAxis.Range = m_YAxis.TickSpacing
                 End If
                 For Each newYValue As Double In Value
                     If newYValue > (m_YAxis.Origin + m_YAxis.Range) Then
-                        m_YAxis.SetRange(newYValue - (m_YAxis.Origin + m_YAxis.Range))
+                        m_YAxis.WidenRange(newYValue - (m_YAxis.Origin + m_YAxis.Range))
                     ElseIf newYValue < m_YAxis.Origin Then
-                        m_YAxis.SetRange(m_YAxis.Origin - newYValue)
+                        m_YAxis.WidenRange(m_YAxis.Origin - newYValue)
                         m_YAxis.Origin = newYValue
                     End If
                 Next
@@ -1552,7 +1548,6 @@ Partial Public Class WXYGraph
 #End Region
 
     '
-    ' Note8901
     ' Invalidates the data area of the image, which is
     ' useful when moving the graph origin.
     Friend Sub InvalidateGrid()
@@ -1565,28 +1560,28 @@ Partial Public Class WXYGraph
     Private WriteOnly Property InternalMarker1X() As Double
         Set(value As Double)
             m_Marker1X = value
-            RaiseHTBEvent(0, "MARKER1 MOVED")
+            RaiseHTBEvent(Marker1MovedEvent, "MARKER1 MOVED")
         End Set
     End Property
 
     Private WriteOnly Property InternalMarker1Y() As Double
         Set(value As Double)
             m_Marker1Y = value
-            RaiseHTBEvent(0, "MARKER1 MOVED")
+            RaiseHTBEvent(Marker1MovedEvent, "MARKER1 MOVED")
         End Set
     End Property
 
     Private WriteOnly Property InternalMarker2X() As Double
         Set(value As Double)
             m_Marker2X = value
-            RaiseHTBEvent(1, "MARKER2 MOVED")
+            RaiseHTBEvent(Marker2MovedEvent, "MARKER2 MOVED")
         End Set
     End Property
 
     Private WriteOnly Property InternalMarker2Y() As Double
         Set(value As Double)
             m_Marker2Y = value
-            RaiseHTBEvent(1, "MARKER2 MOVED")
+            RaiseHTBEvent(Marker2MovedEvent, "MARKER2 MOVED")
         End Set
     End Property
 
@@ -1598,7 +1593,6 @@ Partial Public Class WXYGraph
     ''' </summary>
     Private Sub UpdatePerpAxisTickHeight()
         '
-        ' Note6052
         ' If we're not drawing ticks on the axis, don't reserve any space in the image
         ' for them.  If we are going to draw ticks, then reserve a chunk of space.
         If m_XAxis.ShowTicks Then
@@ -1738,7 +1732,6 @@ Partial Public Class WXYGraph
                         ' is logarithmic. Only X is read from the result.
                         tempPoint = GraphPointToScreenPoint(New PointF(CType(xMajor, Single), 1))
                         horzMajor.Add(tempPoint.X)
-                        'Note8401/Note7966
                         horzText.Add(m_XAxis.GetTickLabel(xMajor, m_XAxis.ChosenFormat))
                     Next
 
@@ -1750,7 +1743,6 @@ Partial Public Class WXYGraph
                     For Each yMajor As Double In m_YAxis.GetMajorTicks
                         tempPoint = GraphPointToScreenPoint(New PointF(1, CType(yMajor, Single)))
                         vertMajor.Add(tempPoint.Y)
-                        'Note8401/Note7966
                         vertText.Add(m_YAxis.GetTickLabel(yMajor, m_YAxis.ChosenFormat))
                     Next
                     For Each yMinor As Double In m_YAxis.GetMinorTicks
@@ -1786,7 +1778,6 @@ Partial Public Class WXYGraph
                     For Each yMajor As Double In m_YAxis.GetMajorTicks()
                         tempPoint = GraphPointToScreenPoint(New PointF(1, CType(yMajor, Single)))
                         horzMajor.Add(tempPoint.X)
-                        'Note7966
                         horzText.Add(m_YAxis.GetTickLabel(yMajor, m_YAxis.ChosenFormat))
                     Next
 
@@ -1798,7 +1789,6 @@ Partial Public Class WXYGraph
                     For Each xMajor As Double In m_XAxis.GetMajorTicks
                         tempPoint = GraphPointToScreenPoint(New PointF(CType(xMajor, Single), 1))
                         vertMajor.Add(tempPoint.Y)
-                        'Note8401/Note7966
                         vertText.Add(m_XAxis.GetTickLabel(xMajor, m_XAxis.ChosenFormat))
                     Next
 
@@ -2067,12 +2057,12 @@ Partial Public Class WXYGraph
         ' Draw the major grid lines
         If ShowGrid <> XYGraphShowGrid.None Then
             ' Draw normal grid lines.
-            Using theBrush As New Pen(GridPen, 1)
+            Using linePen As New Pen(GridPen, 1)
                 For Each x As Integer In horzMajor
-                    g.DrawLine(theBrush, x, m_gridRect.Top, x, m_gridRect.Bottom)
+                    g.DrawLine(linePen, x, m_gridRect.Top, x, m_gridRect.Bottom)
                 Next
                 For Each y As Integer In vertMajor
-                    g.DrawLine(theBrush, m_gridRect.Left, y, m_gridRect.Right, y)
+                    g.DrawLine(linePen, m_gridRect.Left, y, m_gridRect.Right, y)
                 Next
             End Using
         End If
@@ -2080,13 +2070,13 @@ Partial Public Class WXYGraph
         ' Draw the minor grid lines
         If ShowGrid = XYGraphShowGrid.Minor Then
             ' Draw light gray grid lines.
-            Using theBrush As New Pen(ControlPaint.Light(GridPen), 1)
-                theBrush.DashStyle = DashStyle.Dot
+            Using linePen As New Pen(ControlPaint.Light(GridPen), 1)
+                linePen.DashStyle = DashStyle.Dot
                 For Each x As Integer In horzMinor
-                    g.DrawLine(theBrush, x, m_gridRect.Top, x, m_gridRect.Bottom)
+                    g.DrawLine(linePen, x, m_gridRect.Top, x, m_gridRect.Bottom)
                 Next
                 For Each y As Integer In vertMinor
-                    g.DrawLine(theBrush, m_gridRect.Left, y, m_gridRect.Right, y)
+                    g.DrawLine(linePen, m_gridRect.Left, y, m_gridRect.Right, y)
                 Next
             End Using
         End If
@@ -2107,7 +2097,6 @@ Partial Public Class WXYGraph
     End Sub
 
     '
-    ' Note6611
     ' Method to draw a single trace.  This decouples DrawGrid from the Trace class
     Private Sub DrawTrace(ByVal g As Graphics, ByVal t As XYGraphTrace)
 
@@ -2158,11 +2147,10 @@ Partial Public Class WXYGraph
 
     ''' <summary>
     ''' m_traceLines and m_traceLabels come from the layout. Labels flow left to right and wrap
-    ''' after labelWidth columns.
+    ''' after labelsPerRow columns.
     ''' </summary>
     Private Sub DrawTraceLabels(ByVal g As Graphics)
         ' Draw trace labels
-        ' Note5790
         If (m_traceLines > 0) Then
             Dim beginLine As Integer = 0
             Dim beginPos As Integer = 0
@@ -2179,9 +2167,9 @@ Partial Public Class WXYGraph
                 End Using
             End If
 
-            ' This is labels per row, not a pixel width. Assigning to Integer rounds half to even:
+            ' Assigning to Integer rounds half to even:
             ' 7 labels on 2 lines gives 4, and 5 on 2 gives 2.
-            Dim labelWidth As Integer = m_traceLabels / m_traceLines
+            Dim labelsPerRow As Integer = m_traceLabels / m_traceLines
 
             Using format As New StringFormat(StringFormatFlags.NoWrap)
                 format.Alignment = StringAlignment.Center
@@ -2191,14 +2179,14 @@ Partial Public Class WXYGraph
                     If Not String.IsNullOrEmpty(T.TraceLabel) AndAlso T.TraceVisible Then
                         ' Rows are 1.5 font heights tall, the same as m_textBoxHeight.
                         thisRect = New Rectangle( _
-                                            m_traceLabelRect.Left + (beginPos * CInt(m_traceLabelRect.Width / labelWidth)), _
+                                            m_traceLabelRect.Left + (beginPos * CInt(m_traceLabelRect.Width / labelsPerRow)), _
                                             m_traceLabelRect.Top + CInt(beginLine * FontHeight * 1.5), _
-                                            CInt(m_traceLabelRect.Width / labelWidth), _
+                                            CInt(m_traceLabelRect.Width / labelsPerRow), _
                                             CInt(FontHeight * 1.5))
 
                         g.DrawString(T.TraceLabel, m_LabelFont, T.TrueTraceBrush, thisRect, format)
 
-                        If (beginPos < labelWidth - 1) Then
+                        If (beginPos < labelsPerRow - 1) Then
                             beginPos += 1
                         Else
                             beginPos = 0
@@ -2285,8 +2273,7 @@ Partial Public Class WXYGraph
     ''' = 30, which a clip width of 21 covers.
     ''' </summary>
     Private Shared Function inflateRect(ByVal rect As Rectangle) As Rectangle
-        Dim ret As Rectangle = New Rectangle(rect.X, rect.Y, rect.Width + 1, rect.Height + 1)
-        Return ret
+        Return New Rectangle(rect.X, rect.Y, rect.Width + 1, rect.Height + 1)
     End Function
 
     ''' <summary>
@@ -2341,13 +2328,13 @@ Partial Public Class WXYGraph
                 ' Draw marker slash.
             ElseIf (position = 3) Then
                 Dim rectSlash As New Rectangle(markerRect.Right + 4, pointerRect.Top, m_fontWidth, pointerRect.Height)
-                Dim rectZ2 As New Rectangle(rectSlash.Right + 4, pointerRect.Y + 4, m_fontWidth, pointerRect.Height - 8)
+                Dim pointer2Rect As New Rectangle(rectSlash.Right + 4, pointerRect.Y + 4, m_fontWidth, pointerRect.Height - 8)
 
                 Using theBrush As New SolidBrush(m_traces(m_Marker1Trace - 1).TracePen)
                     theFormat.Alignment = StringAlignment.Center
                     theFormat.LineAlignment = StringAlignment.Center
                     DrawPointer(g, m_traces(m_Marker1Trace - 1).TrueTracePen, markerRect, True)
-                    DrawPointer(g, m_traces(m_Marker2Trace - 1).TrueTracePen, rectZ2, False)
+                    DrawPointer(g, m_traces(m_Marker2Trace - 1).TrueTracePen, pointer2Rect, False)
 
                     ' Draw delta text.
                     If (Marker = XYGraphGraphMarker.Delta) Then
@@ -2799,19 +2786,18 @@ Partial Public Class WXYGraph
                 If (chosenMarker = 1) Then
                     m_Marker1X = tracePoint.X
                     m_Marker1Y = tracePoint.Y
-                    RaiseHTBEvent(0, "MARKER1 MOVED")
+                    RaiseHTBEvent(Marker1MovedEvent, "MARKER1 MOVED")
                 Else
                     m_Marker2X = tracePoint.X
                     m_Marker2Y = tracePoint.Y
-                    RaiseHTBEvent(1, "MARKER2 MOVED")
+                    RaiseHTBEvent(Marker2MovedEvent, "MARKER2 MOVED")
                 End If
                 Invalidate()
             End If
         ElseIf (m_markerRect.Contains(e.Location)) Then
-            Dim orgCoord As Point = e.Location
             ' Only the readout's button strip reacts to clicks. Its span, X + 2 to X + 2 + 6 font
             ' widths, matches pointerRect in DrawMarker.
-            If (orgCoord.X > m_markerRect.X + 2) Then
+            If (e.Location.X > m_markerRect.X + 2) Then
                 If (e.Location.X < m_markerRect.X + 2 + m_fontWidth * 6) Then
                     If e.Button = Windows.Forms.MouseButtons.Right AndAlso WidgetManagement.ShowContextHelpOnRightClick Then
                         WidgetSharedLibrary.ShowContextHelp(Me, WidgetName)
@@ -3167,7 +3153,7 @@ Partial Public Class WXYGraph
                 ' On a logarithmic axis Range counts decades, so the right end is Origin *
                 ' 10^Range. Example: origin 1 and range 3 give 1000, padded by 20% to 1200, and
                 ' the left end is padded to 0.8.
-                rightCoord = Origin * Math.Exp(CType(Range, Double) * M_LN10)
+                rightCoord = Origin * Math.Exp(Range * M_LN10)
                 If Range < 0 Then
                     rightCoord = rightCoord * 0.8
                     leftCoord = leftCoord * 1.2
@@ -3177,16 +3163,15 @@ Partial Public Class WXYGraph
                 End If
             Else
                 'Vertical or Horizontal (Cartesian)
-                Dim framg As Double
+                Dim margin As Double
                 Dim tickInc As Double
                 tickInc = TickSpacing
                 If Range < 0 Then tickInc = -tickInc
                 ' (-2)^2 is 4, so each end is padded by four tick spacings. Example: origin 0,
                 ' range 10, spacing 1 give a span of -4 to 14.
-                framg = tickInc * (-2) ^ 2
-                'Note8502
-                rightCoord = leftCoord + Range + framg
-                leftCoord = leftCoord - framg
+                margin = tickInc * (-2) ^ 2
+                rightCoord = leftCoord + Range + margin
+                leftCoord = leftCoord - margin
             End If
 
             If NumberFormat = XYGraphNumberFormat.Auto Then
@@ -3221,7 +3206,7 @@ Partial Public Class WXYGraph
         ''' the two end labels and keeps the narrowest. On a tie the earlier format is kept. As a
         ''' side effect Digits is set to the winning width, and Digits ignores widths below 3.
         ''' </summary>
-        Public Function FindBestFitFormat(ByVal left As Double, ByVal right As Double, ByVal logGlag As Boolean, ByVal decimalPlaces As Integer) As XYGraphNumberFormat
+        Public Function FindBestFitFormat(ByVal left As Double, ByVal right As Double, ByVal logFlag As Boolean, ByVal decimalPlaces As Integer) As XYGraphNumberFormat
             ' Find maximum output string lengths for format % and 3 and then determine which format is smaller and use
             ' that format as chosen format
             Dim bestFit As Integer = 0
@@ -3262,14 +3247,13 @@ Partial Public Class WXYGraph
 
 
             If numFormat < XYGraphNumberFormat.Minutes Then
-                ' Note9177
                 If (Not Logarithmic) Then
-                    Dim roundFinishedContainer As Double
+                    Dim roundingStep As Double
 
                     ' Exp(n * ln 10) is 10^n. Rounding to that step drops digits finer than the
                     ' resolution, for example 3.14159 to 3.14 at n = -2.
-                    roundFinishedContainer = Math.Exp(CType(resolutionExp, Double) * M_LN10)
-                    d = Math.Floor(d / roundFinishedContainer + 0.5) * roundFinishedContainer
+                    roundingStep = Math.Exp(CType(resolutionExp, Double) * M_LN10)
+                    d = Math.Floor(d / roundingStep + 0.5) * roundingStep
                 End If
                 ' Zero always counts as one character.
                 If (d = 0) Then
@@ -3291,9 +3275,8 @@ Partial Public Class WXYGraph
                 If (Logarithmic = True) Then
                     resolutionExp = exponent
                 End If
-                sigFigs = exponent - resolutionExp + 1 + 0
+                sigFigs = exponent - resolutionExp + 1
                 ret += sigFigs
-                ' Note8602
                 ' Based on the resolution and number format, add the number of
                 ' optional characters to the  string length
                 Select Case numFormat
@@ -3302,7 +3285,6 @@ Partial Public Class WXYGraph
                     Case XYGraphNumberFormat.Fixed
                         If (resolutionExp < 0) Then ret += 1
                         If exponent < -1 Then
-                            ' Note9735
                             ret -= (exponent + 1)
                         ElseIf (resolutionExp > 0) Then
                             ret += resolutionExp
@@ -3340,7 +3322,7 @@ Partial Public Class WXYGraph
                         End If
                 End Select
             Else
-                ' Must be numFormat > XYTime then
+                ' A time format (Minutes and after): the length of its text
                 ret = FormatToString(d, numFormat, decimalPlaces).Length
             End If
             Return ret
@@ -3378,20 +3360,20 @@ Partial Public Class WXYGraph
                 Case XYGraphNumberFormat.Engineering
                     Return ToEngineeringString(d, decimalPlaces)
                 Case XYGraphNumberFormat.Minutes
-                    Dim dspn1 As System.TimeSpan
+                    Dim span As System.TimeSpan
                     ' The value is a count of seconds. Example: 4530 seconds shown in Hours gives
                     ' "1:15:30".
-                    dspn1 = System.TimeSpan.FromSeconds(d)
-                    Return CInt(Math.Floor(dspn1.TotalMinutes)).ToString & ":" & dspn1.Seconds.ToString("00")
+                    span = System.TimeSpan.FromSeconds(d)
+                    Return CInt(Math.Floor(span.TotalMinutes)).ToString & ":" & span.Seconds.ToString("00")
                 Case XYGraphNumberFormat.Hours
-                    Dim dspn2 As System.TimeSpan
-                    dspn2 = System.TimeSpan.FromSeconds(d)
-                    Return CInt(Math.Floor(dspn2.TotalHours)).ToString & ":" & dspn2.Minutes.ToString("00") & ":" & dspn2.Seconds.ToString("00")
+                    Dim span As System.TimeSpan
+                    span = System.TimeSpan.FromSeconds(d)
+                    Return CInt(Math.Floor(span.TotalHours)).ToString & ":" & span.Minutes.ToString("00") & ":" & span.Seconds.ToString("00")
                 Case XYGraphNumberFormat.Days
-                    Dim dspn3 As System.TimeSpan
-                    dspn3 = System.TimeSpan.FromSeconds(d)
-                    Return CInt(Math.Floor(dspn3.TotalDays)).ToString & ":" & dspn3.Hours.ToString("00") & ":" & dspn3.Minutes.ToString("00") & ":" & _
-                    dspn3.Seconds.ToString("00")
+                    Dim span As System.TimeSpan
+                    span = System.TimeSpan.FromSeconds(d)
+                    Return CInt(Math.Floor(span.TotalDays)).ToString & ":" & span.Hours.ToString("00") & ":" & span.Minutes.ToString("00") & ":" & _
+                    span.Seconds.ToString("00")
                 Case XYGraphNumberFormat.Clock12
                     Dim dte As System.DateTime
                     ' A default DateTime is midnight on the first day, so only the time of day is
@@ -3443,7 +3425,6 @@ Partial Public Class WXYGraph
                 If (AutoTick) Then
                     CalculateAutoTick()
                 End If
-                ' Note8503
                 UpdateDecimalPlaces()
                 UpdateChosenFormat()
                 UpdateTicks()
@@ -3455,7 +3436,7 @@ Partial Public Class WXYGraph
         ''' steps needed to reach 1, or "F" for spacings of 1 or more. Example: 0.05 needs two
         ''' steps, so the format is "N2".
         ''' </summary>
-        Private Function UpdateDecimalPlaces() As Integer
+        Private Sub UpdateDecimalPlaces()
             Dim value As Double = m_tickSpacing
             Dim count As Integer = 0
             While (value < 1)
@@ -3467,14 +3448,14 @@ Partial Public Class WXYGraph
             Else
                 m_decimalPlaces = "F"
             End If
-        End Function
+        End Sub
 
         ''' <summary>
         ''' On a logarithmic axis the argument is a span in data units. It is converted to decades
         ''' and can only widen the range, for example 1000 becomes 3. On a linear axis it is added
         ''' to Range.
         ''' </summary>
-        Public Overloads Function SetRange(ByVal value As Double) As Double
+        Public Overloads Sub WidenRange(ByVal value As Double)
             If (Logarithmic) Then
                 If (System.Math.Log10(value) > Range) Then
                     Range = System.Math.Log10(value)
@@ -3482,7 +3463,7 @@ Partial Public Class WXYGraph
             Else
                 Range += value
             End If
-        End Function
+        End Sub
 
         ''' <summary>
         ''' On a logarithmic axis the stored range counts decades, and this returns the span in data
@@ -3593,7 +3574,7 @@ Partial Public Class WXYGraph
                     Dim ret As Double
                     Dim minorIndex As Integer
 
-                    'Note8312: Revert to pre-Win7 code to make sure that the spacing between axis
+                    ' Stepping from the origin's offset makes sure that the spacing between axis
                     ' and points is correct.
                     For datum As Double = ((-m_origin) Mod m_tickSpacing) + (m_tickOrigin Mod m_tickSpacing) To m_range Step m_tickSpacing
                         ret = datum + m_origin
@@ -3621,10 +3602,10 @@ Partial Public Class WXYGraph
                 m_tickSpacing = 1
             Else
                 Dim newDifference As Double = Math.Abs(m_range) / (m_Size.Y / MAJOR_TICK_PIXEL_SPACING) 'this value right here will never change.
-                ' exponent is 10 raised to the digit count of the rounded step, minus one.
+                ' powerOfTen is 10 raised to the digit count of the rounded step, minus one.
                 ' Example: 35 gives 10, so the step becomes 3.5 before snapping.
-                Dim exponent As Double = 10 ^ (CInt(newDifference).ToString.Length - 1)
-                Dim newAutoDifference As Double = newDifference / exponent
+                Dim powerOfTen As Double = 10 ^ (CInt(newDifference).ToString.Length - 1)
+                Dim newAutoDifference As Double = newDifference / powerOfTen
                 Dim count As Double = 1
 
 
@@ -3656,7 +3637,7 @@ Partial Public Class WXYGraph
                 End If
                 'Here we change the new tickSpacing to its correct value but we altered it by the count,
                 'therefore to calculate the real tickSpacing we have to divide by the count.
-                m_tickSpacing = newAutoDifference * exponent * count
+                m_tickSpacing = newAutoDifference * powerOfTen * count
             End If
         End Sub
         ''' <summary>
@@ -3668,7 +3649,7 @@ Partial Public Class WXYGraph
             If (Me.Logarithmic) Then
                 m_ratio = (m_Size.Y - (m_tickHeight * 2)) / Math.Log10(Math.Abs(GetRange))
             Else
-                m_ratio = (m_Size.Y - (m_tickHeight * 2)) / Math.Abs(CType(m_range, Double))
+                m_ratio = (m_Size.Y - (m_tickHeight * 2)) / Math.Abs(m_range)
             End If
         End Sub
 
@@ -3691,50 +3672,38 @@ Partial Public Class WXYGraph
         Private Shared Function GetMajorLogTicks(ByVal style As Short) As Double()
             Select Case style
                 Case 1
-                    Dim ret As Double() = {10}
-                    Return ret
+                    Return New Double() {10}
                 Case 2
-                    Dim ret As Double() = {10}
-                    Return ret
+                    Return New Double() {10}
 
                 Case 3
-                    Dim ret As Double() = {10}
-                    Return ret
+                    Return New Double() {10}
                 Case 4
-                    Dim ret As Double() = {3, 10}
-                    Return ret
+                    Return New Double() {3, 10}
                 Case Else
-                    Dim ret As Double() = {2, 5, 10}
-                    Return ret
+                    Return New Double() {2, 5, 10}
             End Select
         End Function
 
         Private Shared Function GetMinorLogTicks(ByVal style As Short) As Double()
             Select Case style
                 Case 1
-                    Dim ret As Double() = {3}
-                    Return ret
+                    Return New Double() {3}
                 Case 2
-                    Dim ret As Double() = {2, 5}
-                    Return ret
+                    Return New Double() {2, 5}
                 Case 3
-                    Dim ret As Double() = {2, 3, 4, 5, 6, 7, 8, 9}
-                    Return ret
+                    Return New Double() {2, 3, 4, 5, 6, 7, 8, 9}
                 Case 4
-                    Dim ret As Double() = {1.5, 2, 2.5, 4, 5, 6, 7, 8, 9}
-                    Return ret
+                    Return New Double() {1.5, 2, 2.5, 4, 5, 6, 7, 8, 9}
                 Case Else
-                    Dim ret As Double() = {1.5, 3, 4, 6, 7, 8, 9}
-                    Return ret
+                    Return New Double() {1.5, 3, 4, 6, 7, 8, 9}
 
             End Select
         End Function
 
-        'Note9033/Note9084
         Public Function ResExp() As Integer
             Return m_resExp
         End Function
-        'Note9033/Note9084
         Private Sub CalcResExp()
             ' Calculate optimum resolution exponent based on current graph state.
             Const MAX_RESOLUTION_EXPONENT_32BIT As Integer = 1000
@@ -3745,7 +3714,7 @@ Partial Public Class WXYGraph
             ' gives 0 (whole numbers). On a logarithmic axis the method returns early, so m_resExp
             ' keeps its previous value.
             Dim temp As Integer
-            Dim r As Short
+            Dim pass As Short
 
             ' No resolution exponent in logarithmic mode
             If Logarithmic Then Exit Sub
@@ -3757,13 +3726,13 @@ Partial Public Class WXYGraph
             If (NumberFormat <= XYGraphNumberFormat.Scientific) Then
 
                 ' Find minimum resolution exponent of origin, origin+range, tickOrigin or tickOrigin+tickSpacing
-                r = 0
+                pass = 0
 
                 Do
                     Dim diff As Double
                     Dim quot As Double
 
-                    If r > 0 Then
+                    If pass > 0 Then
                         quot = TickOrigin / TickSpacing
                         If (quot < 0) Then
                             quot = quot * -1
@@ -3775,12 +3744,12 @@ Partial Public Class WXYGraph
                         End If
                     End If
 
-                    If (r > 0) Then
+                    If (pass > 0) Then
                         diff = TickOrigin Mod TickSpacing
                     Else
                         diff = TickSpacing
                     End If
-                    If (r > 0) Then
+                    If (pass > 0) Then
                         quot = diff / TickSpacing
                         If (quot < 0) Then
                             quot = quot * -1
@@ -3826,8 +3795,8 @@ Partial Public Class WXYGraph
                         If (temp < newResExp) Then newResExp = temp
                     End If
                     ' Resolution for 64 bit digits is always smaller
-                    r += 1
-                Loop While (r <= 1)
+                    pass += 1
+                Loop While (pass <= 1)
 
             End If
 
@@ -3865,11 +3834,11 @@ Partial Public Class WXYGraph
             If n < 0.0 Then
                 n = n * -1
             End If
-            Dim t As Integer
+            Dim exponentAt As Integer
             'store string representation of n
             newBuf = n.ToString("E13").ToCharArray
-            t = 16
-            theBcd.exp = System.Convert.ToInt32(n.ToString("E13").Substring(t))
+            exponentAt = 16
+            theBcd.exp = System.Convert.ToInt32(n.ToString("E13").Substring(exponentAt))
             'now convert the string to our array
             Dim index As Integer = 0
             ' Digits are stored as the numbers 0 to 9 held in Char, not the characters "0" to "9".
@@ -3883,7 +3852,6 @@ Partial Public Class WXYGraph
                 theBcd.data(index) = System.Convert.ToChar(tempInt - baseNum)
                 index += 1
             Next
-            ' Note7762
             ' Round the number based on the significant digits in the output.
             ' Set the theBcd's significant figures 
             exp = (theBcd.exp - sigExp + 1)    ' 0.DDDDDDDDD x 10 ^ sigExp
@@ -3892,22 +3860,22 @@ Partial Public Class WXYGraph
             If (exp < maxSigFigs) Then
                 maxSigFigs = exp
                 If (maxSigFigs >= 0) Then
-                    Dim pos As Integer
+                    Dim digit As Integer
                     Dim index2 As Integer
-                    theBcd.scratch = 0 ' 5 at position resExp + 1 unset
+                    theBcd.carryOut = 0 ' 5 at position resExp + 1 unset
                     theBcd.data(maxSigFigs) = System.Convert.ToChar(System.Convert.ToInt32(theBcd.data(maxSigFigs)) + 5)
                     ' Propagate carry from positions resExp through 7.
-                    pos = Convert.ToInt32(theBcd.data(maxSigFigs))
+                    digit = Convert.ToInt32(theBcd.data(maxSigFigs))
                     index2 = maxSigFigs
-                    While (pos > 9)
-                        pos = pos - 10
-                        theBcd.data(index2) = System.Convert.ToChar(pos)
+                    While (digit > 9)
+                        digit = digit - 10
+                        theBcd.data(index2) = System.Convert.ToChar(digit)
                         index2 -= 1
-                        pos = Convert.ToInt32(theBcd.data(index2))
-                        pos = pos - 1
-                        theBcd.data(index2) = System.Convert.ToChar(pos)
+                        digit = Convert.ToInt32(theBcd.data(index2))
+                        digit = digit - 1
+                        theBcd.data(index2) = System.Convert.ToChar(digit)
                     End While
-                    If (theBcd.scratch > 0) Then
+                    If (theBcd.carryOut > 0) Then
                         maxSigFigs += 1
                         theBcd.exp = theBcd.exp + 1
                         index2 = maxSigFigs
@@ -3937,7 +3905,7 @@ Partial Public Class WXYGraph
             Public sign As Integer
             Public sigDigits As Char
             Public exp As Integer
-            Public scratch As UInt16
+            Public carryOut As UInt16
             Public data() As Char
             Public Sub New()
                 ReDim data(14)
@@ -3961,7 +3929,6 @@ Partial Public Class WXYGraph
         Private m_yData() As Single = New Single() {}
         Private m_value As New Collections.Generic.List(Of PointF)
 
-        ' Note6017
         Friend Sub New(ByVal graph As WXYGraph)
             MyBase.New
             m_graph = graph
@@ -4105,7 +4072,6 @@ Partial Public Class WXYGraph
                 If m_graph.m_traces(0).m_xdata.Length = m_yData.Length Then
                     m_value.Clear()
                     For i As Integer = 0 To m_yData.Length - 1
-                        ' Note9177
                         m_value.Add(New PointF(m_graph.m_traces(0).m_xdata(i), m_yData(i)))
                     Next
                     If (m_graph IsNot Nothing) Then
@@ -4117,7 +4083,6 @@ Partial Public Class WXYGraph
                 m_value.Clear()
 
                 For i As Integer = 0 To m_xdata.Length - 1
-                    ' Note9177
                     m_value.Add(New PointF(m_xdata(i), m_yData(i)))
                 Next
                 If (m_graph IsNot Nothing) Then
