@@ -233,10 +233,7 @@ Public Class MyDocViewDesigner
     Protected Overrides Function CreateToolCore(ByVal tool As System.Drawing.Design.ToolboxItem, ByVal x As Integer, _
         ByVal y As Integer, ByVal width As Integer, ByVal height As Integer, ByVal hasLocation As Boolean, ByVal hasSize As Boolean) As System.ComponentModel.IComponent()
 
-        Dim _array As System.ComponentModel.IComponent()
-
-        _array = MyBase.CreateToolCore(tool, x, y, width, height, hasLocation, hasSize)
-        Return _array
+        Return MyBase.CreateToolCore(tool, x, y, width, height, hasLocation, hasSize)
     End Function
 
     ''' <summary>

@@ -140,7 +140,6 @@ Public Class PhysicalPenColorUITypeEditor
     Public Overloads Overrides Function EditValue(ByVal context As ITypeDescriptorContext, ByVal provider As IServiceProvider, ByVal value As Object) As Object
         _editorService = CType(provider.GetService(GetType(IWindowsFormsEditorService)), IWindowsFormsEditorService)
 
-        Dim colors As Array
         Dim optionsList As New ListView()
         optionsList.View = View.Details
         optionsList.HeaderStyle = ColumnHeaderStyle.None
@@ -149,7 +148,6 @@ Public Class PhysicalPenColorUITypeEditor
         optionsList.Columns.Add("Name", 50)
         optionsList.Columns.Add("Color", 50)
         AddHandler optionsList.SelectedIndexChanged, AddressOf OnListBoxSelectedValueChanged
-        colors = System.Enum.GetValues(GetType(KnownColor))
 
         Dim listViewItem As ListViewItem
         For i As Integer = 0 To 255
@@ -576,7 +574,6 @@ Public Class Param_Value
                 a = DirectCast(value, IntegerOrIntegerArray).a
             End If
         ElseIf type Is GetType(Number) Then
-            Dim input_value As Double = 0
             Dim input_i32 As Integer = 0
             Dim input_i64 As Long = 0
             Me.s = DirectCast(value, Number).s

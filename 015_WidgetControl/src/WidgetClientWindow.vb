@@ -77,8 +77,7 @@ Partial Public Class WidgetClientWindow : Inherits System.Windows.Forms.Form
     ''' also watched, so their moves and resizes update the region too.
     ''' </summary>
     Protected Overrides Sub OnControlAdded(e As ControlEventArgs)
-        Dim c As Control = e.Control
-        Dim cf As ContainedForm = TryCast(c, ContainedForm)
+        Dim cf As ContainedForm = TryCast(e.Control, ContainedForm)
         If cf IsNot Nothing Then
             AddHandler cf.BeginMove, AddressOf ChildBeginMove
             AddHandler cf.Move, AddressOf SetRegions
@@ -89,8 +88,7 @@ Partial Public Class WidgetClientWindow : Inherits System.Windows.Forms.Form
     End Sub
 
     Protected Overrides Sub OnControlRemoved(ByVal e As ControlEventArgs)
-        Dim c As Control = e.Control
-        Dim cf As ContainedForm = TryCast(c, ContainedForm)
+        Dim cf As ContainedForm = TryCast(e.Control, ContainedForm)
         If cf IsNot Nothing Then
             RemoveHandler cf.BeginMove, AddressOf ChildBeginMove
             RemoveHandler cf.Move, AddressOf SetRegions

@@ -204,8 +204,6 @@ Partial Public Class WidgetDialog : Inherits WidgetForm
                     AddHandler b.Click, AddressOf Button_Click
                 Next
             End If
-            Dim sz As Size
-            sz = m_buttonPanel.Size
             m_buttonPanel.ResumeLayout()
             m_buttonPanel.PerformLayout()
             AdjustBPSize()

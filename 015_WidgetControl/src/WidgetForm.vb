@@ -170,7 +170,6 @@ Partial Public Class WidgetForm : Inherits System.Windows.Forms.Form
             Case Win32.Msgs.WM_GETMINMAXINFO
                 Dim MINMAXINFO As Win32.MINMAXINFO
                 MINMAXINFO = CType(m.GetLParam(GetType(Win32.MINMAXINFO)), Win32.MINMAXINFO)
-                Dim Size As Size = Me.Size
                 ' Only the minimum tracking size is replaced; with the defaults the user can drag
                 ' the window down to 20x20.
                 MINMAXINFO.ptMinTrackSize.x = m_MinTrackWidth
@@ -185,12 +184,10 @@ Partial Public Class WidgetForm : Inherits System.Windows.Forms.Form
                 If DesignMode Then
                     Exit Select
                 End If
-                Dim Size As Size = Me.Size
                 Dim WINDOWPOS As Win32.WINDOWPOS = CType(m.GetLParam(GetType(Win32.WINDOWPOS)), Win32.WINDOWPOS)
                 ' Acts only when the change includes a resize: SWP_NOSIZE is not set and flags is
                 ' not zero.
                 If (WINDOWPOS.flags And SWP_NOSIZE) <> SWP_NOSIZE AndAlso WINDOWPOS.flags <> 0 Then
-                    Dim Min As Size = MyBase.MinimumSize
                     ' Example: Width was set to 100 and the system asks for 123, so cx is put back
                     ' to 100. A requested width at or above these values is never altered.
                     If m_NewWidth < WINDOWPOS.cx Then
@@ -476,8 +473,7 @@ Partial Public Class WidgetForm : Inherits System.Windows.Forms.Form
     End Sub
     Dim m_MenuStrip As MenuStrip
     Public Sub CreateMenuStrip()
-        Dim x As New CustomMenuStrip
-        PDMenu = x
+        PDMenu = New CustomMenuStrip
     End Sub
     Public Property PDMenu As MenuStrip
 

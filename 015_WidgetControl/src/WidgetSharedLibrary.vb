@@ -582,8 +582,7 @@ Public NotInheritable Class WidgetSharedLibrary
         Dim CW As WidgetClientWindow = WidgetManagement.GetClientWindow()
         Dim PFLoc As Point = Pf.PointToScreen(f.Bounds.Location)
         Dim ps As Point = CW.PointToScreen(clientPoint)
-        Dim po As Point = f.PointToClient(ps)
-        Return po
+        Return f.PointToClient(ps)
     End Function
     Public Shared Property DialogX(ByVal widg As Object) As Integer
         Get
@@ -1045,7 +1044,6 @@ Public NotInheritable Class WidgetSharedLibrary
     End Function
 
     Public Shared Function ScreenBuilderGetColor(ByVal pen As Integer) As Color
-        Dim res As Color
         Dim rgb As String
         Dim rgbArray() As String
 
@@ -1054,10 +1052,9 @@ Public NotInheritable Class WidgetSharedLibrary
         rgb = m_colorStrList.Item(pen)
         rgbArray = rgb.Split(","c)
 
-        res = Color.FromArgb(Convert.ToByte(rgbArray(0)), _
-                             Convert.ToByte(rgbArray(1)), _
-                             Convert.ToByte(rgbArray(2)))
-        Return res
+        Return Color.FromArgb(Convert.ToByte(rgbArray(0)), _
+                              Convert.ToByte(rgbArray(1)), _
+                              Convert.ToByte(rgbArray(2)))
     End Function
 
     ''' <summary>
