@@ -224,9 +224,9 @@ Partial Public Class WidgetForm : Inherits System.Windows.Forms.Form
                     ' Custom IDs have no bits in &HF000, so the mask is zero only for them.
                     ' Example: wParam 3 gives 0 and item index 2, while SC_CLOSE (&HF060) gives
                     ' &HF000.
-                    Dim rslt As UInt32 = ((UInt32.Parse((CInt((&HF000)))) And (UInt32.Parse(m.WParam.ToInt32))))
+                    Dim rslt As UInt32 = &HF000UI And UInt32.Parse(m.WParam.ToInt32)
                     If rslt = Nothing Then
-                        m_selectedMenuItem = CType(m.WParam.ToInt32 - 1, Integer)
+                        m_selectedMenuItem = m.WParam.ToInt32 - 1
                         ' The first child control is reported as the widget, so the form needs at
                         ' least one child when a custom item is clicked.
                         RaiseEvent SystemMenuClicked(Me.Controls(0))
