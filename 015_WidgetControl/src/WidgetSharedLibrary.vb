@@ -543,8 +543,8 @@ Public NotInheritable Class WidgetSharedLibrary
         If form.InvokeRequired Then
             form.Invoke(New SetColumnsDelegate(AddressOf SetColumns), New Object() {form, value, widgetWidth})
         Else
-            ' This is the same 2-pixel pad as m_WHPad, tripled to 6 under the same conditions.
-            whPad = 2
+            ' The same 2-pixel pad as in SetRows, tripled to 6 under the same conditions.
+            whPad = m_WHPad
             If form.ControlBox = False OrElse form.InDesignMode Then
                 'In runtime the form will have a border. We need to account for that here.
                 'The border width cannot be determined without creating a form; so we will estimate.
