@@ -341,20 +341,20 @@ Public Class CustomToolStripControlDesigner
         ' change, even when the result is not used.
         If (CheckIfItemSelected() = True) Then
 
-            Dim previouslySelected As ToolStripMenuItem = TryCast(Me.selectionService.PrimarySelection, ToolStripMenuItem)
+            Dim selectedMenuItem As ToolStripMenuItem = TryCast(Me.selectionService.PrimarySelection, ToolStripMenuItem)
 
-            If (previouslySelected Is Nothing = False) Then
+            If (selectedMenuItem Is Nothing = False) Then
                 ' At most one item carries the highlight colours. The previous one is restored
                 ' before the new one is painted.
                 If (previousSelection Is Nothing = False) Then
                     previousSelection.BackColor = System.Drawing.SystemColors.Menu
                     previousSelection.ForeColor = System.Drawing.SystemColors.MenuText
                 End If
-                previouslySelected.BackColor = System.Drawing.SystemColors.MenuHighlight
-                previouslySelected.ForeColor = System.Drawing.SystemColors.HighlightText
+                selectedMenuItem.BackColor = System.Drawing.SystemColors.MenuHighlight
+                selectedMenuItem.ForeColor = System.Drawing.SystemColors.HighlightText
                 ' Reselecting the same item restores its colours and then highlights it again, so
                 ' it stays highlighted.
-                previousSelection = previouslySelected
+                previousSelection = selectedMenuItem
             Else
                 ' A non-menu item on this strip is selected, so only the old highlight is cleared.
                 If (previousSelection Is Nothing = False) Then

@@ -147,7 +147,7 @@ Public Class PhysicalPenColorUITypeEditor
         optionsList.MultiSelect = False
         optionsList.Columns.Add("Name", 50)
         optionsList.Columns.Add("Color", 50)
-        AddHandler optionsList.SelectedIndexChanged, AddressOf OnListBoxSelectedValueChanged
+        AddHandler optionsList.SelectedIndexChanged, AddressOf OnListViewSelectedIndexChanged
 
         Dim listViewItem As ListViewItem
         For i As Integer = 0 To 255
@@ -191,7 +191,7 @@ Public Class PhysicalPenColorUITypeEditor
         End Using
     End Sub
 
-    Private Sub OnListBoxSelectedValueChanged(ByVal sender As [Object], ByVal e As System.EventArgs)
+    Private Sub OnListViewSelectedIndexChanged(ByVal sender As [Object], ByVal e As System.EventArgs)
         _editorService.CloseDropDown()
     End Sub
 

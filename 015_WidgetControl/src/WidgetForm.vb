@@ -304,12 +304,12 @@ Partial Public Class WidgetForm : Inherits System.Windows.Forms.Form
             ' The size is captured before the border style changes. If it still equals the last
             ' requested size, it is assigned again after the switch to a fixed border. Example: a
             ' Width set to 300 stays 300 after Resizable = False.
-            Dim intT As Integer = Height
+            Dim intH As Integer = Height
             Dim intW As Integer = Width
             RefreshSystemMenu()
             If Not value Then
                 If intW = m_NewWidth Then Width = intW
-                If intT = m_NewHeight Then Height = intT
+                If intH = m_NewHeight Then Height = intH
             End If
         End Set
     End Property
