@@ -525,21 +525,21 @@ Public Class Param_Value
         ElseIf type Is GetType(Single()) Then
             a = TryCast(value, Single())
         ElseIf type Is GetType(NumberOrString()) Then
-            Dim N As NumberOrString() = value
+            Dim items As NumberOrString() = value
             ' The first element decides the array's element type. Later numbers contribute their
             ' text, or later strings their numeric value. An empty array leaves a unchanged.
-            If N.Length > 0 Then
-                If N(0).t Is GetType(String) Then
+            If items.Length > 0 Then
+                If items(0).t Is GetType(String) Then
                     Dim l As List(Of String) = New List(Of String)()
-                    For Each K As NumberOrString In N
-                        l.Add(K.s)
-                    Next K
+                    For Each item As NumberOrString In items
+                        l.Add(item.s)
+                    Next item
                     a = l.ToArray
                 Else
                     Dim l As List(Of Double) = New List(Of Double)()
-                    For Each K As NumberOrString In N
-                        l.Add(K.n)
-                    Next K
+                    For Each item As NumberOrString In items
+                        l.Add(item.n)
+                    Next item
                     a = l.ToArray
                 End If
             End If

@@ -577,12 +577,12 @@ Public NotInheritable Class WidgetSharedLibrary
     ''' </summary>
     Public Shared Function ClientPointToControl(ByVal clientPoint As Point, ByVal ctrl As System.Windows.Forms.Control) As Point
         'this is used to convert a point in the client window's coordinates to the coordinates of the control's parent.
-        Dim f As System.Windows.Forms.Control = ctrl.Parent
-        Dim Pf As System.Windows.Forms.Control = f.Parent
-        Dim CW As WidgetClientWindow = WidgetManagement.GetClientWindow()
-        Dim PFLoc As Point = Pf.PointToScreen(f.Bounds.Location)
-        Dim ps As Point = CW.PointToScreen(clientPoint)
-        Return f.PointToClient(ps)
+        Dim parent As System.Windows.Forms.Control = ctrl.Parent
+        Dim grandparent As System.Windows.Forms.Control = parent.Parent
+        Dim clientWindow As WidgetClientWindow = WidgetManagement.GetClientWindow()
+        Dim parentLocation As Point = grandparent.PointToScreen(parent.Bounds.Location)
+        Dim screenPoint As Point = clientWindow.PointToScreen(clientPoint)
+        Return parent.PointToClient(screenPoint)
     End Function
     Public Shared Property DialogX(ByVal widg As Object) As Integer
         Get
@@ -1112,9 +1112,9 @@ Public NotInheritable Class WidgetSharedLibrary
     Private Delegate Function IsLevel0WidgetDelegate(ByVal widg As Object) As Boolean
     Private Delegate Function GetWidthDelegate(ByVal form As WidgetForm) As Integer
     Private Delegate Sub SetWidthDelegate(ByVal form As WidgetForm, ByVal value As Integer)
-    Private Delegate Function GetHeightDelegate(ByVal WidgetForm As WidgetForm) As Integer
+    Private Delegate Function GetHeightDelegate(ByVal form As WidgetForm) As Integer
     Private Delegate Sub SetHeightDelegate(ByVal form As WidgetForm, ByVal value As Integer)
-    Private Delegate Function GetRowsDelegate(ByVal WidgetForm As WidgetForm, ByVal widgCont As System.Windows.Forms.Control) As Integer
+    Private Delegate Function GetRowsDelegate(ByVal form As WidgetForm, ByVal widgCont As System.Windows.Forms.Control) As Integer
     Private Delegate Sub SetRowsDelegate(ByVal form As WidgetForm, ByVal value As Integer, ByVal widgetHeight As Integer)
     Private Delegate Sub SetColumnsDelegate(ByVal form As WidgetForm, ByVal value As Integer, ByVal widgetWidth As Integer)
     Private Delegate Sub SetWidgetVisibleDelegate(ByVal cont As System.Windows.Forms.Control, ByVal value As Boolean)
