@@ -140,7 +140,6 @@ Public Class PhysicalPenColorUITypeEditor
     Public Overloads Overrides Function EditValue(ByVal context As ITypeDescriptorContext, ByVal provider As IServiceProvider, ByVal value As Object) As Object
         _editorService = CType(provider.GetService(GetType(IWindowsFormsEditorService)), IWindowsFormsEditorService)
 
-        Dim colors As Array
         Dim optionsList As New ListView()
         optionsList.View = View.Details
         optionsList.HeaderStyle = ColumnHeaderStyle.None
@@ -148,8 +147,7 @@ Public Class PhysicalPenColorUITypeEditor
         optionsList.MultiSelect = False
         optionsList.Columns.Add("Name", 50)
         optionsList.Columns.Add("Color", 50)
-        AddHandler optionsList.SelectedIndexChanged, AddressOf OnListBoxSelectedValueChanged
-        colors = System.Enum.GetValues(GetType(KnownColor))
+        AddHandler optionsList.SelectedIndexChanged, AddressOf OnListViewSelectedIndexChanged
 
         Dim listViewItem As ListViewItem
         For i As Integer = 0 To 255
@@ -193,7 +191,7 @@ Public Class PhysicalPenColorUITypeEditor
         End Using
     End Sub
 
-    Private Sub OnListBoxSelectedValueChanged(ByVal sender As [Object], ByVal e As System.EventArgs)
+    Private Sub OnListViewSelectedIndexChanged(ByVal sender As [Object], ByVal e As System.EventArgs)
         _editorService.CloseDropDown()
     End Sub
 
@@ -527,21 +525,21 @@ Public Class Param_Value
         ElseIf type Is GetType(Single()) Then
             a = TryCast(value, Single())
         ElseIf type Is GetType(NumberOrString()) Then
-            Dim N As NumberOrString() = value
+            Dim items As NumberOrString() = value
             ' The first element decides the array's element type. Later numbers contribute their
             ' text, or later strings their numeric value. An empty array leaves a unchanged.
-            If N.Length > 0 Then
-                If N(0).t Is GetType(String) Then
+            If items.Length > 0 Then
+                If items(0).t Is GetType(String) Then
                     Dim l As List(Of String) = New List(Of String)()
-                    For Each K As NumberOrString In N
-                        l.Add(K.s)
-                    Next K
+                    For Each item As NumberOrString In items
+                        l.Add(item.s)
+                    Next item
                     a = l.ToArray
                 Else
                     Dim l As List(Of Double) = New List(Of Double)()
-                    For Each K As NumberOrString In N
-                        l.Add(K.n)
-                    Next K
+                    For Each item As NumberOrString In items
+                        l.Add(item.n)
+                    Next item
                     a = l.ToArray
                 End If
             End If
@@ -576,7 +574,6 @@ Public Class Param_Value
                 a = DirectCast(value, IntegerOrIntegerArray).a
             End If
         ElseIf type Is GetType(Number) Then
-            Dim input_value As Double = 0
             Dim input_i32 As Integer = 0
             Dim input_i64 As Long = 0
             Me.s = DirectCast(value, Number).s

@@ -170,7 +170,6 @@ Partial Public Class WidgetForm : Inherits System.Windows.Forms.Form
             Case Win32.Msgs.WM_GETMINMAXINFO
                 Dim MINMAXINFO As Win32.MINMAXINFO
                 MINMAXINFO = CType(m.GetLParam(GetType(Win32.MINMAXINFO)), Win32.MINMAXINFO)
-                Dim Size As Size = Me.Size
                 ' Only the minimum tracking size is replaced; with the defaults the user can drag
                 ' the window down to 20x20.
                 MINMAXINFO.ptMinTrackSize.x = m_MinTrackWidth
@@ -185,12 +184,10 @@ Partial Public Class WidgetForm : Inherits System.Windows.Forms.Form
                 If DesignMode Then
                     Exit Select
                 End If
-                Dim Size As Size = Me.Size
                 Dim WINDOWPOS As Win32.WINDOWPOS = CType(m.GetLParam(GetType(Win32.WINDOWPOS)), Win32.WINDOWPOS)
                 ' Acts only when the change includes a resize: SWP_NOSIZE is not set and flags is
                 ' not zero.
                 If (WINDOWPOS.flags And SWP_NOSIZE) <> SWP_NOSIZE AndAlso WINDOWPOS.flags <> 0 Then
-                    Dim Min As Size = MyBase.MinimumSize
                     ' Example: Width was set to 100 and the system asks for 123, so cx is put back
                     ' to 100. A requested width at or above these values is never altered.
                     If m_NewWidth < WINDOWPOS.cx Then
@@ -227,9 +224,9 @@ Partial Public Class WidgetForm : Inherits System.Windows.Forms.Form
                     ' Custom IDs have no bits in &HF000, so the mask is zero only for them.
                     ' Example: wParam 3 gives 0 and item index 2, while SC_CLOSE (&HF060) gives
                     ' &HF000.
-                    Dim rslt As UInt32 = ((UInt32.Parse((CInt((&HF000)))) And (UInt32.Parse(m.WParam.ToInt32))))
+                    Dim rslt As UInt32 = &HF000UI And UInt32.Parse(m.WParam.ToInt32)
                     If rslt = Nothing Then
-                        m_selectedMenuItem = CType(m.WParam.ToInt32 - 1, Integer)
+                        m_selectedMenuItem = m.WParam.ToInt32 - 1
                         ' The first child control is reported as the widget, so the form needs at
                         ' least one child when a custom item is clicked.
                         RaiseEvent SystemMenuClicked(Me.Controls(0))
@@ -307,12 +304,12 @@ Partial Public Class WidgetForm : Inherits System.Windows.Forms.Form
             ' The size is captured before the border style changes. If it still equals the last
             ' requested size, it is assigned again after the switch to a fixed border. Example: a
             ' Width set to 300 stays 300 after Resizable = False.
-            Dim intT As Integer = Height
+            Dim intH As Integer = Height
             Dim intW As Integer = Width
             RefreshSystemMenu()
             If Not value Then
                 If intW = m_NewWidth Then Width = intW
-                If intT = m_NewHeight Then Height = intT
+                If intH = m_NewHeight Then Height = intH
             End If
         End Set
     End Property
@@ -476,8 +473,7 @@ Partial Public Class WidgetForm : Inherits System.Windows.Forms.Form
     End Sub
     Dim m_MenuStrip As MenuStrip
     Public Sub CreateMenuStrip()
-        Dim x As New CustomMenuStrip
-        PDMenu = x
+        PDMenu = New CustomMenuStrip
     End Sub
     Public Property PDMenu As MenuStrip
 

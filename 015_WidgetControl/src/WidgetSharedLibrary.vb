@@ -543,8 +543,8 @@ Public NotInheritable Class WidgetSharedLibrary
         If form.InvokeRequired Then
             form.Invoke(New SetColumnsDelegate(AddressOf SetColumns), New Object() {form, value, widgetWidth})
         Else
-            ' This is the same 2-pixel pad as m_WHPad, tripled to 6 under the same conditions.
-            whPad = 2
+            ' The same 2-pixel pad as in SetRows, tripled to 6 under the same conditions.
+            whPad = m_WHPad
             If form.ControlBox = False OrElse form.InDesignMode Then
                 'In runtime the form will have a border. We need to account for that here.
                 'The border width cannot be determined without creating a form; so we will estimate.
@@ -577,13 +577,12 @@ Public NotInheritable Class WidgetSharedLibrary
     ''' </summary>
     Public Shared Function ClientPointToControl(ByVal clientPoint As Point, ByVal ctrl As System.Windows.Forms.Control) As Point
         'this is used to convert a point in the client window's coordinates to the coordinates of the control's parent.
-        Dim f As System.Windows.Forms.Control = ctrl.Parent
-        Dim Pf As System.Windows.Forms.Control = f.Parent
-        Dim CW As WidgetClientWindow = WidgetManagement.GetClientWindow()
-        Dim PFLoc As Point = Pf.PointToScreen(f.Bounds.Location)
-        Dim ps As Point = CW.PointToScreen(clientPoint)
-        Dim po As Point = f.PointToClient(ps)
-        Return po
+        Dim parent As System.Windows.Forms.Control = ctrl.Parent
+        Dim grandparent As System.Windows.Forms.Control = parent.Parent
+        Dim clientWindow As WidgetClientWindow = WidgetManagement.GetClientWindow()
+        Dim parentLocation As Point = grandparent.PointToScreen(parent.Bounds.Location)
+        Dim screenPoint As Point = clientWindow.PointToScreen(clientPoint)
+        Return parent.PointToClient(screenPoint)
     End Function
     Public Shared Property DialogX(ByVal widg As Object) As Integer
         Get
@@ -1045,7 +1044,6 @@ Public NotInheritable Class WidgetSharedLibrary
     End Function
 
     Public Shared Function ScreenBuilderGetColor(ByVal pen As Integer) As Color
-        Dim res As Color
         Dim rgb As String
         Dim rgbArray() As String
 
@@ -1054,10 +1052,9 @@ Public NotInheritable Class WidgetSharedLibrary
         rgb = m_colorStrList.Item(pen)
         rgbArray = rgb.Split(","c)
 
-        res = Color.FromArgb(Convert.ToByte(rgbArray(0)), _
-                             Convert.ToByte(rgbArray(1)), _
-                             Convert.ToByte(rgbArray(2)))
-        Return res
+        Return Color.FromArgb(Convert.ToByte(rgbArray(0)), _
+                              Convert.ToByte(rgbArray(1)), _
+                              Convert.ToByte(rgbArray(2)))
     End Function
 
     ''' <summary>
@@ -1115,9 +1112,9 @@ Public NotInheritable Class WidgetSharedLibrary
     Private Delegate Function IsLevel0WidgetDelegate(ByVal widg As Object) As Boolean
     Private Delegate Function GetWidthDelegate(ByVal form As WidgetForm) As Integer
     Private Delegate Sub SetWidthDelegate(ByVal form As WidgetForm, ByVal value As Integer)
-    Private Delegate Function GetHeightDelegate(ByVal WidgetForm As WidgetForm) As Integer
+    Private Delegate Function GetHeightDelegate(ByVal form As WidgetForm) As Integer
     Private Delegate Sub SetHeightDelegate(ByVal form As WidgetForm, ByVal value As Integer)
-    Private Delegate Function GetRowsDelegate(ByVal WidgetForm As WidgetForm, ByVal widgCont As System.Windows.Forms.Control) As Integer
+    Private Delegate Function GetRowsDelegate(ByVal form As WidgetForm, ByVal widgCont As System.Windows.Forms.Control) As Integer
     Private Delegate Sub SetRowsDelegate(ByVal form As WidgetForm, ByVal value As Integer, ByVal widgetHeight As Integer)
     Private Delegate Sub SetColumnsDelegate(ByVal form As WidgetForm, ByVal value As Integer, ByVal widgetWidth As Integer)
     Private Delegate Sub SetWidgetVisibleDelegate(ByVal cont As System.Windows.Forms.Control, ByVal value As Boolean)
