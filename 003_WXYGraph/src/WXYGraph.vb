@@ -85,7 +85,7 @@ Partial Public Class WXYGraph
     End Property
 
     Function AddToParent(ByVal parent As Object) As WidgetControl.Errors Implements IWidget.AddToParent
-        Return Errors.METHOD_NOT_SUPPORTED
+        Return Errors.ERR_BPLUS_NOTIMPLEMENTED
     End Function
 
     Shared ReadOnly Property WidgetName() As String

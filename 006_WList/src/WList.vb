@@ -133,7 +133,7 @@ Public Class WList
 	Public Function AddToParent(ByVal parent As Object) As Errors _
 	Implements IWidget.AddToParent
 
-		Return Errors.AUTOCAD
+		Return Errors.ERR_BPLUS_NOTIMPLEMENTED
 	End Function
 
 	Public Shared ReadOnly Property WidgetName() As String

@@ -140,7 +140,7 @@ Public Class WCombo
     End Property
 
     Public Function AddToParent(ByVal parent As Object) As WidgetControl.Errors Implements WidgetControl.IWidget.AddToParent
-        Return Errors.UNABLE_TO_ADD
+        Return Errors.ERR_BPLUS_NOTIMPLEMENTED
     End Function
 
     Public Shared ReadOnly Property WidgetName() As String

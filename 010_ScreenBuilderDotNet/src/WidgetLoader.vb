@@ -874,10 +874,10 @@ Public Class WidgetLoader
 
                         Else
                             result = obj.AddToParent(widgets(parent))
-                            ' When AddToParent reports NoParentBeforeChild, the control is
+                            ' When AddToParent reports ERR_BPLUS_NOTIMPLEMENTED, the control is
                             ' attached directly to the parent's controls and brought to the
                             ' front.
-                            If result = Errors.NoParentBeforeChild Then
+                            If result = Errors.ERR_BPLUS_NOTIMPLEMENTED Then
                                 If widgets.Count > parent Then
                                     ctrl.Parent = DirectCast(widgets(parent), Control)
                                     ctrl.Parent.Controls.Add(ctrl)

@@ -106,7 +106,7 @@ namespace WWebBrowser {
     /// This always reports that no child was created; the control is never added to a parent here.
     /// </summary>
     public Errors AddToParent(object parent) {
-      return Errors.SPAWN_NOT_CREATED;
+      return Errors.ERR_BPLUS_NOTIMPLEMENTED;
     }
     public static string WidgetName {
       get {

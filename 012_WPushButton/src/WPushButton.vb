@@ -139,7 +139,7 @@ Public Class WPushButton
 #Region "Design Time Only Code"
 
     Public Function AddToParent(ByVal parent As Object) As WidgetControl.Errors Implements WidgetControl.IWidget.AddToParent
-        Return WidgetControl.Errors.Application_Specific_Error
+        Return WidgetControl.Errors.ERR_BPLUS_NOTIMPLEMENTED
     End Function ' AddToParent
 
 

@@ -97,7 +97,7 @@ Designer(GetType(WidgetControl.CustomControlDesigner))> Public Class WString
 
     Public Function AddToParent(ByVal parent As Object) As Errors Implements IWidget.AddToParent
         ' This widget is always a top-level dialog and rejects every parent.
-        Return Errors.W_CANT_HAVE_PARENT  ' can't have a parent
+        Return Errors.ERR_BPLUS_NOTIMPLEMENTED  ' the caller adds it to the parent
     End Function
 
     Public Shared ReadOnly Property WidgetName() As String

@@ -142,8 +142,8 @@ Public Class WBars
     End Property
 
     Public Function AddToParent(ByVal parent As Object) As Errors Implements IWidget.AddToParent
-        ' This always reports Errors.DB_V_DIALOG, and no parent is attached through this call.
-        Return Errors.DB_V_DIALOG
+        ' No parent is attached through this call: the caller adds the bars to the parent itself.
+        Return Errors.ERR_BPLUS_NOTIMPLEMENTED
     End Function
 
     ' Windows List Appearance Only

@@ -160,7 +160,7 @@ Public Class WPrinter
     Public Function AddToParent(ByVal parent As Object) As WidgetControl.Errors _
       Implements WidgetControl.IWidget.AddToParent
         ' This widget cannot be nested, so the request is always refused.
-        Return Errors.ERR_WIDGETCANNOTADDTOPARENT
+        Return Errors.ERR_BPLUS_NOTIMPLEMENTED
     End Function
 
     Public Shared ReadOnly Property WidgetName As String
